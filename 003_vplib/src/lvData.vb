@@ -1,0 +1,32 @@
+''' <summary>
+''' One list entry. Image, Name and Description expose the first three fields; fname has no property
+''' and is reached only through the public field.
+''' </summary>
+Public Class lvData
+    Public picI As Image, names As String, descs As String, fname As String
+
+    Sub New(ByVal a1 As Image, ByVal b2 As String, ByVal c2 As String, ByVal d2 As String)
+        picI = a1
+        names = b2
+        descs = c2
+        fname = d2
+    End Sub
+
+    Public ReadOnly Property Image() As Image
+        Get
+            Return picI
+        End Get
+    End Property
+
+    Public ReadOnly Property Name() As String
+        Get
+            Return names
+        End Get
+    End Property
+
+    Public ReadOnly Property Description() As String
+        Get
+            Return descs
+        End Get
+    End Property
+End Class

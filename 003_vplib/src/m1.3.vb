@@ -1,0 +1,509 @@
+Imports fentanor
+Imports fentanor.basetab
+Imports fentanor.ExtData
+Imports fentanor.globals
+Imports System.Runtime.InteropServices
+Imports System.IO
+Imports System.ComponentModel
+Imports System.Windows.Forms.ComponentModel
+Imports NDde
+Imports System.Data.OleDb
+Imports System.Web
+Imports vplib.langstr
+
+Partial Public Class m1
+    Inherits System.Windows.Forms.Form
+    Implements fentanor.ExtData.mform
+
+    Public Sub newpacket(ByVal x As Integer) Implements fentanor.ExtData.mform.newpacket
+        ' Only counts packets. The value passed in is not used.
+        npacket += 1
+    End Sub
+
+    Private Sub activate(ByVal a As Object, ByVal b As System.EventArgs) Handles Me.Activated
+        ToolTip1.Active = True
+        extd.indrag = Nothing
+        extd.inactive = False
+        Me.Invoke(New doUIThread(AddressOf sendactivate), New Object() {ExtData.does.activate})
+        ' On the first activation, only the activate notice is sent.
+        If (extd.firsttime) Then Return
+        If (Me.WindowState = FormWindowState.Minimized) Then Me.WindowState = FormWindowState.Normal
+        ' The first activation after a dialog closes only clears inmsg and leaves the
+        ' connection alone.
+        If (inmsg = True) Then
+            inmsg = False
+            Return
+        End If
+        ' Reconnecting only matters when the setting to disconnect while inactive is on,
+        ' matching deactivate.
+        If (ab.ax.disconnectInactiveC = False) Then Return
+        If (wasConnected = True) Then
+            extd.connectProp(False)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Records wasConnected before IO is stopped, so that activate can reconnect only if a link
+    ''' was open.
+    ''' </summary>
+    Private Sub deactivate(ByVal a As Object, ByVal b As System.EventArgs) Handles Me.Deactivate
+        Me.Invoke(New doUIThread(AddressOf sendactivate), New Object() {ExtData.does.deactivate})
+        ' While a dialog of this form is open, inmsg is True and losing focus to it must not
+        ' drop the link.
+        If inmsg Then
+            Return
+        End If
+        ToolTip1.Active = False
+        extd.inactive = True
+        If (ab.ax.disconnectInactiveC = False) Then Return
+        wasConnected = extd.connected
+        pio.doStopIO()
+
+    End Sub
+
+    Private Sub secondTick(sender As System.Object, e As System.EventArgs)
+
+        Try
+            ' Every tick after the first runs at 3 seconds. Errors are swallowed so one failed
+            ' frame update does not stop the timer.
+            tmr.Interval = 3000
+            extd.updateFrame()
+        Catch ex As System.Exception
+
+        End Try
+
+    End Sub
+
+    Private Sub vpDragEnter(ByVal a As System.Object, ByVal b As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+        If b.Data.GetDataPresent(DataFormats.FileDrop) Then
+            b.Effect = DragDropEffects.Copy
+            ' The 3D border marks the current tab as the drop target while files are dragged
+            ' over it.
+            TabControl1.TabPages(TabControl1.SelectedIndex).BorderStyle = BorderStyle.Fixed3D
+        Else
+            b.Effect = DragDropEffects.None
+        End If
+    End Sub
+
+    Private Sub DragLeave1(ByVal a As System.Object, ByVal b As System.EventArgs) Handles Me.DragLeave
+        TabControl1.TabPages(TabControl1.SelectedIndex).BorderStyle = BorderStyle.None
+    End Sub
+
+    Private Sub DragDrop1(ByVal a As System.Object, ByVal b As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+        Dim s As String()
+
+        s = b.Data.GetData(DataFormats.FileDrop)
+
+        Dim a1 As String
+        ' Only files ending in ab.xmlext are added. Each file has its own Try, so one bad
+        ' component does not stop the others.
+        For Each a1 In s
+            Try
+                If Not a1.EndsWith(ab.xmlext) Then Continue For
+                Plugins.addNewComp(a1)
+            Catch ex As Exception
+                extd.errmsg(ex, "Error adding dropped component ")
+            End Try
+        Next
+    End Sub
+
+    Private Sub copytoClipboard(a As Object, b As System.EventArgs)
+        Try
+            ' Lets pending messages be handled before the screen is captured.
+            Application.DoEvents()
+            My.Computer.Clipboard.SetImage(Globals.makepic)
+            extd.msg("Screenshot copied to clipboard")
+        Catch ex As Exception
+            extd.errmsg(ex, "Error saving image to clipboard.  Please try again.")
+        End Try
+    End Sub
+
+    Private Sub revserial(ByVal a As Object, ByVal b As System.EventArgs)
+        ' The port search needs the serial port, so the link is closed first.
+        extd.disconnectProp()
+        Dim pd As New Propellent(mf.Handle, True, String.Empty)
+        pd.SerialSearchMethod = 0
+        Dim v As Propellent.PropellerVersion = pd.GetPropVersion()
+        ' A ComPort of -1 means no board answered, and the stored port is left unchanged.
+        If v.ComPort = -1 Then
+            MsgBox("Port is not a Propeller port")
+        Else
+            MsgBox("Found port at COM" + CStr(v.ComPort))
+            ' Stored as lowercase "com" plus the number, for example "com3".
+            ab.ax.port = "com" + CStr(v.ComPort)
+        End If
+        pd.Dispose()
+
+    End Sub
+
+    Private Sub abtapp(ByVal a As Object, ByVal b As System.EventArgs)
+        Dim d As New About
+        d.ShowDialog(Me)
+    End Sub
+
+    Private Sub gotoapp(ByVal a As Object, ByVal b As System.EventArgs)
+        Dim st As String
+        st = langstr(str0)
+        ' The first format slot gets an empty string and the next three get major, minor and
+        ' build.
+        Dim vs As String = String.Format(st, String.Empty, My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
+        getURL("http://www.vpsupport.example/osw3/index.html?vpline=vmon?mver=" + vs)
+    End Sub
+
+    Private Sub gotohelp(ByVal a As Object, ByVal b As System.EventArgs)
+        Help.ShowHelp(Me, "http://www.vpsupport.example/osw3/index.html?msg=help?vpline=vmon")
+    End Sub
+
+    Private Sub abtreg(a As Object, ByVal b As System.EventArgs)
+        Dim d As New Reg
+        d.ShowDialog(Me)
+    End Sub
+
+    Private Sub exitapp(ByVal a As Object, ByVal b As System.EventArgs)
+        Me.Close()
+    End Sub
+
+    Private Sub peek(ByVal a As Object, ByVal b As System.EventArgs)
+        pio.getMem()
+    End Sub
+
+    Private Sub addC2(ByVal a As Object, ByVal b As System.EventArgs)
+        Dim c As New StatusC2
+        ' inmsg stays True while the dialog is open so activation changes do not touch the
+        ' connection.
+        inmsg = True
+        c.ShowDialog(Me)
+        inmsg = False
+    End Sub
+
+    Private Sub editmode(ByVal a As Object, ByVal b As System.EventArgs)
+        changeeditmode(EditModeToolStripMenuItem.Checked)
+    End Sub
+    Public Sub changeeditmode(ByVal ns As Boolean)
+        extd.editing = ns
+        EditModeToolStripMenuItem.Checked = ns
+        ' The widget context menu and the editor panel exist only in edit mode. A splitter
+        ' distance of 0 hides the panel.
+        If (extd.editing) Then
+            If (gr IsNot Nothing) Then gr.ContextMenuStrip = gr.ContextMenuStrip1
+            SplitContainer1.SplitterDistance = editwidth
+        Else
+            If (gr IsNot Nothing) Then gr.ContextMenuStrip = Nothing
+            SplitContainer1.SplitterDistance = 0
+        End If
+        ' Resized after the panel width changes so the graphic fills the space left.
+        If (gr IsNot Nothing) Then gr.bestsize()
+    End Sub
+
+    Private Sub fullscreen_c(ByVal a As Object, ByVal b As System.EventArgs)
+        fullscreen()
+    End Sub
+
+    Public Sub fullscreen()
+        Dim oldeditmode As Boolean
+        Dim tp As TabPage = TabControl1.SelectedTab
+
+        Try
+            ' A graphic tab only maximizes the window and is not moved into the full-screen
+            ' dialog.
+            If tp.Tag = "gr" Then
+                Me.WindowState = FormWindowState.Maximized
+                Return
+            End If
+            ' Set before hiding the form so the focus changes do not disconnect the link.
+            inmsg = True
+            Me.Visible = False
+            oldeditmode = extd.editing
+            extd.editing = False
+            vfs = New FullScreen
+            vfs.Size = My.Computer.Screen.Bounds.Size
+            vfs.Height = vfs.Height
+            gr.Parent = vfs
+            gr.resizeP(vfs.Size, True)
+            extd.bigr = True
+            ' Blocks until the full-screen window closes.
+            vfs.ShowDialog(Me)
+        Catch ex As Exception
+            extd.msg(langstr(str1861) + ex.Message)
+        End Try
+        ' Runs even if the full-screen step failed, so the graphic always goes back to its tab
+        ' and edit mode, inmsg and visibility are restored. If the failure came before
+        ' oldeditmode was read, edit mode comes back as False.
+        Try
+            gr.Parent = tp
+            gr.resizeP(tp.Size, True)
+            vfs = Nothing
+            extd.editing = oldeditmode
+            inmsg = False
+            mf.Visible = True
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Sub streammode(ByVal a As Object, b As System.EventArgs)
+        inmsg = True
+        stream.ShowDialog(Me)
+        inmsg = False
+    End Sub
+
+    Private Sub labclock(ByVal a As Object, ByVal b As System.EventArgs)
+        ' The tooltip is refreshed with the local time each time the event fires.
+        DirectCast(a, ToolStripStatusLabel).ToolTipText = Now.ToLocalTime.ToLongTimeString
+    End Sub
+
+    Private Sub tgljbe(ByVal a As Object, b As System.EventArgs)
+        ' Toggles IO on channel 0 depending on whether the link is up.
+        If (extd.connected) Then
+            pio.sstopio(0)
+        Else
+            pio.startIO(0)
+        End If
+    End Sub
+
+    Private Sub openprefs(ByVal a As Object, b As System.EventArgs)
+        Try
+            inmsg = True
+            Dim pwi As New PreferencesC
+            pwi.ShowDialog(Me)
+            doSettings()
+            inmsg = False
+        Catch ex As Exception
+            extd.errmsg(ex, "Error updating preferences, probably not all the features will work properly")
+        End Try
+    End Sub
+
+    Private Sub updateplugs(ByVal a As Object, b As System.EventArgs)
+        Plugins.downloadnew()
+    End Sub
+
+    Private Sub Plugdial(a As Object, b As EventArgs)
+        Dim p As New Plugins
+        p.ShowDialog(Me)
+    End Sub
+
+    Private Sub updatesite(ByVal a As Object, b As System.EventArgs)
+        getURL("http://www.vpsupport.example/osw3/index.html?vpline=vmon")
+    End Sub
+
+    Private Sub dontest(ByVal a As Object, b As System.EventArgs)
+        doSavedial(False)
+    End Sub
+
+    Private Sub savedial_c(ByVal a As Object, b As System.EventArgs)
+        doSavedial(True)
+    End Sub
+
+    ''' <summary>
+    ''' Returns False only when editing with a graphic page loaded, so the caller acts on the
+    ''' selected widget. Otherwise it routes 768 cut, 769 copy, 770 paste and 772 undo to the
+    ''' focused text box, rich text box or basetab and returns True, even if none of them took
+    ''' it.
+    ''' </summary>
+    Private Function LSOR(ByVal a As Integer) As Boolean
+        If extd.editing And gr IsNot Nothing Then Return False
+        Dim b As Control = Me.ActiveControl
+        Dim c As basetab
+        ' Follows ActiveControl down through nested containers, stopping at a basetab or at a
+        ' control that is not a ContainerControl.
+        Do While (b IsNot Nothing AndAlso b.Controls.Count > 0)
+            If TypeOf (b) Is basetab Then Exit Do
+            Dim cc As ContainerControl = TryCast(b, ContainerControl)
+            If cc Is Nothing Then Exit Do
+            b = cc.ActiveControl
+        Loop
+
+        Dim tb As TextBox = TryCast(b, TextBox)
+
+        If tb IsNot Nothing Then
+            Select Case (a)
+                Case 769
+                    tb.Copy()
+                Case 768
+                    tb.Cut()
+                Case 772
+                    If tb.CanUndo Then tb.Undo()
+                Case 770
+                    tb.Paste()
+            End Select
+        End If
+        Dim rtb As RichTextBox = TryCast(b, RichTextBox)
+
+
+        If rtb IsNot Nothing Then
+            Select Case (a)
+                Case 769
+                    rtb.Copy()
+                Case 768
+                    rtb.Cut()
+                Case 772
+                    If rtb.CanUndo Then rtb.Undo()
+                Case 770
+                    rtb.Paste()
+            End Select
+        End If
+
+        c = TryCast(b, fentanor.basetab)
+        If (c IsNot Nothing) Then
+            c.dooperation(a)
+        End If
+        Return True
+
+    End Function
+
+    Private Sub CUT(ByVal a As Object, ByVal b As System.EventArgs)
+
+        If LSOR(768) Then Return
+
+        Dim x As xmldocument2 = New xmldocument2
+
+        ' The widget is kept as XML in extd.copiedctrl, not on the system clipboard.
+        extd.copiedctrl = extd.curctrl.toXML(x)
+    End Sub
+
+    Private Sub copy(ByVal a As Object, ByVal b As System.EventArgs)
+        If LSOR(769) Then Return
+        Dim x As xmldocument2 = New xmldocument2
+        extd.copiedctrl = extd.curctrl.toXML(x)
+    End Sub
+
+    Private Sub paste(ByVal a As Object, ByVal b As System.EventArgs)
+        If LSOR(770) Then Return
+
+        ' With no copied widget, the clipboard image is pasted as a new image.
+        If extd.copiedctrl IsNot Nothing Then
+
+            gr.NewXML(extd.copiedctrl)
+        Else
+            gr.NewImage(My.Computer.Clipboard.GetImage, String.Empty)
+        End If
+    End Sub
+
+    Private Sub undo(ByVal a As Object, ByVal b As System.EventArgs)
+        If LSOR(772) Then Return
+        If extd.undoX Is Nothing Then Return
+        Try
+            gr.loadwidget(extd.undoX)
+            ' The selection is cleared before fromcfg, so it does not point at a widget from
+            ' before the reload.
+            extd.curctrl = Nothing
+            gr.fromcfg()
+        Catch ex As Exception
+            extd.errmsg(ex, "Error doing undo.  Please try again or go back before the problem")
+        End Try
+    End Sub
+
+    Private Sub closetab(ByVal a As Object, ByVal b As System.EventArgs)
+        ' A graphic tab handles its own close through its menu.
+        If TabControl1.SelectedTab.Tag = "gr" Then
+            doMenu(str4)
+            Return
+        End If
+        TabControl1.SelectedTab.Dispose()
+        firstView()
+    End Sub
+
+    Private Sub nottab(ByVal a As Object, ByVal b As System.EventArgs)
+        firstView()
+        mf.Size = New System.Drawing.Size(823, 742)
+        restartclean()
+    End Sub
+
+    Private Sub doMenu(ByVal s As String)
+        ' Relies on tab 1 holding a basetab as its first control.
+        TabControl1.SelectedIndex = 1
+        CType(TabControl1.TabPages(1).Controls(0), basetab).doMenu(s)
+    End Sub
+    Private Sub newtabdaba(ByVal a As Object, ByVal b As System.EventArgs)
+
+        If TabControl1.SelectedTab.Tag = "gr" Then
+            doMenu(str5)
+            Return
+        End If
+        Dim nt As New newtab
+        If (nt.ShowDialog(Me) <> DialogResult.OK) Then Return
+        ' The file name comes from str6 with the typed name, placed in extd.visdir.
+        Dim cf As String = pcmb(extd.visdir, String.Format(str6, nt.TextBox1.Text))
+        If gr Is Nothing Then
+            extd.msg(str7)
+            Return
+        End If
+        gr.save(cf)
+        Globals.addTab(cf)
+        ' The tab just added is last, so it becomes the selected one.
+        TabControl1.SelectedIndex = TabControl1.TabCount - 1
+    End Sub
+
+    Private Sub savfile(ByVal a As Object, ByVal b As System.EventArgs)
+        If TabControl1.SelectedTab.Tag = "gr" Then
+            doMenu(str8)
+            Return
+        End If
+        If Not extd.allow(4) Then extd.msg(str9)
+        ' Saves only when the graphic has a non-empty file name.
+        If gr IsNot Nothing AndAlso gr.grfile > String.Empty Then gr.save(gr.grfile)
+    End Sub
+    Private Sub savasfile(ByVal a As Object, b As System.EventArgs)
+        doMenu(str10)
+    End Sub
+
+    Private Sub saveFile1(sender As Object, e As EventArgs)
+        If TabControl1.SelectedTab.Tag = "gr" Then
+            doMenu(str8)
+            Return
+        End If
+        If Not extd.allow(4) Then extd.msg(str9)
+        If gr IsNot Nothing AndAlso gr.grfile > String.Empty Then gr.save(gr.grfile)
+    End Sub
+
+    Private Sub dorun(sender As Object, e As EventArgs)
+        ' Run, load RAM and load SRAM all go to the same doer under ab.runnam, with codes 22,
+        ' 20 and 21.
+        DirectCast(extd.obj(ab.runnam), doer).dothis(22, Nothing)
+    End Sub
+
+    Public Sub LoadRam_Click(sender As Object, e As EventArgs)
+        DirectCast(extd.obj(ab.runnam), doer).dothis(20, Nothing)
+    End Sub
+
+    Private Sub LoadSRAM_Click(a As Object, b As EventArgs)
+        DirectCast(extd.obj(ab.runnam), doer).dothis(21, Nothing)
+    End Sub
+
+#Region "receive events"
+    Private Sub serverxxx_click(a As Object, b As EventArgs)
+
+        pio.startIO(0)
+    End Sub
+    Private Sub clientxxx_click(a As Object, b As EventArgs)
+        pio.sstopio(0)
+    End Sub
+
+#End Region
+
+    Private Sub openchem(a As Object, b As EventArgs)
+        ' One ChEdit window is reused. Its channel is reset to 0 each time it is opened.
+        If chm Is Nothing Then
+            chm = New ChEdit
+        End If
+        chm.chn = 0
+        chm.Show()
+        chm.Focus()
+    End Sub
+
+    Public Sub poke(ByVal item As String, ByVal valu As String)
+    End Sub
+
+    Public Function request(ByVal item As String) As String
+        Return String.Empty
+    End Function
+
+    Public Function setv(ByVal varp As Integer, ByVal v As Double) As Boolean
+    End Function
+
+    Private Sub propRevision(ByVal a As Object, b As System.EventArgs)
+        Dim pd As New Propellent(mf.Handle, True, String.Empty)
+        pd.ShowEditPortDialog()
+        pd.Dispose()
+    End Sub
+
+End Class

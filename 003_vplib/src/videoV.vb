@@ -1,0 +1,389 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.Collections.Generic
+Imports fentanor
+Imports System.Runtime.InteropServices
+
+Public Class videoV
+	Inherits wc
+
+	Private hov As Boolean
+	Private curPos As Point
+	''' <summary>
+	''' This is a 240x200 frame buffer; cImbytc exposes its bytes with a 720-byte row stride (240
+	''' pixels times 3).
+	''' </summary>
+	Private cimg As Bitmap
+	Private lastht As Integer
+	Private lastvt As Integer
+	Private lastst As Integer
+	Private vypnt(199) As Point
+	Private hxpnt(239) As Point
+	''' <summary>
+	''' Trail of tracked centres with 201 slots; lastst counts how many are in use.
+	''' </summary>
+	Private stpnt(200) As Point
+	Private circ(15) As Point
+	Private inEllipse As Boolean = False
+	Private cBr As Double
+	Private cContrast As Double
+	Private cGamma As Double
+	Private cImbytc As BitmapBytesRGB24
+	Private showr As Boolean = True
+	Private showct As Boolean
+	Private bckF As Boolean
+	Private hvpnt As Runtime.InteropServices.GCHandle
+	Private hst As GCHandle
+
+	Enum videoe
+		source = 0
+		edge = 1
+		face = 2
+		color = 3
+		circle = 4
+	End Enum
+
+	Public Sub New()
+		MyBase.New("video", "open", "configvideo", False, False)
+		cimg = New Bitmap(240, 200)
+		cImbytc = New BitmapBytesRGB24(cimg)
+		cBr = Val(ab.ax.brightness)
+		cContrast = Val(ab.ax.contrast)
+		cGamma = Val(ab.ax.gamma)
+		' dogamma reads extd.obj("vidcv") directly, so that object must already exist when this
+		' widget is built.
+		dogamma()
+	End Sub
+
+	Public Overrides Sub _del()
+		Dim ta As OpenCVBgnd
+
+		If Not extd.obj.ContainsKey("vidcv") Then Exit Sub
+		ta = extd.obj("vidcv")
+		ta.nodisplay()
+		' Freeing a handle that was never allocated throws; the error is caught and only traced.
+		Try
+			hvpnt.Free()
+			hst.Free()
+		Catch
+			Tracer("bad handle in del", 0)
+		End Try
+	End Sub
+
+	Public Overrides Sub _fromXML(ByVal elem As xmlelement2)
+		MyBase._fromXML(elem)
+	End Sub
+
+
+	Public Overrides Sub _frcfg(ByVal s As Dictionary(Of String, String))
+		Dim kvp As KeyValuePair(Of String, String)
+		Dim mode As Integer
+		Dim src As String
+		Dim colorch, inch As String
+		Dim ta As OpenCVBgnd
+
+		ta = extd.obj("vidcv")
+		' Both channel lists are cleared first, so a channel missing from s leaves its list empty.
+		ta.lch.Clear()
+		ta.inch.Clear()
+		For Each kvp In s
+			Select Case kvp.Key
+				Case "br"
+					cBr = Val(kvp.Value)
+				Case "contrast"
+					cContrast = Val(kvp.Value)
+				Case "gamma"
+					cGamma = Val(kvp.Value)
+				Case "mode"
+					' Enum.Parse throws on an unknown mode name; a numeric string parses and is
+					' then range-checked against cvmax.
+					mode = [Enum].Parse(GetType(videoe), kvp.Value.ToLower())
+					If mode < 0 Or mode > ta.cvmax Then mode = 0
+					' samecfg and samesrc are cleared only when the value actually changes.
+					If mode <> ta.cvmode Then ta.samecfg = False
+					ta.cvmode = mode
+				Case "source"
+					src = kvp.Value
+					If src <> ta.source Then
+						ta.samesrc = False
+					End If
+					ta.source = src
+				Case "colorch"
+					For Each colorch In unparens(kvp.Value)
+						ta.lch.Add(extd.lookup(colorch, True))
+					Next
+				Case "inch"
+					For Each inch In unparens(kvp.Value)
+						ta.inch.Add(extd.lookup(inch, True))
+					Next
+			End Select
+		Next
+		ta = Nothing
+	End Sub
+
+	''' <summary>
+	''' Fills 16 levels from cContrast at i = 0 to cBr at i = 15 along a gamma curve. With contrast
+	''' 0, br 255 and gamma 2, level 7 is 255 * (7/15)^2, about 56.
+	''' </summary>
+	Public Sub dogamma()
+		Dim i, c As Integer
+		For i = 0 To 15
+			c = cContrast + (cBr - cContrast) * ((i / 15) ^ cGamma)
+			CType(extd.obj("vidcv"), OpenCVBgnd).picv(i) = c
+		Next
+	End Sub
+
+	Public Overrides Function _tocfg(ByVal name As String) As String
+		Dim dd As Dictionary(Of String, String)
+		Dim ta As OpenCVBgnd
+		Dim sl As List(Of String)
+		Dim ent, en1 As extch
+
+		If Not extd.obj.ContainsKey("vidcv") Then Return Nothing
+		ta = extd.obj("vidcv")
+
+		' The passed name is ignored; settings are always stored under "video".
+		name = "video"
+		'return content to store in XML
+		dd = New Dictionary(Of String, String)
+		' Only values that differ from the ab.ax defaults are stored.
+		If cBr <> Val(ab.ax.brightness) Then
+			dd("br") = cBr.ToString
+		End If
+		If cContrast <> Val(ab.ax.contrast) Then
+			dd("contrast") = cContrast.ToString
+		End If
+		If cGamma <> Val(ab.ax.gamma) Then
+			dd("gamma") = cGamma.ToString
+		End If
+
+		If ta.cvmode <> 0 Then dd("mode") = CType(ta.cvmode, videoe).ToString
+		If Not ta.source Is Nothing AndAlso ta.source <> String.Empty AndAlso ta.source <> "None" Then
+			dd("source") = ta.source
+		End If
+		sl = New List(Of String)
+		sl.Clear()
+		For Each ent In ta.lch
+			sl.Add(ent.name)
+		Next
+		If sl.Count > 0 Then dd("colorch") = extd.list2str(sl)
+		sl.Clear()
+		For Each en1 In ta.inch
+			sl.Add(en1.name)
+		Next
+		If sl.Count > 0 Then dd("inch") = extd.list2str(sl)
+		' An empty result removes any stored entry instead of saving an empty one. Results go into
+		' extd.cfg and never into the return value.
+		If dd.Count = 0 And extd.cfg.ContainsKey(name) Then
+			extd.cfg.Remove(name)
+		Else
+			extd.cfg(name) = dd
+		End If
+		Return Nothing
+	End Function
+
+	Private Sub reg2ab(ByVal mx As Integer, ByVal my As Integer, _
+	 ByRef nx As Integer, ByRef ny As Integer, ByRef na As Integer)
+		' Maps a screen point to 240x200 image pixels, capped above but not below. In a view 480
+		' wide, a point 100 px right of the left edge gives x 50.
+		nx = Math.Min(239, (mx - scrP(0).X) * 240 \ (scrP(1).X - scrP(0).X))
+		ny = Math.Min(199, (my - scrP(0).Y) * 200 \ (scrP(1).Y - scrP(0).Y))
+	End Sub
+
+	Public Overrides Function _doMove(ByVal p As System.Drawing.Point) As fentanor.moveres
+		_doMove = MyBase._doMove(p)
+		If Not _doMove Is Nothing Then Exit Function
+
+		If Not Me.scrR.Contains(p) Then Return Nothing
+		Return New moveres(Windows.Forms.Cursors.Default, Me, 1)
+	End Function
+
+	Public Overrides Sub _doclick(ByVal p As System.Drawing.Point)
+		If Me.npts <= 3 Then Exit Sub
+		If CheckCircle.hit(scrP(10).X, scrP(10).Y, 12, p, showct) Then Return
+		If CheckCircle.hit(scrP(11).X, scrP(11).Y, 12, p, showr) Then Return
+
+		' A click on either check circle is consumed; any other click toggles hov, which freezes
+		' the profile position.
+		hov = Not hov
+	End Sub
+
+
+	Public Overrides Function gettooltip(ByVal x As Integer, ByVal y As Integer) As String
+		Dim bx, by As Integer
+		Dim bytc As Integer
+		If npts > 2 Then Return String.Empty
+		reg2ab(x, y, bx, by, bytc)
+		If bx < 0 Or bx > 240 Or by > 200 Or by < 0 Then
+			Return String.Empty
+		End If
+		' The offset is x*3 plus 720 per row. Shown coordinates are rescaled to 0..1024, so x 120
+		' shows as 512.
+		bytc = cImbytc.ImageBytes(bx * 3 + 720 * Int(by))
+		Return String.Format("{0},{1}: {2}", _
+		 bx * 1024 \ 240, by * 1024 \ 200, bytc)
+
+	End Function
+
+
+	Public Overrides Sub _Paintimg(ByVal gfx As System.Drawing.Graphics)
+		If extd.bigr AndAlso extd.editing AndAlso extd.ctrll.Contains(Me) Then Return
+		If npts > 2 Then
+			gfx.DrawLine(Pens.Black, scrP(2).X, scrP(3).Y + 1, scrP(3).X, scrP(3).Y + 1)
+			gfx.DrawLine(Pens.Black, scrP(2).X, scrP(5).Y + 1, scrP(3).X, scrP(5).Y + 1)
+
+			CheckCircle.drawct(gfx, showct, Brushes.Yellow, scrP(10).X, scrP(10).Y, 12, "in ∈", fontP)
+			CheckCircle.drawct(gfx, showr, Brushes.Red, scrP(11).X, scrP(11).Y, 12, "show", fontP)
+		End If
+		Return
+
+	End Sub
+
+	Public Overrides Sub _PaintImgF(ByVal gfx As System.Drawing.Graphics)
+		Dim bytc As Integer
+		Dim i As Integer
+		Dim err As Exception
+		Dim d, g, r, gc, b As Integer
+		Dim fch As Integer
+		Dim dx1, j As Integer
+		Dim p As Pen
+		Dim vx As vpex
+		Dim ta As OpenCVBgnd
+		Dim ve As Exception
+
+		Try
+			Try 'if pic is 240x200 use fast routine
+				If Not extd.obj.ContainsKey("vidcv") Then Exit Sub
+				' The fast copy runs only for a 240-pixel-wide frame and copies exactly 240*200*3
+				' bytes; other widths leave cimg unchanged.
+				If CType(extd.obj("vidcv"), OpenCVBgnd).dp.width = 240 Then
+					Try
+						Me.cImbytc.LockBitmap()
+						Marshal.Copy(CType(extd.obj("vidcv"), OpenCVBgnd).dp.imagedata, cImbytc.ImageBytes, 0, 240 * 200 * 3)
+					Catch
+					Finally
+						cImbytc.UnlockBitmap()
+					End Try
+					gfx.DrawImage(cimg, scrP(0).X, scrP(0).Y, scrP(1).X - scrP(0).X, scrP(1).Y - scrP(0).Y)
+				End If
+			Catch e As Exception
+				err = e
+				Throw New vpex("Problem with video: is the filename correct?", err)
+			End Try
+
+			If extd.tvlen = 0 Then
+			End If
+
+			g = 0
+			i = 0
+			gfx.DrawImage(cimg, scrP(0).X, scrP(0).Y, scrP(1).X - scrP(0).X, scrP(1).Y - scrP(0).Y)
+			ta = extd.obj("vidcv")
+			' outV(0) packs the tracked box. Bits 0-9 hold x and bits 10-19 hold y, both in
+			' 0..1023. Bits 20-25 hold width and bits 26-31 hold height, both in 64ths of the
+			' view.
+			d = ta.outV(0)
+			g = d
+			d = d And &H3FF
+			g = g >> 10
+			gc = g And &H3FF
+			g = g >> 10
+			b = g And &H3F
+			g = g >> 6
+			r = g And &H3F
+			g = g >> 6
+			If npts > 2 Then
+				gfx.DrawString(String.Format("({0},{1}) f:{2}x{3}", d, gc, b, r), fontP, br, scrP(9))
+			End If
+			fch = b
+			' Converted to screen pixels. b and r are half-extents, since the rectangle spans d-b
+			' to d+b. An x of 512 in a 480-wide view lands 240 px from the left edge.
+			d = scrP(0).X + (scrP(1).X - scrP(0).X) * d \ 1024
+			gc = scrP(0).Y + (scrP(1).Y - scrP(0).Y) * gc \ 1024
+			b = (scrP(1).X - scrP(0).X) * b \ 64
+			r = (scrP(1).Y - scrP(0).Y) * r \ 64
+			If showct Then
+				' A point is appended only after a move of more than 5 px (x plus y distance);
+				' past 200 points the trail restarts.
+				If Me.lastst > 200 Then
+					lastst = 0
+				ElseIf lastst = 0 OrElse (Math.Abs(stpnt(lastst - 1).X - d) + Math.Abs(stpnt(lastst - 1).Y - gc) > 5) Then
+					stpnt(lastst).X = d
+					stpnt(lastst).Y = gc
+					lastst += 1
+				End If
+				For i = 0 To lastst - 2
+					gfx.DrawLine(Pens.Yellow, stpnt(i), stpnt(i + 1))
+				Next
+			Else
+				lastst = 0
+			End If
+			If showr Then
+				gfx.DrawRectangle(Pens.Red, d - b, gc - r, b * 2, r * 2)
+			End If
+
+			'put horizontal line at mouse
+			If npts > 2 Then
+
+				' fch is reused here as the image row stride in bytes.
+				fch = 720
+				ta = extd.obj("vidcv")
+				If extd.hovctrl Is Me Or Me.hov Then
+					' While hov is set, the cursor position is not refreshed, so the profiles stay
+					' at the last point.
+					If extd.hovctrl Is Me And Not hov Then
+						curPos = extd.curpos
+						reg2ab(curPos.X, curPos.Y, lastht, lastvt, bytc)
+					End If
+					Try
+						dx1 = scrP(3).X - scrP(2).X
+						' The point arrays are resized whenever the plot width changes, keeping
+						' one point per screen column.
+						If dx1 <> UBound(hxpnt) Then
+							ReDim hxpnt(dx1), vypnt(dx1)
+						End If
+
+						For i = 0 To dx1
+							j = i * 239 \ dx1
+							' Pixel bytes are divided by 8, so a profile rises at most 31 px above
+							' its baseline.
+							hxpnt(i).Y = scrP(5).Y - cImbytc.ImageBytes(j * 3 + fch * lastvt) \ 8
+							hxpnt(i).X = scrP(2).X + i
+						Next
+						For i = 0 To dx1
+							j = i * 199 \ dx1
+							vypnt(i).Y = scrP(3).Y - cImbytc.ImageBytes(lastht * 3 + j * fch) \ 8
+							vypnt(i).X = scrP(2).X + i
+						Next
+					Catch
+					End Try
+
+					gfx.DrawString("y: " & lastvt * 1024 \ 200, fontP, br, scrP(4))
+					gfx.DrawString("x: " & lastht * 1024 \ 240, fontP, br, scrP(2))
+					gfx.DrawLines(Pens.Blue, hxpnt)
+					gfx.DrawLines(Pens.Blue, vypnt)
+
+					p = New Pen(Color.White)
+					p.DashStyle = Drawing2D.DashStyle.Dot
+					gfx.DrawLine(p, curPos.X, scrP(0).Y, curPos.X, scrP(1).Y)
+					gfx.DrawLine(p, scrP(0).X, curPos.Y, scrP(1).X, curPos.Y)
+					bytc = cImbytc.ImageBytes(lastht * 3 + lastvt * fch)
+					bytc = 12
+					gfx.DrawString(String.Format("{0}", bytc), fontP, Brushes.White, CType(curPos, PointF))
+					gfx.DrawString(String.Format("{0},{1}: {2}", lastht * 1024 \ 240, lastvt * 1024 \ 200, bytc), fontP, br, scrP(8))
+				End If
+
+			End If
+
+		Catch vx1 As vpex
+			' vpex errors pass through unchanged; anything else is wrapped so callers see a single
+			' exception type.
+			vx = vx1
+			Throw vx
+		Catch ve1 As Exception
+			ve = ve1
+			Throw New vpex("doImgP video", ve)
+		End Try
+
+	End Sub
+
+End Class
