@@ -229,6 +229,12 @@ Partial Public Class ExtData
     End Enum
     Public Interface doer
         Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer
+        Enum actions
+            use_default
+            use_last
+            get_last
+            get_overview
+        End Enum
     End Interface
     Public Overridable Function allow(ByVal b As Integer) As Boolean
 
@@ -238,6 +244,13 @@ Partial Public Class ExtData
         Function setv(ByVal varp As Integer, ByVal v As Double) As Boolean
         Function request(ByVal item As String) As String
         Function dothis(ByVal x As Integer) As Integer
+        Sub dostream(ByVal pstart As Integer, ByVal b() As Byte, ByVal et As Integer)
+        Sub getframe(ByVal pstart As Integer, ByVal b() As Byte, ByVal et As Integer)
+        Sub startprop(ByVal i As Object)
+        Sub doeeprom(ByVal s As String)
+        Function loadfw() As Integer
+        Sub newpacket(ByVal x As Integer)
+        Sub PicRedraw()
     End Interface
     Public mainform As mform
     Public firmwareL As New List(Of firmwareData)

@@ -6,7 +6,7 @@ Imports fentanor.globals
 Public Class CursorsV
     Inherits fentanor.wc
     Public Sub New()
-        MyBase.New(bi(1354207586), bi(1354194529), bi(1354202257), False, False)
+        MyBase.New(StringTable.GetString(1354207586), StringTable.GetString(1354194529), StringTable.GetString(1354202257), False, False)
     End Sub
     Public Overrides Sub _fromXML(elem As fentanor.xmlelement2)
         MyBase._fromXML(elem)
@@ -89,7 +89,7 @@ Public Class CursorsV
                         ' Row 1 stays empty while no channel is selected, even when the cursor is
                         ' shown.
                         If mygraph.selch IsNot Nothing Then
-                            name &= String.Format(bi(1354208074), mygraph.selch.ext.name)
+                            name &= String.Format(StringTable.GetString(1354208074), mygraph.selch.ext.name)
                             For j As Integer = 0 To 2
                                 tgfx.DrawString(mygraph.curys(j), fontP, Brushes.Black, scrP(2 + j).X, pch)
                             Next

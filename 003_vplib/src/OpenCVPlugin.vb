@@ -70,13 +70,13 @@ Public Class OpenCVBgnd
  Private Sub wo(ByVal a As Integer, ByVal b As String)
   Try
    If a = 0 Then
-    status = ad.bi(1354195082)
+    status = StringTable.GetString(1354195082)
     Return
    Else
-    status = ad.bi(1354195075) & b & ad.bi(1354192029) & Marshal.PtrToStringAnsi(a)
+    status = StringTable.GetString(1354195075) & b & StringTable.GetString(1354192029) & Marshal.PtrToStringAnsi(a)
    End If
   Catch ex As Exception
-   status = ad.bi(1354195116) & ex.Message
+   status = StringTable.GetString(1354195116) & ex.Message
   End Try
   Thread.Sleep(2000)
  End Sub
@@ -86,14 +86,14 @@ Public Class OpenCVBgnd
  ''' Unknown kinds are skipped entirely.
  ''' </summary>
  Private Function wo(ByVal a As String) As String()
-  a = a.Substring(a.IndexOf(ad.bi(1354192029)) + 1)
+  a = a.Substring(a.IndexOf(StringTable.GetString(1354192029)) + 1)
   Dim chN As New SortedList(Of Integer, String) 'items, labels
   Dim tda, skip, lItem As String()
   Dim llist As New List(Of ctrlList)
   For Each st As String In a.Split(";")
    lItem = st.Split(",")
    Select Case lItem(0)
-    Case ad.bi(1354174932)
+    Case StringTable.GetString(1354174932)
      Dim z As Integer = 0
      skip = lItem(2).Split()
      tda = lItem(3).Split()
@@ -102,15 +102,15 @@ Public Class OpenCVBgnd
       chN.Add(vali(k), skip(z))
       z += 1
      Next
-    Case ad.bi(1354195443)
-     If lItem(2)(0) = ad.bi(1354185950) Then
-      chN.Add(vali(lItem(3)), ad.bi(1354192117) & extd.plugindir & lItem(2))
+    Case StringTable.GetString(1354195443)
+     If lItem(2)(0) = StringTable.GetString(1354185950) Then
+      chN.Add(vali(lItem(3)), StringTable.GetString(1354192117) & extd.plugindir & lItem(2))
      Else
-      chN.Add(vali(lItem(3)), ad.bi(1354192117) & lItem(2))
+      chN.Add(vali(lItem(3)), StringTable.GetString(1354192117) & lItem(2))
      End If
-    Case ad.bi(1354195334)
+    Case StringTable.GetString(1354195334)
      chN.Add(vali(lItem(3)), lItem(2).Split()(0))
-    Case ad.bi(1354195359)
+    Case StringTable.GetString(1354195359)
     Case Else
      GoTo cnt
    End Select
@@ -140,10 +140,10 @@ cnt:
   Dim hp As New List(Of GCHandle)
   For i = 0 To n
    Dim x As String = cfg(cvmode)(i)
-   If x(0) = ad.bi(1354192117) Then
-    Dim s As String = x.Substring(1) & ad.bi(1354196222)
-    If x(1) = ad.bi(1354185950) Then
-     s = extd.plugindir & x.Substring(1) & ad.bi(1354196222)
+   If x(0) = StringTable.GetString(1354192117) Then
+    Dim s As String = x.Substring(1) & StringTable.GetString(1354196222)
+    If x(1) = StringTable.GetString(1354185950) Then
+     s = extd.plugindir & x.Substring(1) & StringTable.GetString(1354196222)
     End If
     hp.Add(GCHandle.Alloc(ascii.GetBytes(s), GCHandleType.Pinned))
     va(i) = hp(hp.Count - 1).AddrOfPinnedObject
@@ -154,7 +154,7 @@ cnt:
   ' Every pin is released as soon as cv4vpInit returns, so the addresses in va are valid only
   ' during that call.
   hp.Add(GCHandle.Alloc(va, GCHandleType.Pinned))
-  wo(cv4vpInit(cvmode, hp(hp.Count - 1).AddrOfPinnedObject, wm, wl, wn), ad.bi(1354195040) & cvmode)
+  wo(cv4vpInit(cvmode, hp(hp.Count - 1).AddrOfPinnedObject, wm, wl, wn), StringTable.GetString(1354195040) & cvmode)
   For Each g As GCHandle In hp
    g.Free()
   Next
@@ -174,18 +174,18 @@ cnt:
  Private Function ato() As Boolean
   Try
    If source Is Nothing Or source = String.Empty Then
-    source = ad.bi(1354196518)
+    source = StringTable.GetString(1354196518)
    End If
-   If source.StartsWith(ad.bi(1354195203)) Then
+   If source.StartsWith(StringTable.GetString(1354195203)) Then
     Try
      Dim a As Integer = 0
      ' Characters after the sixth pick the camera index; with none, camera 0 is used.
      If source.Length > 6 Then
       a = vali(source.Substring(6))
      End If
-     wo(cv4vpCaptureCamera(capture, wn, a), ad.bi(1354196214) & source)
+     wo(cv4vpCaptureCamera(capture, wn, a), StringTable.GetString(1354196214) & source)
      If capture = IntPtr.Zero Then
-      Throw New Exception(ad.bi(1354196123) & source)
+      Throw New Exception(StringTable.GetString(1354196123) & source)
      End If
      Return True
     Catch ex As Exception
@@ -195,7 +195,7 @@ cnt:
      End Try
      source = String.Empty
     End Try
-   ElseIf source = ad.bi(1354195208) Then
+   ElseIf source = StringTable.GetString(1354195208) Then
     ' A capture value of 1 marks the live instrument. Frames are rendered into wk by the CCAM
     ' functions rather than read through cv4vpNext.
     capture = 1
@@ -209,16 +209,16 @@ cnt:
     ' source is cleared first, so a failed open leaves it empty and the next ato call uses the
     ' default. It is restored only on success.
     source = String.Empty
-    If s(0) = ad.bi(1354185950) Then
+    If s(0) = StringTable.GetString(1354185950) Then
      s = extd.plugindir & s
     End If
     If IO.File.Exists(s) Then
-     s &= ad.bi(1354196222)
+     s &= StringTable.GetString(1354196222)
      h = GCHandle.Alloc(ascii.GetBytes(s), GCHandleType.Pinned)
-     wo(cv4vpCaptureFile(capture, wn, h.AddrOfPinnedObject), ad.bi(1354196135) & source)
+     wo(cv4vpCaptureFile(capture, wn, h.AddrOfPinnedObject), StringTable.GetString(1354196135) & source)
      ' wo stores its success text in status, so any other value means the open failed and the
      ' capture is dropped.
-     If status <> ad.bi(1354195082) Then
+     If status <> StringTable.GetString(1354195082) Then
       capture = IntPtr.Zero
      End If
      h.Free()
@@ -229,7 +229,7 @@ cnt:
     End If
    End If
   Catch ex As Exception
-   extd.errmsg(ex, ad.bi(1354196033) & source)
+   extd.errmsg(ex, StringTable.GetString(1354196033) & source)
   End Try
   Return False
  End Function
@@ -242,7 +242,7 @@ cnt:
   Dim gh2 As GCHandle = GCHandle.Alloc(outV, GCHandleType.Pinned)
   Dim s As String
   Dim j As Integer
-  Tracer(ad.bi(1354196079), 0)
+  Tracer(StringTable.GetString(1354196079), 0)
   Try
    Dim pp As IntPtr = cv4vpGetCfg()
    Dim op As IntPtr = Marshal.PtrToStructure(pp, GetType(IntPtr))
@@ -255,11 +255,11 @@ cnt:
     ' entry matches a 32-bit process. More than 100 entries raises an error.
     pp += 4
     If j = 100 Then
-     Throw New Exception(ad.bi(1354195980))
+     Throw New Exception(StringTable.GetString(1354195980))
     End If
    Next
   Catch ex As Exception
-   extd.errmsg(ex, ad.bi(1354195028))
+   extd.errmsg(ex, StringTable.GetString(1354195028))
    Exit Sub
   End Try
   cfgLayout = z.ToArray
@@ -272,24 +272,24 @@ cnt:
   Do While extd.running
    Try
     samesrc = 1
-    Tracer(ad.bi(1354196013) & source, 0)
+    Tracer(StringTable.GetString(1354196013) & source, 0)
     Do Until ato()
     Loop
     Do While samesrc
      Try
       samecfg = 1
-      Tracer(ad.bi(1354196016) & cvmode & ad.bi(1354197965) & source, 0)
+      Tracer(StringTable.GetString(1354196016) & cvmode & StringTable.GetString(1354197965) & source, 0)
       wo()
       If wl <> IntPtr.Zero Then
        dp = Marshal.PtrToStructure(wl, GetType(IplImage))
       Else
-       Throw New Exception(ad.bi(1354197977))
+       Throw New Exception(StringTable.GetString(1354197977))
       End If
       ' A capture value of 2 runs cv4vpProcess once, then idles until samecfg or samesrc is
       ' cleared.
       If capture = 2 Then
-       Tracer(String.Format(ad.bi(1354197988), wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), 0)
-       wo(cv4vpProcess(wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), ad.bi(1354194952))
+       Tracer(String.Format(StringTable.GetString(1354197988), wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), 0)
+       wo(cv4vpProcess(wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), StringTable.GetString(1354194952))
        Do While samecfg And samesrc : Thread.Sleep(60) : Loop
        ' Makes the outer loop release the capture and reopen the source.
        samesrc = False
@@ -297,7 +297,7 @@ cnt:
       End If
       Do While samecfg And samesrc
        If capture <> 1 Then
-        wo(cv4vpNext(wn, capture), ad.bi(1354197931))
+        wo(cv4vpNext(wn, capture), StringTable.GetString(1354197931))
        Else
         ' A full-frame tvlen gives one high-resolution image, a quarter gives one doubled image,
         ' and any other value gives four tiles.
@@ -317,7 +317,7 @@ cnt:
         inV(ic) = extd.getVal(i)
         ic += 1
        Next
-       wo(cv4vpProcess(wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), ad.bi(1354197940))
+       wo(cv4vpProcess(wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), StringTable.GetString(1354197940))
        ic = 0
        ' In mode 0 the first output mirrors the first input.
        If cvmode = 0 Then outV(0) = inV(0)
@@ -331,7 +331,7 @@ cnt:
        Thread.Sleep(60)
       Loop
      Catch ex As Exception
-      Throw New vpex(ad.bi(1354197851), ex)
+      Throw New vpex(StringTable.GetString(1354197851), ex)
      Finally
       ' Runs on every exit from a configuration, so the native state is disposed before the next
       ' cv4vpInit or source change.
@@ -348,8 +348,8 @@ cnt:
     ' The worker stops if errmsg returns True or the user answers Yes; otherwise it retries the
     ' source.
     If Not ok AndAlso extd.running Then
-     If extd.errmsg(ex, ad.bi(1354195028)) Then Exit Do
-     If MsgBox(ad.bi(1354197884), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then Exit Do
+     If extd.errmsg(ex, StringTable.GetString(1354195028)) Then Exit Do
+     If MsgBox(StringTable.GetString(1354197884), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then Exit Do
     End If
     ok = 0
    End Try
@@ -451,16 +451,16 @@ Public Class OverviewV
  Dim lines As Integer
  Dim ov As vplib.extra
  Public Sub New()
-  MyBase.New(ad.bi(1354207558), ad.bi(1354194529), ad.bi(1354202257), False, False)
-  ov = CType(extd.obj, Dictionary(Of String, Object))(ad.bi(1354173305))
+  MyBase.New(StringTable.GetString(1354207558), StringTable.GetString(1354194529), StringTable.GetString(1354202257), False, False)
+  ov = CType(extd.obj, Dictionary(Of String, Object))(StringTable.GetString(1354173305))
  End Sub
  Public Overrides Sub _toXML(ByVal obj As xmlelement2)
   MyBase._toXML(obj)
-  If ch1 > 0 Then obj.SetAttribute(ad.bi(1354207573), ch1)
+  If ch1 > 0 Then obj.SetAttribute(StringTable.GetString(1354207573), ch1)
  End Sub
  Public Overrides Sub _fromXML(ByVal elem As xmlelement2)
   MyBase._fromXML(elem)
-  ch1 = vali(elem.GetAttribute(ad.bi(1354207573)))
+  ch1 = vali(elem.GetAttribute(StringTable.GetString(1354207573)))
  End Sub
  Public Overrides Function _updateRect(ByVal clip As System.Drawing.Rectangle, Optional ByVal recurse As Boolean = True) As Boolean
   lines = fontP.Height
@@ -539,9 +539,9 @@ Public Class OverviewV
     j = mygraph.lookupint(ch.name)
     ' Channels of type 2 show no minimum, maximum or average.
     If j > -1 AndAlso ch.type <> 2 Then
-     tgfx.DrawString(extd.sciString(mygraph.ch(j).min, ad.bi(1354199888), 3), fontP, Brushes.Black, scrP(3).X, y)
-     tgfx.DrawString(extd.sciString(mygraph.ch(j).max, ad.bi(1354199888), 3), fontP, Brushes.Black, scrP(4).X, y)
-     tgfx.DrawString(extd.sciString(mygraph.ch(j).avg, ad.bi(1354199888), 3), fontP, Brushes.Black, scrP(5).X, y)
+     tgfx.DrawString(extd.sciString(mygraph.ch(j).min, StringTable.GetString(1354199888), 3), fontP, Brushes.Black, scrP(3).X, y)
+     tgfx.DrawString(extd.sciString(mygraph.ch(j).max, StringTable.GetString(1354199888), 3), fontP, Brushes.Black, scrP(4).X, y)
+     tgfx.DrawString(extd.sciString(mygraph.ch(j).avg, StringTable.GetString(1354199888), 3), fontP, Brushes.Black, scrP(5).X, y)
     End If
     ch = Nothing
     i += 1

@@ -35,17 +35,17 @@ Public Class PropIO
     ''' <summary>
     ''' Chosen once when the instance is created, so later changes to mode do not update it.
     ''' </summary>
-    Public itm As String = If(extd.mode = 1, ad.bi(1354173427), ad.bi(1354193120))
+    Public itm As String = If(extd.mode = 1, StringTable.GetString(1354173427), StringTable.GetString(1354193120))
 
     Public Sub getvalidports()
         Dim errmsg As String
         Dim nr As String
         validPortDict.Clear()
-        errmsg = ad.bi(1354187069)
-        If portName Is Nothing Then portName = ad.bi(1354186955)
+        errmsg = StringTable.GetString(1354187069)
+        If portName Is Nothing Then portName = StringTable.GetString(1354186955)
 
         Select Case portName
-            Case ad.bi(1354186955)
+            Case StringTable.GetString(1354186955)
                 Dim prop As New Propellent(Globals.mf.Handle, True, String.Empty)
                 nr = prop.GetComPorts(True)
                 prop.Dispose()
@@ -68,7 +68,7 @@ Public Class PropIO
 
     Public Sub getports()
         Dim l As New List(Of String)
-        l.AddRange(ad.bi(1354186955).Split())
+        l.AddRange(StringTable.GetString(1354186955).Split())
         allports = l.ToArray
     End Sub
 
@@ -91,24 +91,24 @@ Public Class PropIO
             End If
             curPort = validPortList(x)
             ' Each attempt first stops any current I/O, so only one port is open at a time.
-            sadd(ad.bi(1354186950) + curPort + ad.bi(1354186964), 10)
+            sadd(StringTable.GetString(1354186950) + curPort + StringTable.GetString(1354186964), 10)
             Try
                 pio.doStopIO()
                 com.Open(curPort, br)
                 Return 0
 
             Catch ioex As InvalidOperationException
-                saddL(ad.bi(1354186990), 0)
-                validPortDict.Item(curPort) = ad.bi(1354186992)
+                saddL(StringTable.GetString(1354186990), 0)
+                validPortDict.Item(curPort) = StringTable.GetString(1354186992)
             Catch argoor As ArgumentOutOfRangeException
-                saddL(ad.bi(1354186898), 1)
-                validPortDict.Item(curPort) = ad.bi(1354186928) & br
+                saddL(StringTable.GetString(1354186898), 1)
+                validPortDict.Item(curPort) = StringTable.GetString(1354186928) & br
             Catch ioex As IO.IOException
-                saddL(ad.bi(1354186840), 1)
-                validPortDict.Item(curPort) = ad.bi(1354186853) & ioex.Message
+                saddL(StringTable.GetString(1354186840), 1)
+                validPortDict.Item(curPort) = StringTable.GetString(1354186853) & ioex.Message
             Catch ex As Exception
                 saddL(ex.Message, 1)
-                validPortDict.Item(curPort) = ad.bi(1354186871) & ex.Message
+                validPortDict.Item(curPort) = StringTable.GetString(1354186871) & ex.Message
             End Try
         Loop
         openValidPort = st.quit
@@ -128,7 +128,7 @@ Public Class PropIO
 
         Try
             If Not System.IO.File.Exists(My.Settings.ccompiler) Then
-                extd.msg(ad.bi(1354186758) & My.Settings.ccompiler)
+                extd.msg(StringTable.GetString(1354186758) & My.Settings.ccompiler)
                 Return rs
             End If
 
@@ -143,17 +143,17 @@ Public Class PropIO
             Globals.myconsole.Refresh()
 
             'load parse info for dos output
-            compileParseItem.load(extd.plugindir & ad.bi(1354188787), cplist)
+            compileParseItem.load(extd.plugindir & StringTable.GetString(1354188787), cplist)
 
             rs.ScrFile = fname : fn = Path.GetFileNameWithoutExtension(fname)
             fp = Path.GetDirectoryName(fname)
             Dim ccexe As String = My.Settings.ccompiler
             Dim ccdir As String = Path.GetDirectoryName(ccexe)
-            envvars.Item(ad.bi(1354188676)) = ad.bi(1354188703) & Path.GetDirectoryName(ccexe)
-            envvars.Item(ad.bi(1354188717)) = New IO.DirectoryInfo(ccdir).Parent.FullName
+            envvars.Item(StringTable.GetString(1354188676)) = StringTable.GetString(1354188703) & Path.GetDirectoryName(ccexe)
+            envvars.Item(StringTable.GetString(1354188717)) = New IO.DirectoryInfo(ccdir).Parent.FullName
 
             Select Case Path.GetExtension(fname)
-                Case ad.bi(1354188730)
+                Case StringTable.GetString(1354188730)
                     Dim fl As New List(Of String)
                     Dim outlist As New List(Of String)
                     Dim cmdlists() As List(Of String) = {fl, outlist}
@@ -163,7 +163,7 @@ Public Class PropIO
 
                     ' A zero result stops the build, with fl(0) taken as the error text. Otherwise
                     ' fl holds the commands to run and outlist holds the output paths.
-                    If CType(extd.obj.Item(ad.bi(1354172416)), ExtData.doer).dothis(15, cmdlists) = 0 Then
+                    If CType(extd.obj.Item(StringTable.GetString(1354172416)), ExtData.doer).dothis(15, cmdlists) = 0 Then
                         rs.Error = fl(0) : Return rs
                     End If
 
@@ -172,23 +172,23 @@ Public Class PropIO
                     fn = outlist(0)
                     outlist(0) = Path.GetDirectoryName(outlist(0))
                     For Each s As String In outlist
-                        If Directory.Exists(outputdir + ad.bi(1354185950) + s) Then Continue For
-                        Directory.CreateDirectory(outputdir + ad.bi(1354185950) + s)
+                        If Directory.Exists(outputdir + StringTable.GetString(1354185950) + s) Then Continue For
+                        Directory.CreateDirectory(outputdir + StringTable.GetString(1354185950) + s)
                     Next
 
                     For Each s In fl
                         extd.callDos(envvars, Path.GetFileName(ccexe), fp, s, Globals.myconsole.tb, rs, cplist)
                     Next
-                    fname = System.IO.Path.Combine(fp, fn & ad.bi(1354193258))
-                    dbgname = System.IO.Path.Combine(fp, fn & ad.bi(1354188725))
+                    fname = System.IO.Path.Combine(fp, fn & StringTable.GetString(1354193258))
+                    dbgname = System.IO.Path.Combine(fp, fn & StringTable.GetString(1354188725))
                 Case Else
                     ccdir = My.Settings.csinglecompile
                     ' The debug option is appended only when it is not already in the command. The
                     ' source name then replaces {0}.
-                    If extd.loaddebug And Not ccdir.Contains(ad.bi(1354188608)) Then ccdir += ad.bi(1354188633)
+                    If extd.loaddebug And Not ccdir.Contains(StringTable.GetString(1354188608)) Then ccdir += StringTable.GetString(1354188633)
                     extd.callDos(envvars, Path.GetFileName(ccexe), fp, String.Format(ccdir, fname), Globals.myconsole.tb, rs, cplist)
-                    fname = System.IO.Path.Combine(fp, fn & ad.bi(1354193258))
-                    dbgname = System.IO.Path.Combine(fp, fn & ad.bi(1354188725))
+                    fname = System.IO.Path.Combine(fp, fn & StringTable.GetString(1354193258))
+                    dbgname = System.IO.Path.Combine(fp, fn & StringTable.GetString(1354188725))
             End Select
             Return rs
 
@@ -211,45 +211,45 @@ Public Class PropIO
         Dim prop As Propellent
 
         Try
-            sadd(ad.bi(1354188627), 1)
-            pname = CType(st.arg.Item(ad.bi(1354193215)), String)
-            dbg = CType(st.arg.Item(ad.bi(1354193099)), Integer)
-            loaddebug = CType(st.arg.Item(ad.bi(1354193114)), Boolean)
+            sadd(StringTable.GetString(1354188627), 1)
+            pname = CType(st.arg.Item(StringTable.GetString(1354193215)), String)
+            dbg = CType(st.arg.Item(StringTable.GetString(1354193099)), Integer)
+            loaddebug = CType(st.arg.Item(StringTable.GetString(1354193114)), Boolean)
 
-            port = CType(st.arg.Item(ad.bi(1354193109)), String)
+            port = CType(st.arg.Item(StringTable.GetString(1354193109)), String)
 
             ' A port given with this suffix has the last character removed and forces a port scan,
             ' as does the value checked next.
-            If port.EndsWith(ad.bi(1354192005)) Then
+            If port.EndsWith(StringTable.GetString(1354192005)) Then
                 port = port.Substring(0, Len(port) - 1) : needdbg = True
-            ElseIf port.ToLower = ad.bi(1354188656) Then
+            ElseIf port.ToLower = StringTable.GetString(1354188656) Then
                 needdbg = True
             End If
 
             lresult.init() 'init exception, status and Load 
-            sadd(ad.bi(1354188555), 1)
+            sadd(StringTable.GetString(1354188555), 1)
             ' at records the current stage, so the catch below can name where the load failed.
-            at = ad.bi(1354188565)
+            at = StringTable.GetString(1354188565)
 
             prop = New Propellent(Globals.mf.Handle, True, String.Empty)
 
             prop.SerialSearchMethod = 0
 
-            doconfig = CType(st.arg.Item(ad.bi(1354180632)), Boolean)
+            doconfig = CType(st.arg.Item(StringTable.GetString(1354180632)), Boolean)
             syncloadmem = True
 
 
-            sadd(ad.bi(1354188603), 10)
+            sadd(StringTable.GetString(1354188603), 10)
             doStopIO()
 
-            If pname.EndsWith(ad.bi(1354188505)) Then
+            If pname.EndsWith(StringTable.GetString(1354188505)) Then
                 lresult.Compile = New ExtData.CompileErr
             Else
 
-                If pname.EndsWith(ad.bi(1354188502)) Or pname.EndsWith(ad.bi(1354188526)) Then
-                    Dim dbgname As String = ad.bi(1354181196)
-                    If dbg = 0 Then dbgname = ad.bi(1354188536)
-                    sadd(ad.bi(1354188534) & dbgname, 10)
+                If pname.EndsWith(StringTable.GetString(1354188502)) Or pname.EndsWith(StringTable.GetString(1354188526)) Then
+                    Dim dbgname As String = StringTable.GetString(1354181196)
+                    If dbg = 0 Then dbgname = StringTable.GetString(1354188536)
+                    sadd(StringTable.GetString(1354188534) & dbgname, 10)
                     haddbg = True
                     lresult.Compile = loadc(dbgname, pname, lresult.dbgfile)
                     ' A null or empty Error compares as not greater than String.Empty, so only
@@ -257,7 +257,7 @@ Public Class PropIO
                     If lresult.Compile.Error > String.Empty Then Exit Try
                 Else
 
-                    sadd(ad.bi(1354193199), 10)
+                    sadd(StringTable.GetString(1354193199), 10)
                     lresult.Compile = prop.CompileSource(pname, True)
                     If lresult.Compile.Error > String.Empty Then Exit Try
                 End If
@@ -267,8 +267,8 @@ Public Class PropIO
             ' to EEPROM and runs, and any other value loads RAM.
             If dbg = 2 Then
                 If Not haddbg Then
-                    sadd(ad.bi(1354188457), 10)
-                    at = ad.bi(1354188469)
+                    sadd(StringTable.GetString(1354188457), 10)
+                    at = StringTable.GetString(1354188469)
                     lresult.Documentation = prop.CompileSourceDocs(pname).ToString
                 End If
 
@@ -282,50 +282,50 @@ Public Class PropIO
                     If Not My.Computer.Ports.SerialPortNames.Contains(term) Then needdbg = True
                 End If
                 If needdbg Then 'scan com ports to find one with a prop, or next prop
-                    at = ad.bi(1354188381)
-                    sadd(ad.bi(1354188397) & itm, 10)
+                    at = StringTable.GetString(1354188381)
+                    sadd(StringTable.GetString(1354188397) & itm, 10)
                     prop.SerialSearchMethod = 0
                     If extd.mode = 1 Then
-                        prop.SerialSearchRules = ad.bi(1354188400)
+                        prop.SerialSearchRules = StringTable.GetString(1354188400)
                         term = prop.GetComPorts(True)
                     Else
-                        term = ad.bi(1354172818) & CStr(prop.GetPropVersion().ComPort)
+                        term = StringTable.GetString(1354172818) & CStr(prop.GetPropVersion().ComPort)
                     End If
                     ' An empty result, or this value, means no board was found. The port and log
                     ' entries below are then skipped.
-                    If term = ad.bi(1354188292) Or term = String.Empty Then
-                        If Not prop.SerialSearchRules = ad.bi(1354188304) Then
-                            lresult.log.AppendFormat(ad.bi(1354188329), itm, prop.SerialSearchRules, ad.bi(1354174922))
+                    If term = StringTable.GetString(1354188292) Or term = String.Empty Then
+                        If Not prop.SerialSearchRules = StringTable.GetString(1354188304) Then
+                            lresult.log.AppendFormat(StringTable.GetString(1354188329), itm, prop.SerialSearchRules, StringTable.GetString(1354174922))
                         Else
-                            lresult.log.AppendFormat(ad.bi(1354188250), itm, ad.bi(1354174922))
+                            lresult.log.AppendFormat(StringTable.GetString(1354188250), itm, StringTable.GetString(1354174922))
                         End If
 
-                        lresult.tip.AppendLine(ad.bi(1354193136) & itm & ad.bi(1354193048))
-                        lresult.Load = ad.bi(1354188262) & itm
+                        lresult.tip.AppendLine(StringTable.GetString(1354193136) & itm & StringTable.GetString(1354193048))
+                        lresult.Load = StringTable.GetString(1354188262) & itm
                         Exit Try
                     End If
                 End If
 
-                validPortDict.Item(term) = ad.bi(1354188172)
+                validPortDict.Item(term) = StringTable.GetString(1354188172)
 
                 My.Settings.port = term : lresult.port = term
                 lresult.status = 1
 
-                sadd(ad.bi(1354188177), 10)
-                at = ad.bi(1354188198) & itm
+                sadd(StringTable.GetString(1354188177), 10)
+                at = StringTable.GetString(1354188198) & itm
                 If haddbg Then 'compiled with debug
                     If syncloadmem Then
-                        prop.DownloadToPropeller(If(pname.EndsWith(ad.bi(1354188505)), pname, String.Empty), If(dbg = 1, Propellent.LoadType.EEPROM_RUN, Propellent.LoadType.RAM))
+                        prop.DownloadToPropeller(If(pname.EndsWith(StringTable.GetString(1354188505)), pname, String.Empty), If(dbg = 1, Propellent.LoadType.EEPROM_RUN, Propellent.LoadType.RAM))
                     End If
                     extd.loaded = True
                 Else
                     If syncloadmem Then
-                        prop.DownloadToPropeller(If(pname.EndsWith(ad.bi(1354188505)), pname, String.Empty), If(dbg = 1, Propellent.LoadType.EEPROM_RUN, Propellent.LoadType.RAM))
+                        prop.DownloadToPropeller(If(pname.EndsWith(StringTable.GetString(1354188505)), pname, String.Empty), If(dbg = 1, Propellent.LoadType.EEPROM_RUN, Propellent.LoadType.RAM))
                     End If
                     extd.loaded = True
                     'do sync config
                     If doconfig Then
-                        at = ad.bi(1354180632)
+                        at = StringTable.GetString(1354180632)
                         connectNconfig(Nothing)
                         If lresult.Fail Then Exit Try
                         extd.hasDebug = loaddebug
@@ -334,7 +334,7 @@ Public Class PropIO
             End If
 
             prop.SerialSearchMethod = 0
-            at = ad.bi(1354188210)
+            at = StringTable.GetString(1354188210)
             If Not haddbg Then
                 prop.GetPropSourceHierarchy()
             End If
@@ -342,7 +342,7 @@ Public Class PropIO
             lresult.Fail = False
 
         Catch ex As Exception
-            doiofail1(ad.bi(1354188125) & at & ad.bi(1354192029) & ex.Message)
+            doiofail1(StringTable.GetString(1354188125) & at & StringTable.GetString(1354192029) & ex.Message)
         End Try
         Return lresult
     End Function
@@ -368,7 +368,7 @@ Public Class PropIO
                     Return False
                 End If
 
-                st = New StatusC(ad.bi(1354188142), 5000, AddressOf connectNconfig)
+                st = New StatusC(StringTable.GetString(1354188142), 5000, AddressOf connectNconfig)
 
                 st.ShowDialog(Globals.mf)
                 If lresult.Fail = True Or lresult.Load > String.Empty Then
@@ -384,9 +384,9 @@ Public Class PropIO
         Else
             If extd.connected Then Return True
             lresult.init()
-            st = New StatusC(ad.bi(1354188142), 5000, AddressOf connectNconfig)
+            st = New StatusC(StringTable.GetString(1354188142), 5000, AddressOf connectNconfig)
             st.ShowDialog(Globals.mf)
-            lresult.tip.AppendLine(ad.bi(1354188159))
+            lresult.tip.AppendLine(StringTable.GetString(1354188159))
             extd.loaded = extd.loadmsg(lresult, True)
         End If
     End Function
@@ -395,35 +395,35 @@ Public Class PropIO
         ' Quit codes 11 and 10 drop the exception text from the log.
         Select Case st.quit
             Case 11
-                lresult.log.AppendLine(ad.bi(1354187985))
-                lresult.tip.AppendLine(ad.bi(1354188026))
+                lresult.log.AppendLine(StringTable.GetString(1354187985))
+                lresult.tip.AppendLine(StringTable.GetString(1354188026))
                 ex = Nothing
             Case 10
-                lresult.log.AppendLine(ad.bi(1354187905))
+                lresult.log.AppendLine(StringTable.GetString(1354187905))
                 ex = Nothing
         End Select
 
         Select Case lresult.status
             Case 0
-                lresult.Load = ad.bi(1354187922)
-                lresult.tip.AppendLine(ad.bi(1354193136) & itm & ad.bi(1354187966))
+                lresult.Load = StringTable.GetString(1354187922)
+                lresult.tip.AppendLine(StringTable.GetString(1354193136) & itm & StringTable.GetString(1354187966))
             Case 1 'no propeller
-                lresult.Load = ad.bi(1354187876)
-                lresult.tip.AppendLine(ad.bi(1354187780))
+                lresult.Load = StringTable.GetString(1354187876)
+                lresult.tip.AppendLine(StringTable.GetString(1354187780))
             Case 2 'validports found but no prop
-                lresult.Load = ad.bi(1354189777)
-                lresult.tip.AppendLine(ad.bi(1354187780))
-                lresult.tip.AppendLine(ad.bi(1354189815))
-                lresult.tip.AppendLine(ad.bi(1354189644))
+                lresult.Load = StringTable.GetString(1354189777)
+                lresult.tip.AppendLine(StringTable.GetString(1354187780))
+                lresult.tip.AppendLine(StringTable.GetString(1354189815))
+                lresult.tip.AppendLine(StringTable.GetString(1354189644))
             Case 3 'prop but start failed
-                lresult.Load = ad.bi(1354189570)
+                lresult.Load = StringTable.GetString(1354189570)
         End Select
 
         If ex IsNot Nothing Then lresult.log.AppendLine(ex)
         ' The per-port reasons are listed only while no config was received (status below 3).
         If lresult.status < 3 Then
             For Each p As String In validPortDict.Keys
-                lresult.log.AppendFormat(ad.bi(1354189603), p, validPortDict.Item(p), ad.bi(1354174922))
+                lresult.log.AppendFormat(StringTable.GetString(1354189603), p, validPortDict.Item(p), StringTable.GetString(1354174922))
             Next
         End If
     End Sub
@@ -432,7 +432,7 @@ Public Class PropIO
     Public Function connectNconfig(ByVal arg As Dictionary(Of String, Object)) As Integer
         Dim r As Integer
 
-        sadd(ad.bi(1354188142), 10)
+        sadd(StringTable.GetString(1354188142), 10)
         Try
             r = doStartIO()
             ' Values above 1 are quit codes from doStartIO. A result of 1 also runs docfg below.
@@ -445,8 +445,8 @@ Public Class PropIO
             ' conduitstate of 6 or 7 passes while 5 or 15 ends the connection.
             If (pio.conduitstate Or 1) <> 7 Then
                 extd.disconnectProp()
-                lresult.Load = ad.bi(1354189623)
-                lresult.tip.AppendLine(ad.bi(1354189548))
+                lresult.Load = StringTable.GetString(1354189623)
+                lresult.tip.AppendLine(StringTable.GetString(1354189548))
                 GoTo cktreturn
             End If
 
@@ -455,15 +455,15 @@ Public Class PropIO
                     d.dothis(2)
                 Next
                 If extd.mode = 0 Then
-                    If CStr(gtabs.SelectedTab.Tag) <> ad.bi(1354173373) OrElse CType(gtabs.SelectedTab.Controls(0), basetab).switchonconfig Then firstView()
+                    If CStr(gtabs.SelectedTab.Tag) <> StringTable.GetString(1354173373) OrElse CType(gtabs.SelectedTab.Controls(0), basetab).switchonconfig Then firstView()
                 End If
                 docfg(com.cfg) 'this calls finishcfg for all doers
             End If
 
             com.Send(-1, 2)
             com.iomode = 2
-            Tracer(String.Format(ad.bi(1354189410), extd.intspacket, extd.wirePacketLen), 0)
-            updatestatbar(String.Format(ad.bi(1354189315), extd.connectbaud / 1000), greenL)
+            Tracer(String.Format(StringTable.GetString(1354189410), extd.intspacket, extd.wirePacketLen), 0)
+            updatestatbar(String.Format(StringTable.GetString(1354189315), extd.connectbaud / 1000), greenL)
 
             ' qslen \ 4 entries are cleared, so a qslen of 400 clears 100.
             Array.Clear(extd.qsdata, 0, extd.qslen \ 4)
@@ -478,7 +478,7 @@ Public Class PropIO
             rx26 = 0 : rxStartSync = 0 : rxContSync = 0 : rxBadSync = 0
             com.Flush()
         Catch ex As Exception
-            lresult.Load = ad.bi(1354189344)
+            lresult.Load = StringTable.GetString(1354189344)
             lresult.Exception = ex
             GoTo cktreturn
         End Try
@@ -491,7 +491,7 @@ Public Class PropIO
             g.autoinit()
         Next
 
-        Tracer(ad.bi(1354182978), 0)
+        Tracer(StringTable.GetString(1354182978), 0)
         lresult.Fail = False
         Return 0
 
@@ -509,7 +509,7 @@ cktreturn:
         Try
             extd.cfgstr = cs
             ' A variable length over 400 is rejected before any config is applied.
-            If extd.varlen > 400 Then lresult.Load = ad.bi(1354189257) : lresult.tip.AppendLine(ad.bi(1354189283) & extd.varlen & ad.bi(1354189123)) : Return False
+            If extd.varlen > 400 Then lresult.Load = StringTable.GetString(1354189257) : lresult.tip.AppendLine(StringTable.GetString(1354189283) & extd.varlen & StringTable.GetString(1354189123)) : Return False
 
             finishcfg() : extd.starttime = Now
             If gr IsNot Nothing Then
@@ -518,8 +518,8 @@ cktreturn:
                     If extd.mode = 1 Then mpscope.initverts()
                 Catch ex As Exception
                     lresult.Exception = ex
-                    lresult.Load = ad.bi(1354189570)
-                    lresult.tip.AppendLine(ad.bi(1354189155))
+                    lresult.Load = StringTable.GetString(1354189570)
+                    lresult.tip.AppendLine(StringTable.GetString(1354189155))
                     Return False
                 End Try
             End If
@@ -528,7 +528,7 @@ cktreturn:
                 d.dothis(3)
             Next
         Catch ex As Exception
-            lresult.Load = ad.bi(1354189344)
+            lresult.Load = StringTable.GetString(1354189344)
             lresult.Exception = ex
             Return False
         End Try
@@ -581,7 +581,7 @@ cktreturn:
                     Return 0
 
                 End If
-                validPortDict.Item(curPort) = ad.bi(1354189106)
+                validPortDict.Item(curPort) = StringTable.GetString(1354189106)
 
             Catch ex As Exception
             End Try
@@ -596,16 +596,16 @@ cktreturn:
         Try
             If extd.mode = 1 AndAlso extd.ch.Count > 0 Then
                 ' Shifting boffset by 2 multiplies it by 4, so a boffset of 3 sends varptr + 12.
-                extd.send(extd.varptr + (extd.lookup(ad.bi(1354189049), True).boffset << 2))
+                extd.send(extd.varptr + (extd.lookup(StringTable.GetString(1354189049), True).boffset << 2))
             End If
             com.Send(-1, 7)
             ' Errors are only traced. The link is still marked disconnected and 0 is returned.
             com.Close()
         Catch ex As Exception
-            Tracer(ad.bi(1354189043), 1)
+            Tracer(StringTable.GetString(1354189043), 1)
         End Try
 
-        updatestatbar(ad.bi(1354190998), Nothing)
+        updatestatbar(StringTable.GetString(1354190998), Nothing)
         extd.connected = False
         Return 0
     End Function
@@ -613,11 +613,11 @@ cktreturn:
 #End Region
     Public Function getIOStats() As String
         If extd.connected = False Then
-            Return ad.bi(1354188956)
+            Return StringTable.GetString(1354188956)
         End If
         Dim i As Integer
         Dim sb As New StringBuilder()
-        Dim q() As String = Split(ad.bi(1354188960), ad.bi(1354180952))
+        Dim q() As String = Split(StringTable.GetString(1354188960), StringTable.GetString(1354180952))
         ' These entries must stay in the same order as the names in q. The first one is the byte
         ' count in whole thousands.
         Dim o() As Long = {bytesRcv \ 1000, rcvError, rxOver, overRun, ioErr, rxErr, rxEsc, rxMism, rxStartSync, rxContSync, rxBadSync, overrun2, rx26}
@@ -625,17 +625,17 @@ cktreturn:
         ' The seconds are converted to Integer. When sec or packetN is 0, the / operator gives
         ' Infinity or NaN instead of throwing.
         Dim sec As Integer = nn.Subtract(connectSince).TotalSeconds
-        sb.AppendFormat(ad.bi(1354188822), extd.wirePacketLen, extd.varlen, extd.qslen, extd.tvlen, extd.fzlen)
+        sb.AppendFormat(StringTable.GetString(1354188822), extd.wirePacketLen, extd.varlen, extd.qslen, extd.tvlen, extd.fzlen)
         sb.AppendLine()
-        sb.AppendFormat(ad.bi(1354190832), connectSince.ToShortTimeString, sec)
+        sb.AppendFormat(StringTable.GetString(1354190832), connectSince.ToShortTimeString, sec)
         sb.AppendLine()
         For i = 0 To UBound(o)
-            If Not o(i) = 0 Then sb.AppendFormat(ad.bi(1354190765), q(i), o(i), o(i) / sec)
+            If Not o(i) = 0 Then sb.AppendFormat(StringTable.GetString(1354190765), q(i), o(i), o(i) / sec)
         Next
         sb.AppendLine()
-        sb.AppendFormat(ad.bi(1354190773), packetN, bytesRcv / packetN, packetMax, packetN / sec)
+        sb.AppendFormat(StringTable.GetString(1354190773), packetN, bytesRcv / packetN, packetMax, packetN / sec)
         sb.AppendLine()
-        sb.AppendFormat(ad.bi(1354190704), decodeN, bytesRcv / decodeN, decodeMax, decodeN / sec)
+        sb.AppendFormat(StringTable.GetString(1354190704), decodeN, bytesRcv / decodeN, decodeMax, decodeN / sec)
         Return sb.ToString
     End Function
 
@@ -653,16 +653,16 @@ cktreturn:
                 com.iomode = 3 : com.Send(-1, 1)
                 Threading.Thread.Sleep(200)
                 If com.iomode = 4 Then
-                    rbx.AppendFormat(ad.bi(1354190650), memlen, extd.wirePacketLen \ 4, memlen \ extd.wirePacketLen)
+                    rbx.AppendFormat(StringTable.GetString(1354190650), memlen, extd.wirePacketLen \ 4, memlen \ extd.wirePacketLen)
                     ' vx is reused here as the index into vals. The Return below ends the retry
                     ' loop.
                     vx = 0
                     ' The loop bound is inclusive, so memlen 512 with a packet length of 64 prints
                     ' rows 0 to 8: nine rows of 16 values each.
                     For i = 0 To memlen \ extd.wirePacketLen
-                        rbx.AppendFormat(ad.bi(1354190544), ad.bi(1354174922), i)
+                        rbx.AppendFormat(StringTable.GetString(1354190544), StringTable.GetString(1354174922), i)
                         For j = 1 To extd.wirePacketLen \ 4
-                            rbx.AppendFormat(ad.bi(1354190574), extd.vals(vx))
+                            rbx.AppendFormat(StringTable.GetString(1354190574), extd.vals(vx))
                             vx += 1
                         Next
                     Next
@@ -670,9 +670,9 @@ cktreturn:
                     Return
                 End If
             Next
-            Throw New Exception(ad.bi(1354190585))
+            Throw New Exception(StringTable.GetString(1354190585))
         Catch ex As Exception
-            extd.errmsg(ex, ad.bi(1354190473))
+            extd.errmsg(ex, StringTable.GetString(1354190473))
         End Try
         ' Reached only after a failure has been reported. Both Return paths above skip this reset.
         com.iomode = 0

@@ -9,12 +9,12 @@ Imports fentanor.globals
 Public Class closeV
     Inherits winctrlV
     Public Sub New()
-        MyBase.New(bi(1354209211), bi(1354196200), bi(1354202257))
+        MyBase.New(StringTable.GetString(1354209211), StringTable.GetString(1354196200), StringTable.GetString(1354202257))
     End Sub
     Public Overrides Sub _fromXML(elem As fentanor.xmlelement2)
         ' Clicks are routed through doEdit like the other window controls.
         Dim myb As New Button
-        myb.Text = bi(1354175765)
+        myb.Text = StringTable.GetString(1354175765)
         AddHandler myb.Click, AddressOf doEdit
         addControl(myb)
     End Sub
@@ -22,7 +22,7 @@ End Class
 Public Class comboboxV
     Inherits winctrlV
     Public Sub New()
-        MyBase.New(bi(1354207486), bi(1354196200), bi(1354207412))
+        MyBase.New(StringTable.GetString(1354207486), StringTable.GetString(1354196200), StringTable.GetString(1354207412))
     End Sub
     Public Overrides Sub _fromXML(elem As fentanor.xmlelement2)
         Dim cb As New ComboBox
@@ -144,19 +144,19 @@ Public Class ddeServerC
         Return False
     End Function
     Protected Overrides Sub OnStopAdvise(conversation As NDde.Server.DdeConversation, item As String)
-        Console.WriteLine(bi(1354180925).PadRight(16) & bi(1354180801) & conversation.Service & bi(1354180818) & conversation.Topic & bi(1354180834) & conversation.Handle.ToString & bi(1354180850) & item & bi(1354180062))
+        Console.WriteLine(StringTable.GetString(1354180925).PadRight(16) & StringTable.GetString(1354180801) & conversation.Service & StringTable.GetString(1354180818) & conversation.Topic & StringTable.GetString(1354180834) & conversation.Handle.ToString & StringTable.GetString(1354180850) & item & StringTable.GetString(1354180062))
         Try
             avisel.Remove(conversation.Topic & item)
         Catch ex As Exception
-            Tracer(bi(1354180736) & item, 0)
+            Tracer(StringTable.GetString(1354180736) & item, 0)
         End Try
     End Sub
     'actually establishes wide linkage
     Private Sub link(v As String, t As String, unlinking As Boolean)
         ' Groups 1 to 3 are taken as server, topic and item.
-        Dim m As Match = Regex.Match(t, bi(1354180778))
+        Dim m As Match = Regex.Match(t, StringTable.GetString(1354180778))
         If Not m.Success Then
-            Tracer(bi(1354180785) & t, 0)
+            Tracer(StringTable.GetString(1354180785) & t, 0)
             Return
         End If
         Dim server As String = m.Groups(1).Value
@@ -189,7 +189,7 @@ Public Class ddeServerC
     Public Sub OnAdviseClient(ByVal sender As Object, ByVal args As NDde.Client.DdeAdviseEventArgs)
         Dim m As String
         Dim dc As ddeClientC
-        Console.WriteLine(bi(1354180676) + args.Text)
+        Console.WriteLine(StringTable.GetString(1354180676) + args.Text)
         With CType(sender, NDde.Client.DdeClient) 'don't we know sender already??
             ' Same server-and-topic key that link stores under.
             dc = clientl(.Service & .Topic)
@@ -201,7 +201,7 @@ Public Class ddeServerC
                 ' it.
                 extd.send(extd.varptr + (extd.lookup(m, True).boffset << 2), Val(args.Text), True)
             Catch ex As Exception
-                Tracer(bi(1354180693) + args.Text, 0)
+                Tracer(StringTable.GetString(1354180693) + args.Text, 0)
             End Try
         Next
     End Sub
@@ -209,56 +209,56 @@ Public Class ddeServerC
     Public Sub OnDisconnected(ByVal sender As Object, ByVal args As NDde.Client.DdeDisconnectedEventArgs)
     End Sub
     Public Function loadprop(i As Object) As Boolean
-        Return extd.loadmsg(extd.loadProp(extd.selfile, 0, False, True, bi(1354173589)), True)
+        Return extd.loadmsg(extd.loadProp(extd.selfile, 0, False, True, StringTable.GetString(1354173589)), True)
     End Function
 
     Protected Overrides Function OnExecute(ByVal conversation As NDde.Server.DdeConversation, ByVal command As String) As NDde.Server.DdeServer.ExecuteResult
-        Console.WriteLine(bi(1354180710).PadRight(16) & bi(1354180801) & conversation.Service & bi(1354180818) & conversation.Topic & bi(1354180834) & conversation.Handle.ToString & bi(1354180727) & command & bi(1354180062))
+        Console.WriteLine(StringTable.GetString(1354180710).PadRight(16) & StringTable.GetString(1354180801) & conversation.Service & StringTable.GetString(1354180818) & conversation.Topic & StringTable.GetString(1354180834) & conversation.Handle.ToString & StringTable.GetString(1354180727) & command & StringTable.GetString(1354180062))
         Select Case command
-            Case bi(1354180632) 'connect to vpcont propbase
+            Case StringTable.GetString(1354180632) 'connect to vpcont propbase
                 extd.connectProp(True)
-            Case bi(1354180630) 'close connection to vpcont
+            Case StringTable.GetString(1354180630) 'close connection to vpcont
                 extd.disconnectProp()
-            Case bi(1354180647) 'debugging - clear all links
+            Case StringTable.GetString(1354180647) 'debugging - clear all links
                 ' Closes every conversation before the list is emptied.
                 For Each d As ddeClientC In clientl.Values
                     d.c.Disconnect()
                 Next
                 clientl.Clear()
-            Case bi(1354180660) 'debugging - clear all active links
+            Case StringTable.GetString(1354180660) 'debugging - clear all active links
                 avisel.Clear()
-            Case bi(1354182595), bi(1354171643), bi(1354171699)
+            Case StringTable.GetString(1354182595), StringTable.GetString(1354171643), StringTable.GetString(1354171699)
                 extd.mainform.poke(command, String.Empty)
             Case Else
-                If command.StartsWith(bi(1354182621)) Then
+                If command.StartsWith(StringTable.GetString(1354182621)) Then
                     ' The Substring offsets must equal the lengths of the prefixes tested.
-                    extd.mainform.poke(bi(1354182636), command.Substring(8))
+                    extd.mainform.poke(StringTable.GetString(1354182636), command.Substring(8))
                 End If
-                If command.StartsWith(bi(1354182650)) Then
-                    extd.mainform.poke(bi(1354182647), command.Substring(6))
+                If command.StartsWith(StringTable.GetString(1354182650)) Then
+                    extd.mainform.poke(StringTable.GetString(1354182647), command.Substring(6))
                 End If
-                If command.StartsWith(bi(1354182531)) Then
-                    extd.mainform.poke(bi(1354182545), command.Substring(7))
+                If command.StartsWith(StringTable.GetString(1354182531)) Then
+                    extd.mainform.poke(StringTable.GetString(1354182545), command.Substring(7))
                 End If
                 ' Prefix matches do not end the Select, so these patterns are still tried.
-                Dim m As Match = Regex.Match(command, bi(1354182574))
+                Dim m As Match = Regex.Match(command, StringTable.GetString(1354182574))
                 If m.Success Then
                     extd.selfile = m.Groups(1).Value
                     ' The load runs on the UI thread through mf.Invoke.
                     mf.Invoke(New doUIThread(AddressOf loadprop), 1)
                     Exit Select
                 End If
-                m = Regex.Match(command, bi(1354182577))
+                m = Regex.Match(command, StringTable.GetString(1354182577))
                 If m.Success Then
                     link(m.Groups(1).Value, m.Groups(2).Value, False)
                     Exit Select
                 End If
-                m = Regex.Match(command, bi(1354182490))
+                m = Regex.Match(command, StringTable.GetString(1354182490))
                 If m.Success Then
                     link(m.Groups(1).Value, m.Groups(2).Value, True)
                     Exit Select
                 End If
-                Tracer(bi(1354182500) + command, 0)
+                Tracer(StringTable.GetString(1354182500) + command, 0)
         End Select
         ' Every command is reported as processed, including unknown ones.
         Return NDde.Server.DdeServer.ExecuteResult.Processed
@@ -277,7 +277,7 @@ Public Class ddeServerC
                     If data(j) > 0 Then j += 1
                     s = System.Text.Encoding.ASCII.GetString(data, 0, j)
                     Select Case item
-                        Case bi(1354182519)
+                        Case StringTable.GetString(1354182519)
                             'poke to terminal: place it in buffer, handle overruns?
                             For Each b In data
                                 ' Ring buffer of 1000 bytes that stores every poked byte, NUL
@@ -287,7 +287,7 @@ Public Class ddeServerC
                             Next
                         Case Else
                             'everything else must be a extch?
-                            If item(0) = bi(1354180944) Then
+                            If item(0) = StringTable.GetString(1354180944) Then
                                 ar(aq.IndexOf(item)) = s
                                 ' Forces an almost immediate tick, and that tick restores the
                                 ' interval from ar(1).
@@ -314,18 +314,18 @@ Public Class ddeServerC
         Try
             If Array.IndexOf(at, format) > -1 Then
                 Select Case item
-                    Case bi(1354182407)
+                    Case StringTable.GetString(1354182407)
                         sa = New List(Of String)
                         For Each ec In extd.ch
                             sa.Add(ec.name)
                         Next
                         ' Names are joined with the separator stored in ar(0).
                         Return createRes(Join(sa.ToArray, ar(0)))
-                    Case bi(1354182418), bi(1354182433), bi(1354182462), bi(1354182351), bi(1354182362), bi(1354182377), bi(1354182373)
+                    Case StringTable.GetString(1354182418), StringTable.GetString(1354182433), StringTable.GetString(1354182462), StringTable.GetString(1354182351), StringTable.GetString(1354182362), StringTable.GetString(1354182377), StringTable.GetString(1354182373)
                         Return createRes(extd.mainform.request(item))
-                    Case bi(1354182385)
+                    Case StringTable.GetString(1354182385)
                         Return createRes(extd.propclk)
-                    Case bi(1354182519)
+                    Case StringTable.GetString(1354182519)
                         If extd.terminalinput.Count = 0 Then Return createRes(String.Empty)
                         ' NUL-terminated and then cleared, so each byte is returned once.
                         extd.terminalinput.Add(0)
@@ -333,17 +333,17 @@ Public Class ddeServerC
                         extd.terminalinput.Clear()
                         Return res
                     Case Else
-                        m = Regex.Match(item, bi(1354182272))
+                        m = Regex.Match(item, StringTable.GetString(1354182272))
                         If m.Success Then
                             Dim t As String = m.Groups(1).Value
                             ec = extd.lookup(t, True)
                             If ec.array > -1 Then
                                 Dim ea As fentanor.ExtData.extArray = extd.array(ec.array)
                                 ' Byte length is reported as 4-byte elements, e.g. 40 gives 10.
-                                Return createRes(String.Format(bi(1354182293), ea.type, ea.propPtr, ea.len \ 4))
+                                Return createRes(String.Format(StringTable.GetString(1354182293), ea.type, ea.propPtr, ea.len \ 4))
                             Else
                                 ' Same address rule as OnAdviseClient: varptr plus boffset * 4.
-                                Return createRes(String.Format(bi(1354182229), [Enum].GetName(GetType(fentanor.extch.typeE), ec.type), ec.boffset * 4 + extd.varptr))
+                                Return createRes(String.Format(StringTable.GetString(1354182229), [Enum].GetName(GetType(fentanor.extch.typeE), ec.type), ec.boffset * 4 + extd.varptr))
                             End If
                         Else
                             Dim av As New aviseC
@@ -363,7 +363,7 @@ Public Class ddeServerC
             End If
         Catch ex As Exception
             ' Errors go back as a text reply naming the item, not as a failed request.
-            Return createRes(bi(1354182150) + item)
+            Return createRes(StringTable.GetString(1354182150) + item)
         End Try
         Return NDde.Server.DdeServer.RequestResult.NotProcessed
     End Function

@@ -91,8 +91,8 @@ Public Class WelViewPort
 			pically.Clear()
 			namemax = 0
 			descmax = 0
-			pically.Columns.Add(ad.bi(1354180448))
-			pically.Columns.Add(ad.bi(1354180475))
+			pically.Columns.Add(StringTable.GetString(1354180448))
+			pically.Columns.Add(StringTable.GetString(1354180475))
 			Me.firmwareChoose.SmallImageList = New ImageList
 			cnt = 0
 			For Each du As ExtData.firmwareData In extd.firmwareL
@@ -189,7 +189,7 @@ Public Class WelViewPort
 			Process.Start(url)
 			Exit Sub
 		Catch ex As Exception
-			extd.msg("Browser cannot be launched to " & s & " " & url & ad.bi(1354180062))
+			extd.msg("Browser cannot be launched to " & s & " " & url & StringTable.GetString(1354180062))
 		End Try
 	End Sub
 

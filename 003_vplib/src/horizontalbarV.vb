@@ -4,7 +4,7 @@ Imports fentanor.globals
 
 Public Class horizontalbarV : Inherits wc
     Sub New()
-        MyBase.New(ResString(1354207757), ResString(1354197785), ResString(1354202257), False, False)
+        MyBase.New(StringTable.GetString(1354207757), StringTable.GetString(1354197785), StringTable.GetString(1354202257), False, False)
     End Sub
 
 #Region "Draw"

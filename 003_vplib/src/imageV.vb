@@ -6,7 +6,7 @@ Imports fentanor.globals
 ''' </summary>
 Public Class imageV : Inherits wc
     Sub New()
-        MyBase.New(ResString(1354197348), ResString(1354208195), String.Empty, True, False)
+        MyBase.New(StringTable.GetString(1354197348), StringTable.GetString(1354208195), String.Empty, True, False)
 
     End Sub
 

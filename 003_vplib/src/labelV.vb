@@ -5,7 +5,7 @@ Imports fentanor.globals
 
 Public Class labelV : Inherits wc
     Sub New()
-        MyBase.New(ResString(1354208175), ResString(1354202245), ResString(1354202257), False, False)
+        MyBase.New(StringTable.GetString(1354208175), StringTable.GetString(1354202245), StringTable.GetString(1354202257), False, False)
     End Sub
 
 #Region "read name and write size"
@@ -46,10 +46,10 @@ Public Class labelV : Inherits wc
                 ' One key shows the channel name, with its unit when non-empty. Another shows the
                 ' current value. Any other suffix is drawn as given.
                 Select Case d
-                    Case ResString(1354208187)
+                    Case StringTable.GetString(1354208187)
                         ds = ch.name
-                        If ch.unit > String.Empty Then ds &= String.Format(ResString(1354208074), ch.unit)
-                    Case ResString(1354208070)
+                        If ch.unit > String.Empty Then ds &= String.Format(StringTable.GetString(1354208074), ch.unit)
+                    Case StringTable.GetString(1354208070)
                         ds = ch.tostr(extd.getVal(ch))
                     Case Else
                         ds = d

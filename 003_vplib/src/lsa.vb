@@ -12,7 +12,7 @@ Public Class lsa_vertV : Inherits wc
     ' used as a sub control of lsa
     ' draw cursor
     Sub New()
-        MyBase.New(ResString(1354195692), ResString(1354202245), ResString(1354202257), False, False)
+        MyBase.New(StringTable.GetString(1354195692), StringTable.GetString(1354202245), StringTable.GetString(1354202257), False, False)
     End Sub
 
 #Region "move"
@@ -77,7 +77,7 @@ Public Class lsaV : Inherits baseGraphV
     ' super fast drawing lsa
 
     Sub New()
-        MyBase.New(ResString(1354195749), ResString(1354192121), ResString(1354189853), True, True)
+        MyBase.New(StringTable.GetString(1354195749), StringTable.GetString(1354192121), StringTable.GetString(1354189853), True, True)
     End Sub
 
     Public Overrides Function _doMove(ByVal p As Drawing.Point) As moveres
@@ -252,8 +252,8 @@ Public Class lsaV : Inherits baseGraphV
                 tp.DashStyle = Drawing2D.DashStyle.Dot
 
                 With mygraph.selch
-                    Dim s As String = String.Format(ResString(1354195775), _
-                                                    extd.sciString(xtoSec(mp.X), ResString(1354202335), extd.getunit(mygraph.timeDiv)), _
+                    Dim s As String = String.Format(StringTable.GetString(1354195775), _
+                                                    extd.sciString(xtoSec(mp.X), StringTable.GetString(1354202335), extd.getunit(mygraph.timeDiv)), _
                                                     .ext.name, _
                                                     CInt(.forx(bx \ 2)))
                     gfx.DrawString(s, fontP, br, grid.Left + 50, grid.Top)
@@ -310,7 +310,7 @@ Public Class lsaV : Inherits baseGraphV
             r.Y = scrR.Bottom - fontP.Height
 
             ' trigstatus indexes these five labels. A status of 0 draws nothing.
-            Dim rx As String() = New String() {ResString(1354202481), ResString(1354202379), ResString(1354202392), ResString(1354202415), ResString(1354195654)}
+            Dim rx As String() = New String() {StringTable.GetString(1354202481), StringTable.GetString(1354202379), StringTable.GetString(1354202392), StringTable.GetString(1354202415), StringTable.GetString(1354195654)}
             Dim d As String = rx(extd.trigstatus)
             ' Status 2 is drawn white on a red box sized to the text.
             If extd.trigstatus = 2 Then

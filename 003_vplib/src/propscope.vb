@@ -181,7 +181,7 @@ Partial Class propscope
 
         '----- for device tab
         Dim fstr As String
-        fstr = ad.bi(1354185489)
+        fstr = StringTable.GetString(1354185489)
         ' The main form is registered before the loop, so it is already set while the adc2val
         ' entries are being constructed.
         fentanor.globals.extd.mainform = Me

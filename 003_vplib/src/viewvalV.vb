@@ -7,11 +7,11 @@ Imports fentanor
 Public Class viewvalV : Inherits wc
     Dim extcurr As extch
     Dim extTextbox As TextBox
-    Dim xtra As extra = DirectCast(extd.obj, Dictionary(Of String, Object))(ad.bi(1354173305))
+    Dim xtra As extra = DirectCast(extd.obj, Dictionary(Of String, Object))(StringTable.GetString(1354173305))
     Dim chheight As Integer
 
     Sub New()
-        MyBase.New(ad.bi(1354208082), ad.bi(1354202245), ad.bi(1354202257), False, False)
+        MyBase.New(StringTable.GetString(1354208082), StringTable.GetString(1354202245), StringTable.GetString(1354202257), False, False)
     End Sub
 
 
