@@ -248,7 +248,7 @@ Public Class baseGraphV : Inherits wc
     Public Sub setTraceOffset(ByVal c As Integer, ByVal p As Point)
         Dim v As Double
         With mygraph.ch(c)
-            v = .forx(p.X - grid.X)
+            v = .forx((p.X - grid.X) \ 2)
             vscroffset(c) = p.Y + v * vscrscale(c)
             .cntmid = (vscroffset(c) - .midy) / vscrscale(c)
             mygraph.grmode = 1
@@ -644,7 +644,7 @@ Public Class baseGraphV : Inherits wc
                 Next
                 range = vals(steps) - start
                 For i = 1 To steps
-                    pos(i) = CInt(vals(i) / range * size)
+                    pos(i) = CInt((vals(i) - start) / range * size)
                 Next
         End Select
         For i = 0 To steps

@@ -65,12 +65,12 @@ Public Function getxmlfromline(line As Integer, ByRef cst As Integer, ByRef clen
         getxmlfromline = ""
     End If
 End Function
-Public emptystringarray(1) As String
-Public mcolors() As Color
+Public emptystringarray() As String = {}
+Public mcolors() As Color = Enumerable.Range(0, 40).Select(Function(i) {Color.Red, Color.Blue, Color.Green, Color.Purple, Color.DarkOrange, Color.Teal, Color.Brown, Color.Black}(i Mod 8)).ToArray
 Public mbrush() As Brush
 Public Sub dobrush()
-    ReDim mbrush(UBound(mcolors) - 1)
-    For r As Integer = 0 To UBound(mcolors) - 1
+    ReDim mbrush(UBound(mcolors))
+    For r As Integer = 0 To UBound(mcolors)
         mbrush(r) = New SolidBrush(mcolors(r))
     Next
 End Sub
@@ -162,7 +162,7 @@ Public Function splitparens(s As String) As List(Of String)
     Return l
 End Function
 Public Function unparens(s As String) As String()
-    ' This shared two-element array is returned to every caller, so it must not be modified.
+    ' This shared empty array is returned to every caller.
     If s = "" Then Return emptystringarray
     ' Assumes the last character closes the opening bracket and drops both.
     If (s.Chars(0) = "("c) Or (s.Chars(0) = "["c) Then
@@ -271,7 +271,7 @@ Public Function font2str(f As Font) As String
     If f.Italic Then font2str += "+i"
     If f.Bold Then font2str += "+b"
     If f.Underline Then font2str += "+u"
-    If font2str = "Arial.10" Then Return ""
+    If font2str = "Arial_10" Then Return ""
 End Function
 Public Function str2font(value As String) As Font
     Dim v(2) As String
@@ -308,7 +308,7 @@ Public Function newvisc(par As wc, astr As String) As wc
     End Try
 End Function
 
-Public widgetl As Dictionary(Of String, Type)
+Public widgetl As New Dictionary(Of String, Type)
 
 Public Function getcolor(inc As Color) As Color
     Dim r As DialogResult

@@ -49,6 +49,15 @@ Public Class graphV
     Public leftcidx As Long
     Public gettime As Integer ' time source
     Public tr As Trigger
+    Public Sub New()
+        MyBase.New("graphV", "Graph", "Graph of channels against time", True, True)
+        plots = New List(Of baseGraphV)
+        regraphL = New List(Of wc)
+        ch = New List(Of graphCh)
+        ReDim curx(1), cury(1), curshow(1), curys(2), curxs(3), meas(13)
+        curscol = New Color() {Color.Red, Color.Blue}
+        tr = New Trigger(Me)
+    End Sub
     Public Sub cursinbounds()
         For i As Integer = 0 To 1
             If curx(i) < 0 Then curx(i) = 0
@@ -290,7 +299,7 @@ Public Class graphV
                 .Item("tab") = tabv.ToString()
             End If
             .Item("timescale") = timeStr
-            If extd.ignoreoffset = False And timeoffS > "0" Then
+            If extd.ignoreoffset = False And timeoffset <> 0 Then
                 .Item("timeoffset") = timeoffS
             End If
             If cursS > "" Then
@@ -541,7 +550,7 @@ Public Class graphV
         regraph()
     End Function
     Public Function gettimeoffsetpix(ByVal varp As Integer, ByVal md As Integer)
-        Return modeRet(md, CDbl(gettimeoffset(2, varp)) / timePixel)
+        Return modeRet(md, CDbl(gettimeoffset(varp, 2)) / timePixel)
     End Function
     Public Function settimeoffsetpix(ByVal varp As Integer, ByVal v As String) As Boolean
         settimeoffset(varp, (Val(v) * timePixel).ToString())

@@ -125,7 +125,7 @@ Public Class Trigger
                             Case 2
                                 s = String.Format("{0}{1}{2}", .name, compareValueC(compare), If(mode = 0, "auto", .tostrn(value)))
                             Case 3
-                                s = String.Format("{0}(mode=rs232,bit={1},baud={2},x{3}{4}){5}", .name, bit, baud, compareValueC(compare), value)
+                                s = String.Format("{0}(mode=rs232,bit={1},baud={2})", .name, bit, baud)
                         End Select
                     End With
                 End If
@@ -161,7 +161,7 @@ Public Class Trigger
                                     ' before formatting.
                                     s = String.Format("{0}{1}{2}", .name, compareValueC(compare), If(mode = 0, "auto", .tostrn(If(extd.mode = vpMode.amFrame, value, ch.ext.div(value)))))
                                 Case 3
-                                    s = String.Format("{0}(mode=rs232,bit={1},baud={2},x{3}{4}){5}", .name, bit, baud, compareValueC(compare), value)
+                                    s = String.Format("{0}(mode=rs232,bit={1},baud={2})", .name, bit, baud)
                             End Select
                         End With
                     End If
@@ -201,7 +201,7 @@ Public Class Trigger
             For gutsStart = 0 To Len(value) - 1
                 If Not Char.IsLetterOrDigit(value(gutsStart)) Then Exit For
             Next
-            If gutsStart > Len(value) Then
+            If gutsStart >= Len(value) Then
                 Throw New Exception("Illegal trigger configuration: " & value)
             End If
             Try
@@ -242,7 +242,7 @@ Public Class Trigger
                 End If
             ElseIf value(gutsStart) = "[" And value(l - 1) = "]" Then 'bitmask mode
                 opMode = opModeE.multibit
-                bitpattern = value.Substring(gutsStart + 1, Len(value) - gutsStart - 2).ToCharArray
+                bitpattern = value.Substring(gutsStart + 1, Len(value) - gutsStart - 2).PadLeft(32, "x"c).ToCharArray
             ElseIf value(gutsStart) = "[" And value(l - 2) = "]" Then 'bit mode
                 opMode = opModeE.singlebit
                 bit = vali(value.Substring(gutsStart + 1))
@@ -254,7 +254,7 @@ Public Class Trigger
                 End If
             ElseIf value(gutsStart) = "(" Then 'serial/uart mode
                 opMode = opModeE.rs232
-                Dim s As String = value.Substring(gutsStart + 1, l - 1)
+                Dim s As String = value.Substring(gutsStart + 1, l - gutsStart - 2)
                 Dim st() As String = s.Split(",")
                 ' Each item must be name=value. 'mode' is accepted and ignored, and unknown names
                 ' throw.
@@ -753,7 +753,7 @@ tstop:
                 If opMode = opModeE.singlebit Or opMode = 3 Then
                     ' The marker row is found by looking the bit up in bitMap.
                     Dim i As Integer = Array.IndexOf(.bitMap, bit)
-                    drawb(g, compareBitC(compare - 7), Brushes.Black, x3, CInt(y + (i * y1)))
+                    drawb(g, If(opMode = 3, compareValueC(compare), compareBitC(compare - 7)), Brushes.Black, x3, CInt(y + (i * y1)))
                 ElseIf opMode = opModeE.multibit Then
                     For j As Integer = 0 To .numbits - 1
                         ' Pattern index 31 - bit, as in fromVar.
@@ -838,7 +838,7 @@ tstop:
             v = 0
             ext = True
         End If
-        If v <= mygraph.numch Then
+        If v < mygraph.numch Then
             source = v
             fromVar()
         End If
@@ -887,8 +887,8 @@ tstop:
         bitX
         bitR
         bitF
-        bit0
         bit1
+        bit0
     End Enum
     Enum modeE
         auto = 0

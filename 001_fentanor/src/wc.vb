@@ -379,7 +379,7 @@ Public Class wc
         value2XML(e, "nam", name)
         If Not relR.IsEmpty Then value2XML(e, "rect", String.Format(inv, "{0},{1},{2},{3}", relR.X, relR.Y, relR.Width, relR.Height))
         If relP.Length > 0 Then value2XML(e, "pts", pts2str())
-        If font2str(fontr) <> font2str(str2font("")) Then value2XML(e, "font", font2str(fontr))
+        value2XML(e, "font", font2str(fontr))
         If colorP <> Color.Black Then value2XML(e, "color", conv.color2str(colorP))
         If color2 <> Color.Gray Then value2XML(e, "color2", conv.color2str(color2))
         If bgndfn <> "white" Then value2XML(e, "bgnd", bgndfn)
