@@ -298,14 +298,13 @@ Partial Public Class ExtData
                 ' up in an images folder next to the source file, and a missing image keeps the
                 ' green icon.
                 img = img.Split(" ")(0)
-                img = spinfname.Substring(0, spinfname.LastIndexOf("\")) & "\images\" & img.Trim
+                img = pcmb(pcmb(Path.GetDirectoryName(spinfname), "images"), img.Trim)
                 If IO.File.Exists(img) Then
                     Dim im1 As Image = Image.FromFile(img)
                     pic = im1
                 End If
 
-                nam = spinfname.Substring(spinfname.LastIndexOf("\") + 1)
-                nam = nam.Substring(0, nam.LastIndexOf("."))
+                nam = Path.GetFileNameWithoutExtension(spinfname)
 
                 sl = lines(2)
                 df = sl.IndexOf("*")

@@ -1,0 +1,10 @@
+#!/usr/bin/env bash
+# Builds everything that compiles and runs the tests under Mono (and Xvfb for window handles).
+set -eo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+# stand-ins (added as they come)
+
+dotnet build -nologo -v q tests/tests.vbproj
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+xvfb-run -a mono "$runner" tests/bin/Debug/net48/tests.dll -parallel none "$@"
