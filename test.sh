@@ -3,7 +3,8 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-# stand-ins (added as they come)
+bash stubs/build.sh
+dotnet build -nologo -v q 002_starter/src/starter.vbproj
 
 dotnet build -nologo -v q tests/tests.vbproj
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)

@@ -21,7 +21,7 @@ Public Class Singlecon
 			.weburl = "http://vendor.example/propscope/{0}"
 		End With
 
-		parseCommandLine(System.Environment.GetCommandLineArgs)
+		fileio.parseCommandLine(System.Environment.GetCommandLineArgs)
 
 		Me.MainForm = New propscope
 	End Sub
@@ -29,8 +29,10 @@ Public Class Singlecon
     Private Sub MyApplication_StartupNextInstance(ByVal sender As Object, ByVal e As StartupNextInstanceEventArgs) _
         Handles MyBase.StartupNextInstance
         e.BringToForeground = True
-        Dim args(e.CommandLine.Count - 1) As String
-        e.CommandLine.CopyTo(args, 0)
+        ' parseCommandLine skips entry 0, where the first launch has the program's path.
+        Dim args(e.CommandLine.Count) As String
+        e.CommandLine.CopyTo(args, 1)
+        fileio.parseCommandLine(args)
     End Sub
 
     Public Sub New()

@@ -16,6 +16,15 @@ Partial Public Module Globals
     Public gtabs As TabControl
     Public ddeserver As ddeServerC
     Public clientl As Dictionary(Of String, ddeClientC) = New Dictionary(Of String, ddeClientC)
+    ''' <summary>DDE settings a client pokes and reads as constants: names (aq, also pubconstU) and values
+    ''' (ar, also pubconstL); value 0 is the separator (a tab), value 1 the advise interval in ms.
+    ''' The names are not in the sources. at lists the formats served, modes the topics (not in the sources).</summary>
+    Public aq As List(Of String) = New List(Of String)(New String() {String.Empty, String.Empty})
+    Public ar As List(Of String) = New List(Of String)(New String() {vbTab, String.Empty})
+    Public pubconstU As List(Of String) = aq
+    Public pubconstL As List(Of String) = ar
+    Public at() As Integer = {1, 11, 12}
+    Public modes() As String = {}
     Public avisel As Dictionary(Of String, aviseC) = New Dictionary(Of String, aviseC)
     Public ccurvel As ccurve(,) = New ccurve(1, 3) {}
     ''' <summary>
@@ -95,7 +104,7 @@ Partial Public Module Globals
             Dim found As Boolean = False
             For Each myfi As FileInfo In fi2l
                 If myfi.Name = fi.Name Then
-                    If myfi.LastWriteTime > fi.LastWriteTime Then
+                    If fi.LastWriteTime > myfi.LastWriteTime Then
                         File.Copy(fi.FullName, myfi.FullName, True)
                         myl2.Add(fi.Name)
                     Else
@@ -106,7 +115,7 @@ Partial Public Module Globals
                 End If
             Next
             If Not found Then
-                File.Copy(fi.FullName, dir + fi.Name)
+                File.Copy(fi.FullName, pcmb(dir, fi.Name))
                 myl.Add(fi.Name)
             End If
         Next
@@ -171,9 +180,9 @@ Partial Public Module Globals
         ' it at once, even while the thread is busy.
         If mfvp IsNot mf Then Exit Sub
         With mfvp
-            .ToolStripStatusLabel1.Text = String.Empty
+            .CstatusL.Text = String.Empty
             .ToolStripStatusLabel3.Text = s
-            .ToolStripStatusLabel3.Refresh()
+            .strip.Refresh()
         End With
     End Sub
 
@@ -206,7 +215,7 @@ Partial Public Module Globals
                 Plugins.addmenu()
                 updatestatbar(StringTable.GetString(1354190998), redL)
                 If extd.mode = 0 Then
-                    wel.WelcomeTextBox.Visible = extd.obj.ContainsKey(StringTable.GetString(1354172416))
+                    wel.welcomeL.Visible = extd.obj.ContainsKey(StringTable.GetString(1354172416))
                 End If
             End If
         Catch ex As Exception
@@ -232,12 +241,12 @@ Partial Public Module Globals
         ' as it is.
         If extd.mode = 0 Then
             If Not extd.cfg.ContainsKey(StringTable.GetString(1354190915)) Then
-                extd.set_cfgstring(StringTable.GetString(1354190915), My.Settings.firstview)
+                extd.cfgstring(StringTable.GetString(1354190915)) = My.Settings.firstview
             End If
             ' findtab returns 0 when no tab matches, so an unknown name opens the first tab.
-            extd.startview = findtab(extd.get_cfgstring(StringTable.GetString(1354190915)))
+            extd.startview = findtab(extd.cfgstring(StringTable.GetString(1354190915)))
         ElseIf extd.mode = 1 Then
-            extd.startview = findtab(extd.get_cfgstring(StringTable.GetString(1354190915)))
+            extd.startview = findtab(extd.cfgstring(StringTable.GetString(1354190915)))
         End If
         extd.changePacketSize()
     End Sub
@@ -309,7 +318,7 @@ Partial Public Module Globals
                 b.AppendLine(traceStr(i))
             Next
         End If
-        For i = 0 To traceIdx
+        For i = 0 To traceIdx - 1
             b.AppendLine(traceStr(i))
         Next
         ' Reading the trace also empties it, so each call returns only lines logged since the
@@ -370,21 +379,21 @@ Partial Public Module Globals
         ' ignoreoffset is True only while the configuration is refreshed from the current
         ' state.
         extd.ignoreoffset = True
-        extd.set_cfgstring(StringTable.GetString(1354190915), gtabs.SelectedTab.Tag.ToString)
+        extd.cfgstring(StringTable.GetString(1354190915)) = gtabs.SelectedTab.Tag.ToString
         ' Each of these entries is written when it has a value and removed when not, so a
         ' stale value from an earlier state never reaches the text.
         If extd.title > String.Empty Then
-            extd.set_cfgstring(StringTable.GetString(1354192722), extd.title)
+            extd.cfgstring(StringTable.GetString(1354192722)) = extd.title
         ElseIf extd.cfg.ContainsKey(StringTable.GetString(1354192722)) Then
             extd.cfg.Remove(StringTable.GetString(1354192722))
         End If
         If extd.channelList.Count > 0 Then
-            extd.set_cfglist(StringTable.GetString(1354192750), extd.channelList)
+            extd.cfglist(StringTable.GetString(1354192750)) = extd.channelList
         ElseIf extd.cfg.ContainsKey(StringTable.GetString(1354192750)) Then
             extd.cfg.Remove(StringTable.GetString(1354192750))
         End If
         If extd.termmode = 1 Then
-            extd.set_cfgstring(StringTable.GetString(1354192760), StringTable.GetString(1354174428))
+            extd.cfgstring(StringTable.GetString(1354192760)) = StringTable.GetString(1354174428)
         ElseIf extd.cfg.ContainsKey(StringTable.GetString(1354192760)) Then
             extd.cfg.Remove(StringTable.GetString(1354192760))
         End If
@@ -392,7 +401,7 @@ Partial Public Module Globals
         extd.ignoreoffset = False
         For Each tname In extd.cfg.Keys
             ' fmt receives the name, the value and a line ending as arguments 0, 1 and 2.
-            sb.AppendFormat(fmt, tname, extd.get_cfgstring(tname), StringTable.GetString(1354174922))
+            sb.AppendFormat(fmt, tname, extd.cfgstring(tname), StringTable.GetString(1354174922))
         Next
         Return sb.ToString.Replace(StringTable.GetString(1354192759), StringTable.GetString(1354192655))
     End Function
@@ -511,7 +520,7 @@ Partial Public Module Globals
     Public Function findtab(ByVal m As String) As Integer
         Dim index As Integer
         For Each p As TabPage In gtabs.TabPages
-            If CStr(p.Tag).ToLower = m Then
+            If CStr(p.Tag).ToLower = m.ToLower Then
                 Return index
             End If
             index += 1
@@ -661,10 +670,10 @@ Partial Public Module Globals
             Dim tp As TabPage
             Dim m As TabControl = gtabs
             tp = Nothing
-            ' The caption is the text after the last separator, without its first character
-            ' and last four characters.
+            ' The caption is the text after the last separator, without its last four
+            ' characters.
             cap = f.Substring(f.LastIndexOf(StringTable.GetString(1354185950)) + 1)
-            cap = cap.Substring(1, Len(cap) - 5)
+            cap = cap.Substring(0, Len(cap) - 4)
             If cap = StringTable.GetString(1354192445) Then Exit Sub
             Dim tc As Integer
             ' The loop does not stop at a match, so if several tabs share the caption, the
@@ -753,7 +762,26 @@ Partial Public Module Globals
             widgetl(StringTable.GetString(1354192149)) = v.GetType
 
         Next
+        ' The root element of every view, "allwidgets", is an image widget (WidgetBgnd.NewImage).
+        widgetl("allwidgets") = GetType(imageV)
 
+    End Sub
+
+    ''' <summary>load the plug-in assemblies (*gen.dll) and register their widget types as gettypes does</summary>
+    Public Sub doDlls()
+        Dim di As New DirectoryInfo(extd.plugindir)
+        If Not di.Exists Or extd.basetype Is Nothing Then Exit Sub
+        For Each fi As FileInfo In di.GetFiles("*gen.dll")
+            Try
+                For Each t As Type In GetTypesHack(Assembly.LoadFrom(fi.FullName))
+                    If t IsNot Nothing AndAlso t.IsSubclassOf(extd.basetype) Then
+                        widgetl(CType(Activator.CreateInstance(t), fentanor.wc).type) = t
+                    End If
+                Next
+            Catch ex As Exception
+                errTrace(ex)
+            End Try
+        Next
     End Sub
 
     Public Function makepic() As Bitmap
@@ -783,15 +811,15 @@ Partial Public Module Globals
     End Function
 
     Public Sub getURL(ByVal p As String)
-        ' weburl is a format string, and {0} is replaced by p.
-        extd.openurl(String.Format(extd.weburl, p))
+        ' weburl is a format string, and {0} is replaced by p; an absolute URL is opened as it is.
+        extd.openurl(If(p.Contains("://"), p, String.Format(extd.weburl, p)))
     End Sub
 
     Private Function lp(ByVal a As String) As ImageCodecInfo
         Dim i As Integer
         Dim encoders() As ImageCodecInfo
         encoders = ImageCodecInfo.GetImageEncoders()
-        For i = 0 To encoders.Length
+        For i = 0 To encoders.Length - 1
             If encoders(i).MimeType = a Then
                 Return encoders(i)
             End If

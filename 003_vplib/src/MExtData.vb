@@ -202,11 +202,12 @@ Public Class MExtData
                                 End If
                             Case 2
                                 For j = 1 To nsample
-                                    decd = qsdata(len * j)
+                                    decd += qsdata(len * j)
                                 Next
                         End Select
                         .offset -= .div(decd / nsample)
                         decd = 0.0#
+                        nsample = 100
                     End If
 
                     ' Scale and offset may be taken live from other channels.
@@ -393,7 +394,7 @@ Public Class MExtData
         ' Nothing can be restored until addUndo has taken a snapshot.
         If undoX Is Nothing Then Return
         Dim i As Integer = gtabs.TabIndex
-        gr.widgets = Nothing : gr.loadwidget(extd.undoX) : gr.fromcfg()
+        gr.loadwidget(extd.undoX) : gr.fromcfg()
     End Sub
     Public Overrides Sub msg(ByVal str As String)
         inmsg = True
@@ -422,15 +423,15 @@ Public Class MExtData
         inmsg = True
         If ex Is Nothing Then ex = New Exception(String.Empty)
         e = New ErrMsg
-        e.errbox.Text = ex.Message & vbCrLf
+        e.t.Text = ex.Message & vbCrLf
         e.other = getTrace()
         li = Len(ex.Message)
         Try
             If TypeOf ex Is xmlEx Then
                 Dim ex2 As xmlEx = CType(ex, xmlEx)
                 e.Text = "XML Error"
-                lf = e.errbox.TextLength
-                e.errbox.Text += getxmlfromline(ex2.line, lf, le)
+                lf = e.t.TextLength
+                e.t.Text += getxmlfromline(ex2.line, lf, le)
                 If ex2.pos > 0 Then e3 = ex2.pos + lf : e2 = 10
             ElseIf TypeOf ex Is vpcfgex Then
                 ' Configuration errors go to the simpler UserErrMsg, which has no report upload.
@@ -438,12 +439,12 @@ Public Class MExtData
                 Dim ex2 As vpcfgex = CType(ex, vpcfgex)
                 e.Text = "Configuration Error"
                 If ex2.name > String.Empty Then
-                    e.errbox.Text += "Current Config:" & vbCrLf
-                    ls = e.errbox.TextLength
+                    e.t.Text += "Current Config:" & vbCrLf
+                    ls = e.t.TextLength
                     Dim tmp As String = ex2.name & "=" & extd.cfgstring(ex2.name)
-                    lt = Len(tmp) : e.errbox.Text = e.errbox.Text & tmp & vbCrLf
+                    lt = Len(tmp) : e.t.Text = e.t.Text & tmp & vbCrLf
                     If ex2.detail > String.Empty And ex2.detail <> "NIL" Then
-                        e3 = e.errbox.Find(ex2.detail)
+                        e3 = e.t.Find(ex2.detail)
                         e2 = Len(ex2.detail)
                     End If
                 End If
@@ -451,64 +452,63 @@ Public Class MExtData
                 Dim ex2 As wdgtex = CType(ex, wdgtex)
                 e.Text = "Widget Error"
                 If ex2.wdgt IsNot Nothing Then
-                    e.errbox.Text &= String.Format("Error Widget Found(?): {0} <{1}>{2}", ex2.wdgt.name, ex2.wdgt.type, vbCrLf)
-                    lf = e.errbox.TextLength : e.errbox.Text &= ex2.wdgt.getxml(lf, le) & " "
+                    e.t.Text &= String.Format("Error Widget Found(?): {0} <{1}>{2}", ex2.wdgt.name, ex2.wdgt.type, vbCrLf)
+                    lf = e.t.TextLength : e.t.Text &= ex2.wdgt.getxml(lf, le) & " "
                 End If
                 If ex2.wdgt IsNot Nothing AndAlso extd.cfg IsNot Nothing AndAlso extd.cfg.ContainsKey(ex2.wdgt.name) Then
-                    e.errbox.Text &= "Failure in Configuration File: "
+                    e.t.Text &= "Failure in Configuration File: "
                     Dim tmp As String = ex2.wdgt.name & " - " & extd.cfgstring(ex2.wdgt.name) & vbCrLf
-                    ls = e.errbox.TextLength : lt = Len(tmp) : e.errbox.Text &= tmp & " "
+                    ls = e.t.TextLength : lt = Len(tmp) : e.t.Text &= tmp & " "
                 End If
             Else
                 e.Text = "Runtime Error"
-                e.errbox.Text &= exp
+                e.t.Text &= exp
             End If
             If ex.InnerException IsNot Nothing Then
-                e.errbox.Text &= vbCrLf & "Inner Exceptions:" & vbCrLf
+                e.t.Text &= vbCrLf & "Inner Exceptions:" & vbCrLf
                 Do While ex.InnerException IsNot Nothing
-                    ex = ex.InnerException : e.errbox.Text &= vbTab & ex.Message
+                    ex = ex.InnerException : e.t.Text &= vbTab & ex.Message
                 Loop
             End If
-            Console.Out.WriteLine(e.errbox.Text)
+            Console.Out.WriteLine(e.t.Text)
             ' After the loop above, ex is the innermost exception, so this is its stack trace, not
             ' the outer one's.
             e.other &= vbCrLf & ex.StackTrace
-            e.errbox.Select(0, li)
-            e.errbox.SelectionFont = New Font("Courier New", 12, FontStyle.Bold)
+            e.t.Select(0, li)
+            e.t.SelectionFont = New Font("Courier New", 12, FontStyle.Bold)
             If lt > 0 Then
-                e.errbox.Select(ls, lt)
-                e.errbox.SelectionFont = New Font("Courier New", 8)
-                e.errbox.SelectionIndent = 30
-                e.errbox.Select(ls + lt + 1, 1)
-                e.errbox.SelectionIndent = 0
+                e.t.Select(ls, lt)
+                e.t.SelectionFont = New Font("Courier New", 8)
+                e.t.SelectionIndent = 30
+                e.t.Select(ls + lt + 1, 1)
+                e.t.SelectionIndent = 0
             End If
             If le > 0 Then
-                e.errbox.Select(lf, le)
-                e.errbox.SelectionFont = New Font("Courier New", 8)
-                e.errbox.SelectionIndent = 30
-                e.errbox.Select(lf + le + 1, 1)
-                e.errbox.SelectionIndent = 0
+                e.t.Select(lf, le)
+                e.t.SelectionFont = New Font("Courier New", 8)
+                e.t.SelectionIndent = 30
+                e.t.Select(lf + le + 1, 1)
+                e.t.SelectionIndent = 0
             End If
-            If e2 > 0 Then e.errbox.Select(e3, e2) : e.errbox.SelectionColor = Color.Red
-            e.errbox.DeselectAll()
+            If e2 > 0 Then e.t.Select(e3, e2) : e.t.SelectionColor = Color.Red
+            e.t.DeselectAll()
             If showDialog Then
                 e.ShowDialog(mf)
-                If e.SendData.Checked Then
+                If e.sendC.Checked Then
                     Dim wc As New System.Net.WebClient
                     wc.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
-                    Dim parlen As String = e.errbox.Text
+                    Dim parlen As String = e.t.Text
                     Dim url As String = "http://bugreports.example/bugmail.php"
-                    Dim byteArray() As Byte = System.Text.Encoding.ASCII.GetBytes(url _
-                                                                                  & "?parlen=" _
+                    Dim byteArray() As Byte = System.Text.Encoding.ASCII.GetBytes("parlen=" _
                                                                                   & System.Web.HttpUtility.UrlEncode(parlen) _
                                                                                   & "&other=" & System.Web.HttpUtility.UrlEncode(e.other) _
-                                                                                  & "&issue=" & System.Web.HttpUtility.UrlEncode(e.issues.Text))
+                                                                                  & "&issue=" & System.Web.HttpUtility.UrlEncode(e.commentT.Text))
                     Dim response() As Byte = wc.UploadData("http://bugreports.example/bugmail.php", "POST", byteArray)
                 End If
             Else
                 Dim se As New UserErrMsg
                 se.Text = e.Text
-                se.errbox.Text = e.errbox.Text
+                se.t.Text = e.t.Text
                 se.ShowDialog(mf)
                 e.DialogResult = se.DialogResult
             End If
@@ -602,6 +602,20 @@ Public Class MExtData
         End If
         p.Dispose()
         Return r
+    End Function
+    ''' <summary>
+    ''' Runs pio.doload under a StatusC with the arguments doload reads from st.arg: file, load
+    ''' mode (1 = EEPROM), debug flag, port and whether to connect and configure afterwards.
+    ''' </summary>
+    Public Overrides Function loadProp(ByVal fname As String, ByVal mode As Integer, ByVal hdbg As Boolean, ByVal doconnect As Boolean, Optional ByVal port As String = "Auto") As LoadResult
+        st = New StatusC("Loading", 0, AddressOf pio.doload)
+        st.arg(StringTable.GetString(1354193215)) = fname
+        st.arg(StringTable.GetString(1354193099)) = mode
+        st.arg(StringTable.GetString(1354193114)) = hdbg
+        st.arg(StringTable.GetString(1354193109)) = port
+        st.arg(StringTable.GetString(1354180632)) = doconnect
+        st.ShowDialog(mf)
+        Return pio.lresult
     End Function
     Public Overrides Function compile(ByVal fname As String) As CompileErr
         Dim p As New Propellent(mf.Handle, True, String.Empty)
@@ -956,7 +970,7 @@ Public Class MExtData
                         If key.array = -1 Then key.array = ci(i)
                         key.boffset = extd.varlen \ 4 + Me.array(key.array).boffset
                         key.type = 0
-                        If array(i).type = 2 Then
+                        If array(key.array).type = 2 Then
                             key.base = 16 : key.type = 2 : key.isframe = True
                         End If
                     Else
@@ -965,7 +979,7 @@ Public Class MExtData
                         ' number of named channels.
                         If key.blength <> 4 Then
                             key.boffset = bi : bi += key.blength \ 4
-                            numCh = Math.Max(j, numCh - key.blength \ 4 - 1)
+                            numCh = Math.Max(j, numCh - (key.blength \ 4 - 1))
                             key.base = -1
                         Else : key.boffset = bi : bi += 1
                         End If
@@ -1015,7 +1029,7 @@ Public Class MExtData
                     Case largeFrame
                         framesamples = 1440
                     Case 4324
-                        mpscope = New propscope
+                        mpscope = TryCast(mf, propscope)
                         framesamples = 1072
                     Case 0
                         framesamples = 0
@@ -1069,9 +1083,9 @@ Public Class MExtData
                     End Select
                 Next
                 mf.Text = mtitle
-                If title > String.Empty Then cfgstring("title") = title : mtitle &= " - " & title
+                If title > String.Empty Then cfgstring("title") = title : mf.Text = mtitle & " - " & title
                 ' Runs last so that every key read above is in place.
-                channelList = get_cfglist("cfg")
+                channelList = cfglist("cfg")
                 tmode = ")=loadSuccess"
             Catch ex As vpex
                 Throw
@@ -1106,7 +1120,7 @@ Public Class MExtData
         tr = CType(Math.Pow(10, Math.Floor(v)), Double) 'true exponent
         If (r > 5.0# * tr) Then
             r = 10.0# * tr : off = 0
-        ElseIf (r > 3.0# * tr) Then
+        ElseIf (r > 2.0# * tr) Then
             r = 5.0# * tr : off = 2
         ElseIf (r > tr) Then
             r = 2.0# * tr : off = 1

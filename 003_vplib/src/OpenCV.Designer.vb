@@ -120,7 +120,7 @@ Partial Public Class OpenCV
         Me.srcPropR.Name = "srcPropR"
         Me.srcPropR.Size = New System.Drawing.Size(66, 17)
         Me.srcPropR.TabIndex = 3
-        Me.srcPropR.Tag = "source"
+        Me.srcPropR.Tag = "1"
         Me.srcPropR.Text = "from file"
         Me.srcPropR.UseVisualStyleBackColor = True
         '
@@ -133,7 +133,7 @@ Partial Public Class OpenCV
         Me.srcWebR.Size = New System.Drawing.Size(69, 17)
         Me.srcWebR.TabIndex = 2
         Me.srcWebR.TabStop = True
-        Me.srcWebR.Tag = "grabcut.avi"
+        Me.srcWebR.Tag = "0"
         Me.srcWebR.Text = "true color"
         Me.srcWebR.UseVisualStyleBackColor = True
         '

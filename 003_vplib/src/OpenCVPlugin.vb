@@ -7,7 +7,7 @@ Imports System.Text
 Imports System.Threading
 
 Public Class OpenCVBgnd
- Inherits ExtData.doer
+ Implements ExtData.doer
  Public mxbx, mxby As Integer
  Public picv(16) As Byte
  Public inV(5), outV(5) As Integer
@@ -49,7 +49,7 @@ Public Class OpenCVBgnd
   licensed = lic
  End Sub
 
- Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer
+ Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer Implements ExtData.doer.dothis
   Select Case x
    Case 0 'close
     t.Abort()
@@ -324,7 +324,7 @@ cnt:
        If lchs Then
         For Each i As extch In lch
          ' Each channel takes a 4-byte slot, e.g. boffset 3 writes at varptr + 12.
-         extd.send(extd.varptr + (i.boffset << 2), outV(ic), 1)
+         extd.send(extd.varptr + (i.boffset << 2), outV(ic), True)
          ic += 1
         Next
        End If

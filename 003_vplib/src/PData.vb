@@ -497,7 +497,7 @@ Public Class PData
         If mpscope.delay > 0 Then
           mpscope.delay -= 1
         ElseIf Not extd.singleshot Then
-          If extd.framegraph.tr.runMode = rct2.rsingle Then extd.singleshot = True
+          If extd.framegraph.tr.runMode = Trigger.runModeE.singleshot Then extd.singleshot = True
           mpscope.getframe(ap1, b, aa)
           Dim t2 As Integer = b(ap1 + extd.qslen) 'clockmode
           propscope.adc2val.hwadjust(t2)
@@ -525,7 +525,7 @@ Public Class PData
         seenT = 0
         ' Copies qslen-40 bytes starting at offset 36.
         copy((ap1 + triggerIdx), extd.qsdata, 0, extd.qslen - mark)
-        If extd.frametriggered AndAlso extd.framegraph.tr.runMode = rct2.rsingle Then
+        If extd.frametriggered AndAlso extd.framegraph.tr.runMode = Trigger.runModeE.singleshot Then
           pio.doStopIO()
           Exit Sub
         End If

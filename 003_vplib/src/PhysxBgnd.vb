@@ -54,7 +54,7 @@ Public Class PFile
     End Sub
 End Class
 Public Class PhysxBgnd
-    Inherits fentanor.ExtData.doer
+    Implements fentanor.ExtData.doer
     'Maintain background state
     Declare Function cv4vpInit Lib "vpphysx.dll" (ByVal mode As Integer, ByVal cfg As IntPtr, ByRef cvD As IntPtr, ByRef output As IntPtr, ByVal frame As IntPtr) As Integer
     Declare Function cv4vpProcess Lib "vpphysx.dll" (ByVal cvD As IntPtr, ByVal frame As IntPtr, ByVal inptr As IntPtr, ByVal outptr As IntPtr) As Integer
@@ -74,14 +74,14 @@ Public Class PhysxBgnd
         t.IsBackground = True
         t.Start()
     End Sub
-    Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer
+    Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer Implements fentanor.ExtData.doer.dothis
         Select Case x
-            Case doaction.STOP
+            Case fentanor.ExtData.does.close
                 t.Abort()
                 t.Join(500)
-            Case doaction.PAUSE
+            Case fentanor.ExtData.does.preconnect
                 pause()
-            Case doaction.RESET
+            Case fentanor.ExtData.does.postconnected
                 FileSystem.Reset()
         End Select
     End Function

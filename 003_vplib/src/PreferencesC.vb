@@ -33,7 +33,7 @@ Public Class PreferencesC
             For Each s As String In folderL.Items
                 temp.Add(s)
             Next
-            My.Settings.otherfirmware = String.Join(vbCrLf, temp.ToArray)
+            My.Settings.otherfirmware = String.Join("|", temp.ToArray)
             ' The count only grows: stored 5 with 3 folders stays 5, and stored 2 with 4 folders
             ' becomes 4.
             My.Settings.firmwaren = Math.Max(My.Settings.firmwaren, temp.Count)

@@ -1,3 +1,4 @@
+Imports fentanor.globals
 Public Class PropDial
 
     ''' <summary>
@@ -8,7 +9,7 @@ Public Class PropDial
         InitializeComponent()
         p.types = types
         p.nam = nam
-        p.cfg = extd.get_cfglist(nam)
+        p.cfg = extd.cfglist(nam)
 
     End Sub
 
@@ -17,7 +18,7 @@ Public Class PropDial
         Me.Controls.Add(p)
         ' The height allows one row beyond RowCount, with 10 pixels of padding per row, capped at
         ' 300. Four rows at font height 13 give 30 + 5 × 23 = 145.
-        Me.Height = 30 + Math.Min(300, (p.DataGridView1.RowCount + 1) * (p.DataGridView1.Font.Height + 10))
+        Me.Height = 30 + Math.Min(300, (p.dg.RowCount + 1) * (p.dg.Font.Height + 10))
         p.Dock = DockStyle.Fill
 
     End Sub

@@ -596,7 +596,7 @@ cktreturn:
         Try
             If extd.mode = 1 AndAlso extd.ch.Count > 0 Then
                 ' Shifting boffset by 2 multiplies it by 4, so a boffset of 3 sends varptr + 12.
-                extd.send(extd.varptr + (extd.lookup(StringTable.GetString(1354189049), True).boffset << 2))
+                extd.send(extd.varptr + (extd.lookup(StringTable.GetString(1354189049), True).boffset << 2), 0)
             End If
             com.Send(-1, 7)
             ' Errors are only traced. The link is still marked disconnected and 0 is returned.

@@ -5,7 +5,7 @@ Partial Public Class propscope
     Inherits System.Windows.Forms.Form
     Implements ExtData.mform
 
-    Private Sub ExternalCardInfoToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExternalCardInfoToolStripMenuItem.Click, Me.FormClosing, Me.DragEnter
+    Private Sub ExternalCardInfoToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExternalCardInfoToolStripMenuItem.Click
         Dim dlg As New psInfo
         Dim l As Integer
         l = cfg.Length
@@ -17,14 +17,14 @@ Partial Public Class propscope
             ss = ss & String.Format("{0:x2}", cfg(i))
             If i Mod 16 = 15 Then ss = ss & vbCrLf
         Next
-        dlg.CodeText.Text = ss
+        dlg.eepromT.Text = ss
         ss = String.Empty
         For i = 128 To 128 + 15
             If cfg(i) > 31 Then
                 ss = ss & Chr(cfg(i))
             End If
         Next
-        dlg.PdatText.Text = ss
+        dlg.cardt.Text = ss
         For i = 0 To 127
             ss = ss & String.Format("{0:x2}", cfg(i))
             If i Mod 16 = 15 Then ss = ss & vbCrLf
@@ -37,21 +37,21 @@ Partial Public Class propscope
             val = BitConverter.ToInt32(CType(cfg, Byte()), i)
             ss = ss & String.Format("{0:d4} :  {1}", val, vbCrLf)
         Next
-        dlg.VarText.Text = ss
+        dlg.calit.Text = ss
         dlg.ShowDialog(Me)
     End Sub
     Sub initverts()
-        setvert(0, mparam.pvert1)	'fd
-        setvert(1, mparam.pvert2)	   'fd
-        extd.framegraph.timescale = mparam.ptime
+        setvert(0, My.Settings.pvert1)	'fd
+        setvert(1, My.Settings.pvert2)	   'fd
+        extd.framegraph.timescale = My.Settings.ptime
     End Sub
     Public Sub setvert(ByVal varp As Integer, ByVal vPerDiv As String)	'fd
         Try
             Dim g As graphV = extd.framegraph
             ' Channels that the graph does not have are ignored.
             If g.ch.Count <= varp Then Exit Sub
-            If varp = 0 Then extd.ch(8).pgain = mparam.pgain1
-            If varp = 1 Then extd.ch(9).pgain = mparam.pgain2
+            If varp = 0 Then extd.ch(8).pgain = My.Settings.pgain1
+            If varp = 1 Then extd.ch(9).pgain = My.Settings.pgain2
             ' Val reads only a leading number, so text that does not start with a number gives 0.
             Dim divider As Double = Val(vPerDiv)
             ' vertExt is keyed on the exact Double ratio, for example 1 V/div with gain 10 gives
@@ -73,9 +73,9 @@ Partial Public Class propscope
         End Try
     End Sub
     Public Sub changegain(ByVal p1 As Double, ByVal p2 As Double)
-        mparam.pgain1 = p1
-        mparam.pgain2 = p2
-        mparam.Save()
+        My.Settings.pgain1 = p1
+        My.Settings.pgain2 = p2
+        My.Settings.Save()
     End Sub
     Public Sub dostream(ByVal pstart As Integer, ByVal b() As Byte, ByVal et As Integer) Implements ExtData.mform.dostream	  'fd
         Dim o As Integer = 36
@@ -192,10 +192,10 @@ Partial Public Class propscope
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub propscope_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DragDrop, MyBase.Load
+    Private Sub propscope_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             mf = Me
-            gtabs = Tabs
+            gtabs = psTabs
             permi = 15
             extd.mtitle = String.Format("{0} {1}.{2}.{3}", My.Application.Info.ProductName, My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
             redL = Image.FromStream(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("vplib.Red.ico"))
@@ -206,13 +206,13 @@ Partial Public Class propscope
             Close()
         End Try
 
-        If mparam.winsize.Width = -1 Then
+        If My.Settings.winsize.Width = -1 Then
             Me.WindowState = FormWindowState.Maximized
         Else
-            Me.Size = mparam.winsize
+            Me.Size = My.Settings.winsize
             ' The restored position is clamped to 0 to 1000 on each axis. A stored width of -1
             ' means the window was maximized.
-            Me.Location = New Point(Math.Min(1000, Math.Max(mparam.winloc.X, 0)), Math.Min(1000, Math.Max(0, mparam.winloc.Y)))
+            Me.Location = New Point(Math.Min(1000, Math.Max(My.Settings.winloc.X, 0)), Math.Min(1000, Math.Max(0, My.Settings.winloc.Y)))
         End If
 
         vlib.Visible = True

@@ -29,7 +29,7 @@ Public Class Propellent
     Private Shared Sub SetSerialSearchMethod(ByVal p0 As UInteger)
     End Sub
     <DllImport("Propellent.dll", EntryPoint:="GetSerialSearchRules", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
-    Private Shared Function GetSerialSearchRules() As StringBuilder
+    Private Shared Function GetSerialSearchRules() As IntPtr
     End Function
     <DllImport("Propellent.dll", EntryPoint:="SetSerialSearchRules", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
     Private Shared Sub SetSerialSearchRules(ByVal p0 As StringBuilder)
@@ -41,7 +41,7 @@ Public Class Propellent
     Private Shared Function GetGUIMode() As GUIMode
     End Function
     <DllImport("Propellent.dll", EntryPoint:="GetLibraryPath", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
-    Private Shared Function GetLibraryPath() As StringBuilder
+    Private Shared Function GetLibraryPath() As IntPtr
     End Function
     <DllImport("Propellent.dll", EntryPoint:="SetLibraryPath", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
     Private Shared Sub SetLibraryPath(ByVal p0 As StringBuilder)
@@ -50,13 +50,13 @@ Public Class Propellent
     Private Shared Sub ShowEditPorts()
     End Sub
     <DllImport("Propellent.dll", EntryPoint:="GetPorts", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
-    Private Shared Function GetPorts(ByVal p0 As Boolean) As StringBuilder
+    Private Shared Function GetPorts(ByVal p0 As Boolean) As IntPtr
     End Function
     <DllImport("Propellent.dll", EntryPoint:="CompileSource", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
     Private Shared Function CompileSource(ByVal p0 As StringBuilder, ByVal p1 As Boolean) As IntPtr
     End Function
     <DllImport("Propellent.dll", EntryPoint:="CompileSourceDocs", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
-    Private Shared Function CompileSourceDocs(ByVal p0 As StringBuilder) As StringBuilder
+    Private Shared Function CompileSourceDocs(ByVal p0 As StringBuilder) As IntPtr
     End Function
     <DllImport("Propellent.dll", EntryPoint:="GetSourceHierarchy", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
     Private Shared Function GetSourceHierarchy() As IntPtr
@@ -192,7 +192,7 @@ Public Class Propellent
     Public Property SerialSearchRules() As String
         Get
             If Not initoK Then Return Nothing
-            Return GetSerialSearchRules.ToString()
+            Return Marshal.PtrToStringAnsi(GetSerialSearchRules())
         End Get
         Set(ByVal value As String)
             If Not initoK Then Return
@@ -204,7 +204,7 @@ Public Class Propellent
     Public Property LibraryPath() As String
         Get
             If Not initoK Then Return Nothing
-            Return GetLibraryPath.ToString()
+            Return Marshal.PtrToStringAnsi(GetLibraryPath())
         End Get
         Set(ByVal value As String)
             If Not initoK Then Return
@@ -255,7 +255,7 @@ Public Class Propellent
 
     Public Function GetComPorts(ByVal Scannable As Boolean) As String
         If Not initoK Then Return Nothing
-        Return GetPorts(Scannable).ToString
+        Return Marshal.PtrToStringAnsi(GetPorts(Scannable))
     End Function
 
 
@@ -263,7 +263,8 @@ Public Class Propellent
         Dim Pc As StringBuilder
         If Not initoK Then Return Nothing
         Pc = New StringBuilder(Filename)
-        Return CompileSourceDocs(Pc)
+        Dim docs As String = Marshal.PtrToStringAnsi(CompileSourceDocs(Pc))
+        Return If(docs Is Nothing, Nothing, New StringBuilder(docs))
     End Function
 
 
@@ -290,7 +291,7 @@ Public Class Propellent
             Do
                 a = Marshal.PtrToStringAnsi(Pc)
                 ' Steps past the string and its terminator. This assumes one byte per character.
-                Pc = CType(Pc.ToInt32 + a.Length + 1, IntPtr)
+                Pc = CType(Pc.ToInt64 + a.Length + 1, IntPtr)
                 If a = String.Empty Then Exit Do
                 Dim pmyNode As New TreeNode
                 ' Keeps the text after the last backslash and drops the last five characters. With
@@ -352,10 +353,9 @@ Public Class Propellent
         If Not initoK Then Return psv
         Pc = GetPropellerVersion()
         s = Marshal.PtrToStringAnsi(Pc)
-        ' The pattern needs "Port", whitespace, the port number, some non-digits, the version and
-        ' one more character. For "Port 3 v12" the last digit goes to the final group, giving port
-        ' 3 and version 1. "Port 3 v1" does not match, so both fields stay -1.
-        m = Regex.Match(s, "Port\s+(\d[0-9]*)\D+(\d[0-9]*)(.)")
+        ' The pattern needs "Port", whitespace, the port number, some non-digits and the version,
+        ' so "Port 3 v12" gives port 3 and version 12.
+        m = Regex.Match(s, "Port\s+(\d[0-9]*)\D+(\d[0-9]*)(.?)")
         If m.Success Then
             psv.ComPort = vali(m.Groups(1).ToString)
             psv.PropVerson = vali(m.Groups(2).ToString)

@@ -36,15 +36,15 @@ Public Class Reg
     ''' code before checking, so they are saved even when registration fails.
     ''' </summary>
     Private Sub Cancel_Button_Click()
-        ax.codeReg = Me.codeT.Text
-        ax.emailReg = Me.emailT.Text
+        My.Settings.codeReg = Me.codeT.Text
+        My.Settings.emailReg = Me.emailT.Text
         ' An empty code skips this. A code starting with t or T shows the trial message.
         If Me.codeT.Text.Length > 0 Then
             If Me.codeT.Text.ToLower.Chars(0) = "t" Then
                 fentanor.globals.extd.msg(String.Format("Trial code: {0}", fentanor.globals.extd.weburl))
             End If
         End If
-        ax.Save()
+        My.Settings.Save()
         If Register.amIregistered() Then
             MsgBox("Registration successful.  The program will now start.")
             Me.Close()

@@ -1,5 +1,7 @@
 Imports fentanor.globals
 Public Class TriggerWait
+    ' The text shown in L1, set by whoever shows the dialog.
+    Public trigStr As String = String.Empty
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         pio.doStopIO()
         Me.Close()

@@ -163,7 +163,7 @@ Public Class WidgetBgnd
 
 
     Public Function setformfile(ByVal varp As Integer, ByVal v As String) As Boolean
-        If mpscope.geneditD Is Nothing Then mpscope.geneditD = New genEdit(DirectCast(DirectCast(extd.obj, Dictionary(Of String, Object))("initg"), generator))
+        If mpscope.geneditD Is Nothing Then mpscope.geneditD = New genEdit(DirectCast(DirectCast(extd.obj, Dictionary(Of String, Object))("gen"), generator))
         extd.sendStrToCh(extd.lookup("[dbuser].[file]", True), "addfile.vmg")
         mpscope.geneditD.Show()
         mpscope.geneditD.Focus()
@@ -406,7 +406,7 @@ Public Class WidgetBgnd
             Tracer("MOve" + ex.Message, 0)
         End Try
 
-        If extd.mode = sigtype.norm Then extd.showtrig = (TypeOf extd.hovctrl Is scrollerV AndAlso extd.hovmode = 1) OrElse (TypeOf extd.hovctrl Is dsoV AndAlso (extd.hovmode = 20 Or extd.hovmode = 21))
+        If extd.mode = vpMode.amFrame Then extd.showtrig = (TypeOf extd.hovctrl Is scrollerV AndAlso extd.hovmode = 1) OrElse (TypeOf extd.hovctrl Is dsoV AndAlso (extd.hovmode = 20 Or extd.hovmode = 21))
 
     End Sub
 
@@ -454,6 +454,28 @@ Public Class WidgetBgnd
             loadwidget(xml)
 
     End Sub
+    ''' <summary>
+    ''' Builds the widget tree from a view document whose root element holds all widgets; the
+    ''' root's rectangle is the design size (ps).
+    ''' </summary>
+    Public Sub loadwidget(ByVal xml As xmldocument2)
+        Dim root As xmlelement2 = CType(xml.DocumentElement, xmlelement2)
+        If widgets IsNot Nothing Then widgets._del()
+        widgets = newvisc(Nothing, root.Name)
+        widgets.fromXML(root, Nothing, Nothing, True)
+        If Not widgets.relR.IsEmpty Then ps = Size.Round(widgets.relR.Size)
+        extd.bigr = True
+    End Sub
+    ''' <summary>
+    ''' Lays the widgets out again over a client area of size s.
+    ''' </summary>
+    Public Sub resizeP(ByVal s As Size, ByVal recurse As Boolean)
+        extd.scrr = New Rectangle(Point.Empty, s)
+        If widgets Is Nothing Then Exit Sub
+        widgets._ToScreen(extd.scrr, recurse)
+        extd.bigr = True
+        Refresh()
+    End Sub
 
     Private Sub oncprop(ByVal p As Properties)
         If extd.curctrl Is Nothing Then Exit Sub
@@ -487,7 +509,7 @@ Public Class WidgetBgnd
     ''' Depth first: focuses the first textV in child order and stops there.
     ''' </summary>
     Public Function dofocus(ByVal w As wc) As Boolean
-        If w.type = "textV" Then
+        If TypeOf w Is textV Then
             DirectCast(w, textV).tt.Select()
             Return True
         Else

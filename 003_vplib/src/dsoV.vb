@@ -57,7 +57,7 @@ Public Class dsoV : Inherits baseGraphV
                 If .tr.runMode > 0 Then
                     ' In XY mode the trigger value is used as is; otherwise it passes through the
                     ' channel's div, the same way drawtrigger places the marker.
-                    ht = valToScrY(.tr.source, If(extd.mode = opmode.XYmode, .tr.value, .tr.ch.ext.div(.tr.value)))
+                    ht = valToScrY(.tr.source, If(extd.mode = vpMode.amFrame, .tr.value, .tr.ch.ext.div(.tr.value)))
                     If Math.Abs(p.Y - ht) < 10 Then   ' Trigger Line
                         tn = 21
                     End If
@@ -143,7 +143,7 @@ Public Class dsoV : Inherits baseGraphV
                 ' The click Y becomes a value of the trigger source. Outside XY mode it is
                 ' converted with ext.mul, whereas drawing uses ext.div.
                 d = scrYToVal(mygraph.tr.source, p.Y)
-                If extd.mode <> opmode.XYmode Then
+                If extd.mode <> vpMode.amFrame Then
                     d = mygraph.tr.ch.ext.mul(d)
                 End If
                 mygraph.tr.doDSOClick(d)
@@ -175,7 +175,7 @@ Public Class dsoV : Inherits baseGraphV
                 ' delta.
                 If difs.Height <> 0 Then
                     d = scaleScrToVal(mygraph.tr.source, difs.Height)
-                    If extd.mode <> opmode.XYmode Then
+                    If extd.mode <> vpMode.amFrame Then
                         d = mygraph.tr.ch.ext.mul(d)
                     End If
                     mygraph.tr.doDSODrag(d)
@@ -413,7 +413,7 @@ Public Class dsoV : Inherits baseGraphV
                 XX = scrR.X
                 ' Returns when the trigger channel's name is not in the graph.
                 If mygraph.lookupint(.ch.ext.name) = -1 Then Return
-                If extd.mode = opmode.XYmode Then
+                If extd.mode = vpMode.amFrame Then
                     ty = CInt(valToScrY(.source, .value))
                 Else
                     ty = CInt(valToScrY(.source, .ch.ext.div(.value)))

@@ -42,12 +42,12 @@ Public Class editorV : Inherits wc
 
     Public Overrides Function _tocfg(ByVal name As String) As String
         ' The channel list is stored through extd, not in the returned string.
-        extd.set_cfglist(e3, editList)
+        extd.cfglist(e3) = editList
         Return Nothing
     End Function
 
     Public Overrides Sub _frcfg(ByVal s As Dictionary(Of String, String))
-        editList = extd.get_cfglist(Me.name)
+        editList = extd.cfglist(e3)
         _ToScreen(extd.scrr, True)
     End Sub
     Public Overrides Sub _fromXML(ByVal elem As xmlelement2)

@@ -1,10 +1,10 @@
 Public Class extra
-    Inherits fentanor.ExtData.doer
+    Implements fentanor.ExtData.doer
     Public overview As List(Of Integer) = New List(Of Integer)
     ''' <summary>
     ''' Only get_overview does anything; the result is always 0.
     ''' </summary>
-    Public Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer
+    Public Function dothis(ByVal x As Integer, Optional ByVal y As Object = Nothing) As Integer Implements fentanor.ExtData.doer.dothis
         Select Case x
             Case fentanor.ExtData.doer.actions.use_default
             Case fentanor.ExtData.doer.actions.use_last
@@ -13,7 +13,7 @@ Public Class extra
                 ' Rebuilt, not appended, on each call.
                 overview.Clear()
                 If fentanor.globals.extd.cfg.ContainsKey("namedetail") Then
-                    Dim st As String = fentanor.globals.extd.get_cfgstring("namedetail")
+                    Dim st As String = fentanor.globals.extd.cfgstring("namedetail")
                     Dim trm As String = String.Empty
                     Dim m As Dictionary(Of String, String) = fentanor.globals.parsenamedetail(st, trm)
                     ' Throws if the parsed detail lacks an "order" entry.

@@ -34,13 +34,13 @@ Public Class fileio
             ' A failing .vph add-on is swallowed so the remaining arguments are still handled.
             If sall(i).EndsWith(".vph") Then
                 Try
-                    addNewComp(sall(i))
+                    Plugins.addNewComp(sall(i))
                 Catch ex As Exception
                 End Try
             Else
                 ' Every other argument overwrites spinFname, so with several file arguments the
                 ' last one wins.
-                ax().spinFname = sall(i)
+                My.Settings.spinFname = sall(i)
                 doedit = True
             End If
         Next
@@ -163,7 +163,7 @@ Public Class fileio
         Dim sw As StreamWriter = Nothing
         Try
             sw = New StreamWriter(f)
-            sw.Write(getcfgtext("Config from Alvevan Player version 4.2"))
+            sw.Write(getcfgtext())
             sw.Close()
         Catch se As vpex
             If Not sw Is Nothing Then
@@ -255,15 +255,16 @@ Public Class fileio
             Dim tempout As Integer
             Dim sinbyte() As String
             Dim valhan As Integer
+            Dim coff As Integer = If(sp <> vbTab, 2, 1)
             valhan = 0
             While Not sr.EndOfStream
                 s = sr.ReadLine
                 sinbyte = s.Split(sp)
                 For nowCh = 0 To extd.numCh - 1
-                    ' Column 0 is skipped and channel n reads column n+1. On a short row, tempout
-                    ' keeps the previous channel's value.
-                    If UBound(sinbyte, 1) > nowCh Then
-                        tempout = CInt(extd.ch(nowCh).mul(Val(sinbyte(nowCh + 1))))
+                    ' The time column (and in comma files the sample column before it) is skipped.
+                    ' On a short row, tempout keeps the previous channel's value.
+                    If UBound(sinbyte, 1) >= nowCh + coff Then
+                        tempout = CInt(extd.ch(nowCh).mul(Val(sinbyte(nowCh + coff))))
                     End If
 
 
@@ -305,7 +306,7 @@ Public Class fileio
             If newfile Then
                 sw = New StreamWriter(fileName)
                 If extd.mode = 0 Then
-                    sw.Write(getcfgtext("Config from Alvevan Player version 4.2"))
+                    sw.Write(getcfgtext())
                 End If
                 ' This marker is what readCfgFile and opencsv stop at when reading the file back.
                 sw.WriteLine("date,time")
@@ -402,7 +403,7 @@ Public Class fileio
 
                     ' Every inc-th packet is written, so the value index advances by inc packets
                     ' per row.
-                    inc = ax().sampleI
+                    inc = My.Settings.sampleI
                     skipsp = inc * extd.intspacket
 
                     ' Rows run from the previous end (savealll) up to nowintidx. savealll then
@@ -422,15 +423,15 @@ Public Class fileio
                             sw.Write("{0}{1}", i, sp)
                         End If
 
-                        sw.Write("{0}{1}", CInt(nowtime), sp)
+                        sw.Write("{0}", CInt(nowtime))
 
                         For n = 0 To g.numch - 1
                             ' Frame channels are written raw, and the other channels go through
                             ' div.
                             If g.ch(n).ext.isframe Then
-                                sw.Write("{0}{1}", sp, extd.vals(lastint + n))
+                                sw.Write("{0}{1}", sp, extd.vals(lastint + g.ch(n).ext.boffset))
                             Else
-                                sw.Write("{0}{1}", sp, g.ch(n).ext.div(extd.vals(lastint + n)))
+                                sw.Write("{0}{1}", sp, g.ch(n).ext.div(extd.vals(lastint + g.ch(n).ext.boffset)))
                             End If
                         Next
                         sw.WriteLine()
@@ -493,7 +494,7 @@ Public Class fileio
             out.AppendFormat("{0}", i - g.leftx)
 
             For Each c In g.ch
-                out.AppendFormat("{0}", CInt(c.forx(i) * 1000) / 1000)
+                out.AppendFormat(vbTab & "{0}", CInt(c.forx(i) * 1000) / 1000)
             Next
             out.AppendLine()
         Next
@@ -568,7 +569,7 @@ Public Class fileio
                 ReDim regB(20)
                 regR.Read(regB, 0, 20)
                 Buffer.BlockCopy(regB, 0, h, 0, 20)
-                If h(2) <> 1 And h(3) <> 0 And h(4) < 1000 Then
+                If h(2) <> 1 Or h(3) <> 0 Or h(4) >= 1000 Then
                     Throw New Exception("Not a matlab file")
                 End If
                 ' The name bytes include a trailing zero, which is dropped from varName.
@@ -680,12 +681,12 @@ Public Class fileio
                 With extd
                     For chS = 0 To .numCh - 1
                         jm(regW, .ch(chS).name, numInts, matfmt.msingle)
-                        ch = chS
+                        ch = .ch(chS).boffset
                         For i = 1 To numInts
                             ' Dividing by 1000 undoes the scaling that openmat applies.
                             sss = extd.vals(ch) / 1000
                             regW.Write(sss)
-                            ch += .numCh
+                            ch += .intspacket
                         Next
                     Next
                 End With
@@ -710,7 +711,7 @@ Public Class fileio
                     For chS = 0 To .numch - 1
                         jm(regW, .ch(chS).ext.name, numInts, matfmt.msingle)
                         For i = 1 To numInts
-                            regW.Write(CSng(.ch(chS).forx(ch)))
+                            regW.Write(CSng(.ch(chS).forx(.leftx + i - 1)))
                         Next
                     Next
                 End With

@@ -29,8 +29,8 @@ Partial Public Class m1
             fentanor.globals.extd.mainform = Me
             mf = Me
             mfvp = Me
-            gtabs = TabControl1
-            AddHandler TabControl1.Resize, AddressOf TabPage_Resize
+            gtabs = vpTabs
+            AddHandler vpTabs.Resize, AddressOf TabPage_Resize
             Globals.permi = 15
             fentanor.globals.extd.mtitle = String.Format(My.Resources.FStr_fwviewer42, My.Application.Info.ProductName, My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
             'note this is reversed
@@ -40,10 +40,10 @@ Partial Public Class m1
             ' without a cross-thread exception.
             Control.CheckForIllegalCrossThreadCalls = False
             'init the first view viewport
-            wel = New WelViewPort(TabControl1.Size, 1)
-            TabControl1.Controls.Add(wel)
+            wel = New WelViewPort(vpTabs.Size, 1)
+            vpTabs.Controls.Add(wel)
             mf.Text = fentanor.globals.extd.mtitle
-            TabControl1.Tag = My.Resources.FStr_tabcontroldesc
+            vpTabs.Tag = My.Resources.FStr_tabcontroldesc
             wel.Dock = DockStyle.Fill
         Catch ex As Exception
             fentanor.globals.extd.errmsg(ex, My.Resources.FStr_Fatal_Error_Cannot_initialize_visulink__lateDot)
@@ -100,7 +100,7 @@ Partial Public Class m1
         Globals.redrawThread.Start()
     End Sub
 
-    Public Sub PicRedraw()
+    Public Sub PicRedraw() Implements fentanor.ExtData.mform.PicRedraw
         Try
             'things only done once at entry
             Try
@@ -111,7 +111,7 @@ Partial Public Class m1
                 If Not wel Is Nothing Then
                     ' The margin is taken only once wel exists, as the size difference between the
                     ' tab control and its first viewport.
-                    tabmargin = TabControl1.Size - wel.Size
+                    tabmargin = vpTabs.Size - wel.Size
                 End If
 
             Catch ex As Exception
@@ -123,7 +123,7 @@ Partial Public Class m1
                 doedit = False
             Else
                 If fentanor.globals.extd.mode = 0 Then 'this needs to be cleared on closedown and editor restart   
-                    CType(TabControl1.SelectedTab.Controls(0), fentanor.basetab).enterTab()
+                    CType(vpTabs.SelectedTab.Controls(0), fentanor.basetab).enterTab()
                 End If
             End If
 
@@ -250,7 +250,7 @@ Partial Public Class m1
                 .Parent = ntab
                 .regButtons(New ToolStripItem() {tsButton1, tsButton2, tsButton3, trigmsg, tlabel, tsButton6})
                 .Dock = DockStyle.Fill
-                TabControl1.Controls.Add(ntab)
+                vpTabs.Controls.Add(ntab)
                 Dim menus = nctrl.getMenu()
                 For Each key As String In menus.Keys
                     For Each mitem As ToolStripMenuItem In menus(key)
@@ -283,7 +283,7 @@ Partial Public Class m1
         End With
     End Sub
 
-    Public Function dothis(ByVal x As Integer) As Integer
+    Public Function dothis(ByVal x As Integer) As Integer Implements fentanor.ExtData.mform.dothis
         ' The thousands part is the command and the remainder is its argument, so 1005 switches to
         ' tab 5.
         Dim cmd = x \ 1000
@@ -293,12 +293,12 @@ Partial Public Class m1
     End Function
 
     Private Sub TabControl1_Selected(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TabControlEventArgs)
-        switchTo(TabControl1.SelectedIndex)
+        switchTo(vpTabs.SelectedIndex)
     End Sub
 
     Private Sub m1_DragDrop(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.DragDrop
-        If CStr(TabControl1.SelectedTab.Tag) = My.Resources.FStr_tabcontroldesc Then
-            CType(TabControl1.SelectedTab.Controls(0), fentanor.basetab).enterTab()
+        If CStr(vpTabs.SelectedTab.Tag) = My.Resources.FStr_tabcontroldesc Then
+            CType(vpTabs.SelectedTab.Controls(0), fentanor.basetab).enterTab()
         End If
     End Sub
 
@@ -400,7 +400,7 @@ Partial Public Class m1
             pio.doStopIO()
             Tracer("", 0)
             If mf IsNot Nothing Then
-                For Each tp As TabPage In TabControl1.TabPages
+                For Each tp As TabPage In vpTabs.TabPages
                     If CStr(tp.Tag) = My.Resources.FStr_tabcontroldesc Then
                         Try
                             ' Errors from one tab are ignored so that the remaining tabs still get

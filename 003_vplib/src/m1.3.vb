@@ -21,7 +21,7 @@ Partial Public Class m1
     End Sub
 
     Private Sub activate(ByVal a As Object, ByVal b As System.EventArgs) Handles Me.Activated
-        ToolTip1.Active = True
+        ToolTip.Active = True
         extd.indrag = Nothing
         extd.inactive = False
         Me.Invoke(New doUIThread(AddressOf sendactivate), New Object() {ExtData.does.activate})
@@ -36,7 +36,7 @@ Partial Public Class m1
         End If
         ' Reconnecting only matters when the setting to disconnect while inactive is on,
         ' matching deactivate.
-        If (ab.ax.disconnectInactiveC = False) Then Return
+        If (My.Settings.disconnectInactiveC = False) Then Return
         If (wasConnected = True) Then
             extd.connectProp(False)
         End If
@@ -46,16 +46,16 @@ Partial Public Class m1
     ''' Records wasConnected before IO is stopped, so that activate can reconnect only if a link
     ''' was open.
     ''' </summary>
-    Private Sub deactivate(ByVal a As Object, ByVal b As System.EventArgs) Handles Me.Deactivate
-        Me.Invoke(New doUIThread(AddressOf sendactivate), New Object() {ExtData.does.deactivate})
+    Private Sub deactivate(ByVal a As Object, ByVal b As System.EventArgs) Handles MyBase.Deactivate
+        Me.Invoke(New doUIThread(AddressOf sendactivate), New Object() {ExtData.does.deactivated})
         ' While a dialog of this form is open, inmsg is True and losing focus to it must not
         ' drop the link.
         If inmsg Then
             Return
         End If
-        ToolTip1.Active = False
+        ToolTip.Active = False
         extd.inactive = True
-        If (ab.ax.disconnectInactiveC = False) Then Return
+        If (My.Settings.disconnectInactiveC = False) Then Return
         wasConnected = extd.connected
         pio.doStopIO()
 
@@ -66,7 +66,7 @@ Partial Public Class m1
         Try
             ' Every tick after the first runs at 3 seconds. Errors are swallowed so one failed
             ' frame update does not stop the timer.
-            tmr.Interval = 3000
+            UpdateFrame.Interval = 3000
             extd.updateFrame()
         Catch ex As System.Exception
 
@@ -79,14 +79,14 @@ Partial Public Class m1
             b.Effect = DragDropEffects.Copy
             ' The 3D border marks the current tab as the drop target while files are dragged
             ' over it.
-            TabControl1.TabPages(TabControl1.SelectedIndex).BorderStyle = BorderStyle.Fixed3D
+            vpTabs.TabPages(vpTabs.SelectedIndex).BorderStyle = BorderStyle.Fixed3D
         Else
             b.Effect = DragDropEffects.None
         End If
     End Sub
 
     Private Sub DragLeave1(ByVal a As System.Object, ByVal b As System.EventArgs) Handles Me.DragLeave
-        TabControl1.TabPages(TabControl1.SelectedIndex).BorderStyle = BorderStyle.None
+        vpTabs.TabPages(vpTabs.SelectedIndex).BorderStyle = BorderStyle.None
     End Sub
 
     Private Sub DragDrop1(ByVal a As System.Object, ByVal b As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
@@ -130,7 +130,7 @@ Partial Public Class m1
         Else
             MsgBox("Found port at COM" + CStr(v.ComPort))
             ' Stored as lowercase "com" plus the number, for example "com3".
-            ab.ax.port = "com" + CStr(v.ComPort)
+            My.Settings.port = "com" + CStr(v.ComPort)
         End If
         pd.Dispose()
 
@@ -143,7 +143,7 @@ Partial Public Class m1
 
     Private Sub gotoapp(ByVal a As Object, ByVal b As System.EventArgs)
         Dim st As String
-        st = langstr(str0)
+        st = str0
         ' The first format slot gets an empty string and the next three get major, minor and
         ' build.
         Dim vs As String = String.Format(st, String.Empty, My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
@@ -177,15 +177,17 @@ Partial Public Class m1
     End Sub
 
     Private Sub editmode(ByVal a As Object, ByVal b As System.EventArgs)
-        changeeditmode(EditModeToolStripMenuItem.Checked)
+        changeeditmode(DesignerModeToolStripMenuItem.Checked)
     End Sub
+    ' Width of the widget library panel while editing.
+    Private editwidth As Integer = 200
     Public Sub changeeditmode(ByVal ns As Boolean)
         extd.editing = ns
-        EditModeToolStripMenuItem.Checked = ns
+        DesignerModeToolStripMenuItem.Checked = ns
         ' The widget context menu and the editor panel exist only in edit mode. A splitter
         ' distance of 0 hides the panel.
         If (extd.editing) Then
-            If (gr IsNot Nothing) Then gr.ContextMenuStrip = gr.ContextMenuStrip1
+            If (gr IsNot Nothing) Then gr.ContextMenuStrip = gr.rightclick
             SplitContainer1.SplitterDistance = editwidth
         Else
             If (gr IsNot Nothing) Then gr.ContextMenuStrip = Nothing
@@ -201,7 +203,7 @@ Partial Public Class m1
 
     Public Sub fullscreen()
         Dim oldeditmode As Boolean
-        Dim tp As TabPage = TabControl1.SelectedTab
+        Dim tp As TabPage = vpTabs.SelectedTab
 
         Try
             ' A graphic tab only maximizes the window and is not moved into the full-screen
@@ -224,7 +226,7 @@ Partial Public Class m1
             ' Blocks until the full-screen window closes.
             vfs.ShowDialog(Me)
         Catch ex As Exception
-            extd.msg(langstr(str1861) + ex.Message)
+            extd.msg(str1861 + ex.Message)
         End Try
         ' Runs even if the full-screen step failed, so the graphic always goes back to its tab
         ' and edit mode, inmsg and visibility are restored. If the failure came before
@@ -286,11 +288,11 @@ Partial Public Class m1
     End Sub
 
     Private Sub dontest(ByVal a As Object, b As System.EventArgs)
-        doSavedial(False)
+        fileio.doSavedial(False)
     End Sub
 
     Private Sub savedial_c(ByVal a As Object, b As System.EventArgs)
-        doSavedial(True)
+        fileio.doSavedial(True)
     End Sub
 
     ''' <summary>
@@ -394,11 +396,11 @@ Partial Public Class m1
 
     Private Sub closetab(ByVal a As Object, ByVal b As System.EventArgs)
         ' A graphic tab handles its own close through its menu.
-        If TabControl1.SelectedTab.Tag = "gr" Then
+        If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str4)
             Return
         End If
-        TabControl1.SelectedTab.Dispose()
+        vpTabs.SelectedTab.Dispose()
         firstView()
     End Sub
 
@@ -410,19 +412,19 @@ Partial Public Class m1
 
     Private Sub doMenu(ByVal s As String)
         ' Relies on tab 1 holding a basetab as its first control.
-        TabControl1.SelectedIndex = 1
-        CType(TabControl1.TabPages(1).Controls(0), basetab).doMenu(s)
+        vpTabs.SelectedIndex = 1
+        CType(vpTabs.TabPages(1).Controls(0), basetab).doMenu(s)
     End Sub
     Private Sub newtabdaba(ByVal a As Object, ByVal b As System.EventArgs)
 
-        If TabControl1.SelectedTab.Tag = "gr" Then
+        If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str5)
             Return
         End If
         Dim nt As New newtab
         If (nt.ShowDialog(Me) <> DialogResult.OK) Then Return
         ' The file name comes from str6 with the typed name, placed in extd.visdir.
-        Dim cf As String = pcmb(extd.visdir, String.Format(str6, nt.TextBox1.Text))
+        Dim cf As String = pcmb(extd.visdir, String.Format(str6, nt.widgetDir.Text))
         If gr Is Nothing Then
             extd.msg(str7)
             Return
@@ -430,11 +432,11 @@ Partial Public Class m1
         gr.save(cf)
         Globals.addTab(cf)
         ' The tab just added is last, so it becomes the selected one.
-        TabControl1.SelectedIndex = TabControl1.TabCount - 1
+        vpTabs.SelectedIndex = vpTabs.TabCount - 1
     End Sub
 
     Private Sub savfile(ByVal a As Object, ByVal b As System.EventArgs)
-        If TabControl1.SelectedTab.Tag = "gr" Then
+        If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str8)
             Return
         End If
@@ -447,7 +449,7 @@ Partial Public Class m1
     End Sub
 
     Private Sub saveFile1(sender As Object, e As EventArgs)
-        If TabControl1.SelectedTab.Tag = "gr" Then
+        If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str8)
             Return
         End If
@@ -490,14 +492,29 @@ Partial Public Class m1
         chm.Focus()
     End Sub
 
-    Public Sub poke(ByVal item As String, ByVal valu As String)
+    Public Sub poke(ByVal item As String, ByVal valu As String) Implements fentanor.ExtData.mform.poke
     End Sub
 
-    Public Function request(ByVal item As String) As String
+    Public Function request(ByVal item As String) As String Implements fentanor.ExtData.mform.request
         Return String.Empty
     End Function
 
-    Public Function setv(ByVal varp As Integer, ByVal v As Double) As Boolean
+    Public Function setv(ByVal varp As Integer, ByVal v As Double) As Boolean Implements fentanor.ExtData.mform.setv
+    End Function
+
+    Public Sub dostream(ByVal pstart As Integer, ByVal b() As Byte, ByVal et As Integer) Implements fentanor.ExtData.mform.dostream
+    End Sub
+
+    Public Sub getframe(ByVal pstart As Integer, ByVal b() As Byte, ByVal et As Integer) Implements fentanor.ExtData.mform.getframe
+    End Sub
+
+    Public Sub startprop(ByVal i As Object) Implements fentanor.ExtData.mform.startprop
+    End Sub
+
+    Public Sub doeeprom(ByVal s As String) Implements fentanor.ExtData.mform.doeeprom
+    End Sub
+
+    Public Function loadfw() As Integer Implements fentanor.ExtData.mform.loadfw
     End Function
 
     Private Sub propRevision(ByVal a As Object, b As System.EventArgs)

@@ -20,6 +20,24 @@ Partial Class m1
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
+    'Nothing opens m1: only its main containers and the parts activate and changeeditmode touch; no menus, tool strips or wiring.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Me.MenuStrip1 = New System.Windows.Forms.MenuStrip
+        Me.SplitContainer1 = New System.Windows.Forms.SplitContainer
+        Me.vpTabs = New System.Windows.Forms.TabControl
+        Me.ToolTip = New System.Windows.Forms.ToolTip(Me.components)
+        Me.UpdateFrame = New System.Windows.Forms.Timer(Me.components)
+        Me.DesignerModeToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.vpTabs.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitContainer1.Panel2.Controls.Add(Me.vpTabs)
+        Me.Controls.Add(Me.SplitContainer1)
+        Me.Controls.Add(Me.MenuStrip1)
+        Me.MainMenuStrip = Me.MenuStrip1
+    End Sub
+
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
     Friend WithEvents TableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents Label4 As System.Windows.Forms.Label

@@ -52,10 +52,10 @@ Partial Public Class m1
 
     Friend WithEvents mx As System.Windows.Forms.Label
     ''' <summary>
-    ''' The brackets are needed because a bare My resolves to the My namespace instead of this
-    ''' field.
+    ''' Not named My: a field of that name would hide the My namespace (My.Settings,
+    ''' My.Resources) everywhere in this class.
     ''' </summary>
-    Friend WithEvents [my] As System.Windows.Forms.Label
+    Friend WithEvents my_ As System.Windows.Forms.Label
     Friend WithEvents mz As System.Windows.Forms.Label
     Friend WithEvents na As System.Windows.Forms.SplitContainer
 

@@ -74,6 +74,8 @@ End Class
 ''' </summary>
 Public Class tabPageV
     Inherits wc
+    ' A hidden name, declared here so that it hides the WinForms TabPage only in this widget.
+    Private Const tabpage As String = "tabpage"
     Public Sub New()
         MyBase.New(avp, tabpage, String.Empty, True, False)
     End Sub

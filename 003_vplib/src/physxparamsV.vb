@@ -19,7 +19,7 @@ Public Class physxparamsV
         ' The background object is created only when the pins widget reads its settings; until
         ' then the status text stays as it is.
         If Not fentanor.globals.extd.obj.ContainsKey(physx_config) Then Return
-        vpanel.outtext.Text = CType(fentanor.globals.extd.obj(physx_config), PhysxBgnd).status
+        vpanel.statusL.Text = CType(fentanor.globals.extd.obj(physx_config), PhysxBgnd).status
 
     End Sub
 

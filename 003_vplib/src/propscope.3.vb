@@ -208,13 +208,13 @@ Partial Public Class propscope
                 For Each mname As String In allmenus.Keys
                     For Each m As ToolStripMenuItem In allmenus(mname)
                         ' only copy in new menu items for now, not adding on to old ones
-                        If menu.Items.ContainsKey(mname) Then
+                        If MenuStrip1.Items.ContainsKey(mname) Then
                             ' Items are gathered first because adding a ToolStripItem to another
                             ' collection removes it from m.DropDownItems, which is being
                             ' enumerated.
                             Dim newit As New List(Of ToolStripItem)
                             Dim prev As ToolStripMenuItem
-                            prev = CType(menu.Items(mname), ToolStripMenuItem)
+                            prev = CType(MenuStrip1.Items(mname), ToolStripMenuItem)
                             For Each item As ToolStripItem In m.DropDownItems
                                 ' Only drop-down items whose Name is not already present are
                                 ' merged into an existing top-level menu.
@@ -228,17 +228,17 @@ Partial Public Class propscope
                         m.Name = mname
                         ' New top-level menus go before the last item, which stays at the end of
                         ' the bar.
-                        menu.Items.Insert(menu.Items.Count - 1, m)
+                        MenuStrip1.Items.Insert(MenuStrip1.Items.Count - 1, m)
                     Next
                 Next
                 .Dock = DockStyle.Fill
-                tabc.Controls.Add(ntab)
+                psTabs.Controls.Add(ntab)
             End If
         End With
     End Sub
 
-    Private Sub tabc_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TabControlEventArgs)
-        Globals.switchTo(tabc.SelectedIndex)
+    Private Sub tabc_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TabControlEventArgs) Handles psTabs.Selected
+        Globals.switchTo(psTabs.SelectedIndex)
     End Sub
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
         Try
@@ -297,7 +297,7 @@ Partial Public Class propscope
             extd.errmsg(ex, "in processcmdkey")
         End Try
     End Function
-    Sub newpacket(ByVal x As Integer)
+    Sub newpacket(ByVal x As Integer) Implements fentanor.ExtData.mform.newpacket
         ' Counts packets since the last refresh; x is not used.
         npacket = npacket + 1
     End Sub
@@ -328,13 +328,13 @@ Partial Public Class propscope
             My.Settings.cfgstr = Join(extd.cfgstr, "|")
             My.Settings.spinFname = extd.justfn(extd.selfile)
             My.Settings.winloc = Me.Location
-            My.Settings.pvert1 = extd.data("vert1").ToString
-            My.Settings.pvert2 = extd.data("vert2").ToString
+            My.Settings.pvert1 = extd.data("vert0").ToString
+            My.Settings.pvert2 = extd.data("vert1").ToString
             My.Settings.ptime = extd.framegraph.timescale
             My.Settings.Save()
             Globals.Tracer("start close", 0)
             If Not mf Is Nothing Then
-                For Each t In tabc.TabPages
+                For Each t In psTabs.TabPages
                     If CStr(t.Tag) = "1" Then
                         ' A failing closeTab is ignored so the remaining plugin tabs still close.
                         Try
@@ -354,10 +354,10 @@ Partial Public Class propscope
     Private Sub propscope_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         extd.inactive = False
         extd.indrag = Nothing
-        tabc.Active = True
+        ToolTip.Active = True
         If extd.firsttime Then Exit Sub
 
-        Globals.sendactivate(does.retake)
+        Globals.sendactivate(does.activate)
         If Me.WindowState = FormWindowState.Minimized Then
             WindowState = FormWindowState.Normal
         End If
@@ -374,24 +374,24 @@ Partial Public Class propscope
         End If
     End Sub
     Private Sub propscope_Deactivate(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Deactivate
-        Invoke(New Globals.doUIThread(AddressOf Globals.sendactivate), does.releaser)
+        Invoke(New Globals.doUIThread(AddressOf Globals.sendactivate), does.deactivated)
         ' While a dialog of this form is open, the tab stays active and IO keeps running.
         If inmsg Then Exit Sub
-        tabc.Active = False
+        ToolTip.Active = False
         extd.inactive = True
         If Not My.Settings.disconnectInactiveC Then Exit Sub
         wasConnected = extd.connected
         pio.doStopIO()
     End Sub
-    Private Sub propscope_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub propscope_Load1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Timer1.Interval = 2000
+            UpdateFrame.Interval = 2000
         Catch ex As Exception
         End Try
     End Sub
 
 
-    Private Sub tabc_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop, MyBase.Load
+    Private Sub tabc_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Dim files() As String = e.Data.GetData(DataFormats.FileDrop)
         For Each fname As String In files
             ' Each file has its own Try so one bad component does not stop the rest. Only names
@@ -410,15 +410,15 @@ Partial Public Class propscope
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.Copy
             ' The selected tab gets a 3D border as a drop cue while files are dragged over it.
-            tabc.TabPages(tabc.SelectedIndex).BorderStyle = BorderStyle.Fixed3D
+            psTabs.TabPages(psTabs.SelectedIndex).BorderStyle = BorderStyle.Fixed3D
         Else
             e.Effect = DragDropEffects.None
         End If
     End Sub
     Private Sub tabc_DragLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DragLeave
-        tabc.TabPages(tabc.SelectedIndex).BorderStyle = BorderStyle.None
+        psTabs.TabPages(psTabs.SelectedIndex).BorderStyle = BorderStyle.None
     End Sub
-    Private Sub dopic(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub dopic(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyToolStripMenuItem.Click
         Try
             ' DoEvents lets pending messages, such as repaints, run before the clipboard is
             ' filled.
@@ -428,7 +428,7 @@ Partial Public Class propscope
             extd.errmsg(ex, "pic to clipboard")
         End Try
     End Sub
-    Private Sub doData(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doData(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyDataToolStripMenuItem.Click
         Try
             Application.DoEvents()
             My.Computer.Clipboard.SetText(fileio.getdata)
@@ -436,7 +436,7 @@ Partial Public Class propscope
             extd.errmsg(ex, "copy data to clipboard")
         End Try
     End Sub
-    Private Sub doComports(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doComports(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IdentifyT.Click
         extd.disconnectProp()
         Dim prop As New Propellent(mf.Handle, True, "")
         Dim vs As Propellent.PropellerVersion = prop.GetPropVersion
@@ -448,20 +448,20 @@ Partial Public Class propscope
         End If
         prop.Dispose()
     End Sub
-    Private Sub doAbout(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doAbout(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
         Dim ab As New About
         ab.ShowDialog(Me)
     End Sub
-    Private Sub doV2help(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doV2help(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpToolStripMenuItem1.Click
         Dim htmlloc As String = "http://www.vendor.example/help.php?ver={0}"
         Dim vn As String
         vn = String.Format(htmlloc, "", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
         Globals.getURL("http://www.vendor.example/help.php?ver=" & vn)
     End Sub
-    Private Sub doV2introvideo(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doV2introvideo(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpManualPDFToolStripMenuItem.Click
         Help.ShowHelp(Me, "http://www.vendor.example/bestpracticesLogger.html")
     End Sub
-    Private Sub doclose(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doclose(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
     Private Sub doStatusC2scope(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -471,11 +471,11 @@ Partial Public Class propscope
         sc.ShowDialog(Me)
         Globals.inmsg = False
     End Sub
-    Private Sub doFullScreen(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doFullScreen(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FullScreenToolStripMenuItem.Click
         fullscreen()
     End Sub
     Public Sub fullscreen()
-        Dim hold As TabPage = tabc.SelectedTab
+        Dim hold As TabPage = psTabs.SelectedTab
         ' Plugin tabs, tagged "1", only maximize the window.
         If CStr(hold.Tag) = "1" Then
             WindowState = FormWindowState.Maximized
@@ -511,7 +511,7 @@ Partial Public Class propscope
         mf.Visible = True
     End Sub
 
-    Private Sub doStream(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doStream(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StreamToolStripMenuItem.Click
         inmsg = True
         stream.ShowDialog(Me)
         inmsg = False
@@ -539,14 +539,14 @@ Partial Public Class propscope
             extd.errmsg(ex, "preferencesC")
         End Try
     End Sub
-    Private Sub dodlFWC2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub dodlFWC2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddToolStripMenuItem.Click
         Plugins.downloadnew()
     End Sub
-    Private Sub doPluginManagerC2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doPluginManagerC2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManageToolStripMenuItem.Click
         Dim p As New Plugins
         p.ShowDialog()
     End Sub
-    Private Sub doGroupMgr(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doGroupMgr(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckForUpdatesToolStripMenuItem.Click
         Try
             Dim vn As String
             vn = String.Format("http://www.vendor.example/help.php?ver={0}", "", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
@@ -556,7 +556,7 @@ Partial Public Class propscope
         End Try
 
     End Sub
-    Private Sub doSaveDial(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doSaveDial(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveItem.Click
         fileio.doSavedial(False)
     End Sub
     Private Function sendtofocus(ByVal a As Integer) As Boolean
@@ -571,14 +571,14 @@ Partial Public Class propscope
     End Function
     Private Sub doCloseTab(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Plugin tabs, tagged "1", handle their own close through doMenu.
-        If CStr(tabc.SelectedTab.Tag) = "1" Then
-            CType(tabc.SelectedTab.Controls(0), basetab).doMenu(My.Resources.mnuCloseTab)
+        If CStr(psTabs.SelectedTab.Tag) = "1" Then
+            CType(psTabs.SelectedTab.Controls(0), basetab).doMenu(My.Resources.mnuCloseTab)
             Exit Sub
         End If
-        tabc.SelectedTab.Dispose()
+        psTabs.SelectedTab.Dispose()
         firstView()
     End Sub
-    Private Sub doResetMainGraphC(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doResetMainGraphC(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RestartToolStripMenuItem.Click
         extd.freshinstall = True
         mf.Size = New Size(823, 742)
         Globals.restartclean()
@@ -587,8 +587,8 @@ Partial Public Class propscope
     Private Sub doNewTabC(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim nt As newtab
         Dim dststr As String
-        If CStr(tabc.SelectedTab.Tag) = "1" Then
-            CType(tabc.SelectedTab.Controls(0), basetab).doMenu(My.Resources.newTabC)
+        If CStr(psTabs.SelectedTab.Tag) = "1" Then
+            CType(psTabs.SelectedTab.Controls(0), basetab).doMenu(My.Resources.newTabC)
             Exit Sub
         End If
         nt = New newtab
@@ -602,26 +602,26 @@ Partial Public Class propscope
         End If
         gr.save(dststr)
         Globals.addTab(dststr)
-        switchTo(tabc.TabCount - 1)
+        switchTo(psTabs.TabCount - 1)
     End Sub
 
-    Private Sub dostartscope(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub dostartscope(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectM.Click
         pio.startIO(0)
     End Sub
-    Private Sub doReloadC2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doReloadC2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LoadFirmwareToolStripMenuItem.Click
         loadfw()
     End Sub
 
-    Private Sub dostopscope(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub dostopscope(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopM.Click
         pio.sstopio(0)
     End Sub
 
-    Private Sub doPrintscope(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doPrintscope(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrintToolStripMenuItem.Click
         If gr IsNot Nothing Then
             gr.doPrint(0, "")
         End If
     End Sub
-    Private Sub doprobeC(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doprobeC(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManageToolStripMenuItem1.Click
         Dim p As manageprobes
         p = New manageprobes
         p.ShowDialog()
@@ -630,50 +630,50 @@ Partial Public Class propscope
         initverts()
         gr.widgets._ToScreen(extd.scrr, True)
     End Sub
-    Private Sub dochueble(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub dochueble(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PortPreferencesToolStripMenuItem.Click
         Dim prop As New Propellent(mf.Handle, True, "")
         prop.ShowEditPortDialog()
         prop.Dispose()
     End Sub
-    Private Sub doCheckGroup1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub doCheckGroup1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Channel1ToolStripMenuItem.Click, Channel2ToolStripMenuItem.Click, ExternalToolStripMenuItem.Click
         ' Items in a group act like radio buttons: clear all of them, then check the one clicked.
-        group1Item1.Checked = False
-        group1Item2.Checked = False
-        group1Item3.Checked = False
+        Channel1ToolStripMenuItem.Checked = False
+        Channel2ToolStripMenuItem.Checked = False
+        ExternalToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
     End Sub
-    Private Sub doCheckGroup2(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        group2Item1.Checked = False
-        group2Item2.Checked = False
-        group2Item3.Checked = False
+    Private Sub doCheckGroup2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem2.Click, ToolStripMenuItem3.Click, ToolStripMenuItem4.Click
+        ToolStripMenuItem2.Checked = False
+        ToolStripMenuItem3.Checked = False
+        ToolStripMenuItem4.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
     End Sub
-    Private Sub doCheckGroup3(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        group3Item1.Checked = False
-        group3Item2.Checked = False
+    Private Sub doCheckGroup3(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RiseToolStripMenuItem.Click, FallToolStripMenuItem.Click
+        RiseToolStripMenuItem.Checked = False
+        FallToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
     End Sub
-    Private Sub doCheckGroup4(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        group4Item1.Checked = False
-        group4Item2.Checked = False
+    Private Sub doCheckGroup4(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutomaticToolStripMenuItem.Click, ManualToolStripMenuItem.Click
+        AutomaticToolStripMenuItem.Checked = False
+        ManualToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
     End Sub
-    Private Sub doCheckGroup5(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        group5Item1.Checked = False
-        group5Item2.Checked = False
-        group5Item3.Checked = False
+    Private Sub doCheckGroup5(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContinuousToolStripMenuItem.Click, StoppedToolStripMenuItem.Click, SingleShotToolStripMenuItem.Click
+        ContinuousToolStripMenuItem.Checked = False
+        StoppedToolStripMenuItem.Checked = False
+        SingleShotToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
     End Sub
-    Private Sub doCheckGroup6(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        group6Item1.Checked = False
-        group6Item2.Checked = False
-        group6Item3.Checked = False
-        ' group6Item3 checks items 1 and 2 and stays unchecked itself; group6Item4 leaves items 1
+    Private Sub doCheckGroup6(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HorizontalToolStripMenuItem.Click, VerticalToolStripMenuItem.Click, BothToolStripMenuItem.Click, NoneToolStripMenuItem.Click
+        HorizontalToolStripMenuItem.Checked = False
+        VerticalToolStripMenuItem.Checked = False
+        BothToolStripMenuItem.Checked = False
+        ' BothToolStripMenuItem checks items 1 and 2 and stays unchecked itself; NoneToolStripMenuItem leaves items 1
         ' to 3 unchecked.
-        If sender Is group6Item3 Then
-            group6Item1.Checked = True
-            group6Item2.Checked = True
-        ElseIf sender IsNot group6Item4 Then
+        If sender Is BothToolStripMenuItem Then
+            HorizontalToolStripMenuItem.Checked = True
+            VerticalToolStripMenuItem.Checked = True
+        ElseIf sender IsNot NoneToolStripMenuItem Then
             CType(sender, ToolStripMenuItem).Checked = True
         End If
     End Sub

@@ -22,8 +22,8 @@ Partial Public Class propscope
                     ' example &H28 gives chop 0, then &H14.
                     chop = If(i = 0, hcfg, hcfg \ 2)
                     chop = chop And &H14
-                    newchip = mpscope.agr(chop).calib
-                    pgn = If(i = 0, ax().pgain1, ax().pgain2)
+                    newchip = mpscope.iocfgExt(chop).calib
+                    pgn = If(i = 0, My.Settings.pgain1, My.Settings.pgain2)
                     Dim ch As extch = fentanor.globals.extd.ch(i + 8)
                     If ch.name = "none" Then Continue For
                     ch.map = New Double(1023) {}

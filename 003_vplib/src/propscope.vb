@@ -163,7 +163,7 @@ Partial Class propscope
     Public cfg() As Byte
     Public delay As Integer = 0
 
-    Public geneditD As fentanor.genEdit
+    Public geneditD As genEdit
 
     Public Const proplen As Integer = 4324
 
@@ -185,7 +185,7 @@ Partial Class propscope
         ' The main form is registered before the loop, so it is already set while the adc2val
         ' entries are being constructed.
         fentanor.globals.extd.mainform = Me
-        For Each a As String In globals.splitparens(fstr)
+        For Each a As String In fentanor.globals.splitparens(fstr)
             ' The first three characters of each piece are dropped before the comma split, so a
             ' piece shorter than three characters throws ArgumentOutOfRangeException and stops the
             ' form from being built.

@@ -24,7 +24,7 @@ Public Class videoParamsV
 		' its status text to the panel.
 		If Not extd.obj.ContainsKey("vidcv") Then Exit Sub
 		ta = extd.obj("vidcv")
-		vpanel.StatusBar1.Text = ta.status
+		vpanel.statusL.Text = ta.status
 	End Sub
 
 End Class

@@ -367,7 +367,6 @@ Public Class videoV
 					gfx.DrawLine(p, curPos.X, scrP(0).Y, curPos.X, scrP(1).Y)
 					gfx.DrawLine(p, scrP(0).X, curPos.Y, scrP(1).X, curPos.Y)
 					bytc = cImbytc.ImageBytes(lastht * 3 + lastvt * fch)
-					bytc = 12
 					gfx.DrawString(String.Format("{0}", bytc), fontP, Brushes.White, CType(curPos, PointF))
 					gfx.DrawString(String.Format("{0},{1}: {2}", lastht * 1024 \ 240, lastvt * 1024 \ 200, bytc), fontP, br, scrP(8))
 				End If
