@@ -3,7 +3,7 @@ Imports System.Xml
 
 Public Class fentanorTests
     Public Sub New()
-        If extd Is Nothing Then extd = New ExtData
+        If extd Is Nothing Then vplib.Globals.init()
     End Sub
 
     <Fact>
