@@ -6,6 +6,69 @@ Public Class fentanorTests
         If extd Is Nothing Then vplib.Globals.init()
     End Sub
 
+    Private Sub setChannels(ByVal ParamArray defs() As String)
+        extd.array.Clear()
+        extd.varlen = 0 : extd.qslen = 0
+        extd.channelList = New List(Of String)(defs)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelDefinitionsWriteBackWhatTheyRead()
+        setChannels("adc(bits=[lo[0..3]],unit=V,f=2*x-1,min=0,max=10)", "hi(decode=adc[4..7])", "plain")
+        Assert.Equal(3, extd.numCh)
+        Assert.Equal("adc(bits=[lo[0..3]],unit=V,f=2*x-1,min=0,max=10)", extd.ch(0).ToString)
+        Assert.Equal("hi(decode=adc[4..7])", extd.ch(1).ToString)
+        Assert.Equal(&HA, extd.ch(1).decode(&HAB))
+        Assert.Equal(5.0, extd.ch(0).div(3))
+        Assert.Equal(3.0, extd.ch(0).mul(5))
+        Dim g As New graphCh
+        g.parse("adc(offset=2,scale=0.5)")
+        Assert.Same(extd.ch(0), g.ext)
+        Assert.Equal("adc(offset=2,scale=0.5)", g.ToString)
+        Dim e As New editCh
+        e.parse("adc(mode=[textbox,scroller],view=hi,sync=2.5,label=[a,b])")
+        Assert.Equal("adc(mode=[textbox,scroller],view=hi,sync=2.5,label=[a,b])", e.ToString)
+    End Sub
+
+    <Fact>
+    Public Sub BadChannelDefinitionsNameTheirPart()
+        setChannels("adc")
+        Dim c As New extch
+        Assert.Equal("Problem with: colour", Assert.Throws(Of Exception)(Sub() c.parse("x(colour=red)")).Message)
+        Assert.Equal("Min must be less than max", Assert.Throws(Of Exception)(Sub() c.parse("x(min=5,max=1)")).Message)
+        Assert.Equal("Problem with: decode", Assert.Throws(Of Exception)(Sub() c.parse("x(decode=adc[7..40])")).Message)
+        Assert.Throws(Of Exception)(Sub() Call New graphCh().parse("adc(scale=0)"))
+        Assert.Throws(Of Exception)(Sub() Call New editCh().parse("nosuch(mode=textbox)"))
+    End Sub
+
+    <Fact>
+    Public Sub TriggerSettingsReadBackFromTheirText()
+        setChannels("adc", "bits")
+        Dim gr As New graphV
+        gr.numpts = 500
+        gr.viewS = "[adc,bits]"
+        With gr.tr
+            For Each t As String In {"adc>1.5", "bits[3]r!", "bits[1x0r]", "adc(mode=rs232,bit=1,baud=9600)"}
+                .cfgstr = t
+                Dim back As String = .cfgstr
+                .cfgstr = back
+                Assert.Equal(back, .cfgstr)
+            Next
+            .cfgstr = "bits[3]r!"
+            Assert.Equal(Trigger.runModeE.singleshot, .runMode)
+            Assert.Equal(8, .mask)
+            .cfgstr = "bits[r1]"
+            Assert.Equal(3, .mask)
+            Assert.Equal(1, .v1)
+            Assert.Equal(3, .v2)
+            Assert.Throws(Of Exception)(Sub() .cfgstr = "bits[3]q")
+            .cfgstr = ""
+            Assert.False(.isactive)
+            Assert.Throws(Of Exception)(Sub() .cfgstr = "nosuch>1")
+            Assert.Throws(Of Exception)(Sub() .cfgstr = "adc")
+        End With
+    End Sub
+
     <Fact>
     Public Sub ColoursAndFontsReadBackFromText()
         Assert.Equal(Color.Blue.ToArgb, conv.str2color(conv.color2str(Color.Blue)).ToArgb)

@@ -887,8 +887,8 @@ tstop:
         bitX
         bitR
         bitF
-        bit1
         bit0
+        bit1
     End Enum
     Enum modeE
         auto = 0

@@ -54,12 +54,5 @@ Public Module HiddenNames
         Public Const VPnone As String = "VPnone"
         Public Const aftext As String = "aftext"
     End Class
-    Partial Public Class ab
-        Public Class ax
-            Public Const brightness As String = "brightness"
-            Public Const contrast As String = "contrast"
-            Public Const gamma As String = "gamma"
-        End Class
-    End Class
     ' area: comms
 End Module

@@ -783,12 +783,12 @@ Public Class MExtData
         Return nowcidx / cconv - 2
     End Function
     ''' <summary>
-    ''' "max" gives 5000000 ints; otherwise the number is multiplied by 25000, so "4" gives 100000.
-    ''' The array gets one extra element because VB bounds are inclusive.
+    ''' "max" and the default "Auto" give 5000000 ints; otherwise the number is multiplied by
+    ''' 25000, so "4" gives 100000. The array gets one extra element because VB bounds are inclusive.
     ''' </summary>
     Public Overrides Sub changeBufferSize(ByVal ns As String)
         Try
-            If ns = "max" Then
+            If ns = "max" OrElse ns = "Auto" Then
                 extd.maxInts = 5000000
             Else
                 extd.maxInts = vali(ns) * 25000

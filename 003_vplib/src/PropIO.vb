@@ -32,10 +32,9 @@ Public Class PropIO
     Public rxStartSync As Integer, rxContSync As Integer, rxBadSync As Integer
 
     Public bytesRcv As Long
-    ''' <summary>
-    ''' Chosen once when the instance is created, so later changes to mode do not update it.
-    ''' </summary>
-    Public itm As String = If(extd.mode = 1, StringTable.GetString(1354173427), StringTable.GetString(1354193120))
+    Public Function itm() As String
+        Return If(extd.mode = 1, StringTable.GetString(1354173427), StringTable.GetString(1354193120))
+    End Function
 
     Public Sub getvalidports()
         Dim errmsg As String
@@ -368,6 +367,7 @@ Public Class PropIO
                     Return False
                 End If
 
+                lresult.init()
                 st = New StatusC(StringTable.GetString(1354188142), 5000, AddressOf connectNconfig)
 
                 st.ShowDialog(Globals.mf)
@@ -598,7 +598,7 @@ cktreturn:
                 ' Shifting boffset by 2 multiplies it by 4, so a boffset of 3 sends varptr + 12.
                 extd.send(extd.varptr + (extd.lookup(StringTable.GetString(1354189049), True).boffset << 2), 0)
             End If
-            com.Send(-1, 7)
+            com.Send(-1, 7, True)
             ' Errors are only traced. The link is still marked disconnected and 0 is returned.
             com.Close()
         Catch ex As Exception

@@ -47,9 +47,9 @@ Public Class videoV
 		MyBase.New("video", "open", "configvideo", False, False)
 		cimg = New Bitmap(240, 200)
 		cImbytc = New BitmapBytesRGB24(cimg)
-		cBr = Val(ab.ax.brightness)
-		cContrast = Val(ab.ax.contrast)
-		cGamma = Val(ab.ax.gamma)
+		cBr = Val(My.Settings.brightness)
+		cContrast = Val(My.Settings.contrast)
+		cGamma = Val(My.Settings.gamma)
 		' dogamma reads extd.obj("vidcv") directly, so that object must already exist when this
 		' widget is built.
 		dogamma()
@@ -146,14 +146,14 @@ Public Class videoV
 		name = "video"
 		'return content to store in XML
 		dd = New Dictionary(Of String, String)
-		' Only values that differ from the ab.ax defaults are stored.
-		If cBr <> Val(ab.ax.brightness) Then
+		' Only values that differ from the My.Settings defaults are stored.
+		If cBr <> Val(My.Settings.brightness) Then
 			dd("br") = cBr.ToString
 		End If
-		If cContrast <> Val(ab.ax.contrast) Then
+		If cContrast <> Val(My.Settings.contrast) Then
 			dd("contrast") = cContrast.ToString
 		End If
-		If cGamma <> Val(ab.ax.gamma) Then
+		If cGamma <> Val(My.Settings.gamma) Then
 			dd("gamma") = cGamma.ToString
 		End If
 

@@ -150,14 +150,15 @@ Module Board
   End Sub
 
   ''' <summary>
-  ''' The EEPROM block doeeprom reads: Int32 calibration values at 0x18-0x6C (100 and 892 at each
-  ''' range's first and second offset, 512 at the four shared ones) and the card name at 0x80.
+  ''' The EEPROM block doeeprom reads: Int32 calibration codes at 0x18-0x6C, as ccurve.init takes
+  ''' them (each range's code at +full scale at its first offset, 892; at -full scale 12 bytes on,
+  ''' 132; at 0 V in the four shared words from 0x60, 512), and the card name at 0x80.
   ''' </summary>
   Function Eeprom() As Byte()
     Dim e(159) As Byte
     For Each off As Integer In {&H18, &H1C, &H30, &H34, &H48, &H4C}
-      BitConverter.GetBytes(100).CopyTo(e, off)
-      BitConverter.GetBytes(892).CopyTo(e, off + 12)
+      BitConverter.GetBytes(892).CopyTo(e, off)
+      BitConverter.GetBytes(132).CopyTo(e, off + 12)
     Next
     For off As Integer = &H60 To &H6C Step 4
       BitConverter.GetBytes(512).CopyTo(e, off)
