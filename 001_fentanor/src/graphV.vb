@@ -57,6 +57,32 @@ Public Class graphV
         ReDim curx(1), cury(1), curshow(1), curys(2), curxs(3), meas(13)
         curscol = New Color() {Color.Red, Color.Blue}
         tr = New Trigger(Me)
+        ' The handlers that widgets bind to by name (wc.bindvar), the trigger's with the graph's.
+        addFunc("doreset", "restore the view last saved for undo", Nothing, AddressOf doreset)
+        addFunc("cursormode", "cursor mode", AddressOf getcursormode, AddressOf setcursormode)
+        addFunc("persist", "persistence in seconds", AddressOf getpersist, AddressOf setpersist)
+        addFunc("compare", "show the waveform as it was seconds ago", AddressOf getcompare, AddressOf setcompare)
+        addFunc("coupling", "channel coupling", AddressOf getcoupling, AddressOf setcoupling)
+        addFunc("cursorpos", "cursor to place", AddressOf getcursorpos, AddressOf setcursorpos)
+        addFunc("vert", "volts per division", AddressOf getvert, AddressOf setvert)
+        addFunc("cursorcol", "cursor colour", Nothing, AddressOf setcursorcol)
+        addFunc("cursor", "show the cursors", AddressOf getcursor, AddressOf setcursor)
+        addFunc("snapplot", "show the readout at the pointer", AddressOf getsnapplot, AddressOf setsnapplot)
+        addFunc("tab", "tab shown", AddressOf gettab, AddressOf settab)
+        addFunc("autoscale", "autoscale", AddressOf getautoscale, AddressOf setautoscale)
+        addFunc("timescale", "time per division", AddressOf gettimescale, AddressOf settimescale)
+        addFunc("timeoffsetpix", "time offset in points", AddressOf gettimeoffsetpix, AddressOf settimeoffsetpix)
+        addFunc("trigtimeoffsetpix", "trigger level and time offset", AddressOf gettrigtimeoffsetpix, AddressOf settrigtimeoffsetpix)
+        addFunc("timeoffset", "time offset", AddressOf gettimeoffset, AddressOf settimeoffset)
+        addFunc("mode", "trigger level auto or normal", AddressOf tr.getmode, AddressOf tr.setmode)
+        addFunc("opmode", "trigger on a bit, a pattern, a level or serial", AddressOf tr.getopmode, AddressOf tr.setopmode)
+        addFunc("runmode", "trigger off, continuous or single shot", AddressOf tr.getrunmode, AddressOf tr.setrunmode)
+        addFunc("takestep", "arm one more single shot", Nothing, AddressOf tr.takestep)
+        addFunc("Edge", "trigger compare", AddressOf tr.getEdge, AddressOf tr.setEdge)
+        addFunc("Source", "trigger channel", AddressOf tr.getSource, AddressOf tr.setSource)
+        addFunc("ExtLevel", "external trigger level", AddressOf tr.getExtLevel, AddressOf tr.setExtLevel)
+        addFunc("Bit", "serial trigger bit", AddressOf tr.getBit, AddressOf tr.setBit)
+        addFunc("Baud", "serial trigger baud rate", AddressOf tr.getBaud, AddressOf tr.setBaud)
     End Sub
     Public Sub cursinbounds()
         For i As Integer = 0 To 1
@@ -241,8 +267,12 @@ Public Class graphV
     End Sub
 
     Public Overrides Sub _toXML(ByVal obj As xmlelement2)
-        ' 32 bits is the default, so it is not written.
+        ' 32 bits is the default, so it is not written. The view and time scale are the ones the
+        ' file gave (_fromXML); the current ones go to the configuration (_tocfg).
         If numbits <> 32 Then value2XML(obj, "numbits", numbits.ToString())
+        If gettime > 0 Then value2XML(obj, "gettime", gettime.ToString())
+        value2XML(obj, "view", defview)
+        value2XML(obj, "timescale", deftime)
     End Sub
     Public Sub autoinit()
         ' Runs only if defview is set and no view is loaded yet. The listed channels are added in
@@ -264,6 +294,7 @@ Public Class graphV
         gettime = vali(elem.GetAttribute("gettime"))
         defview = elem.GetAttribute("view")
         Dim ts As String = elem.GetAttribute("timescale")
+        deftime = ts
         If ts > "" Then
             timeStr = ts
         Else
@@ -435,9 +466,9 @@ Public Class graphV
     Public Function getpersist(ByVal varp As Integer, ByVal md As Integer)
         Return modeRet(md, persist)
     End Function
-    Public Sub setcompare(ByVal varp As Integer, ByVal v As String)
+    Public Function setcompare(ByVal varp As Integer, ByVal v As String) As Boolean
         compare = Val(v)
-    End Sub
+    End Function
     Public Function getcompare(ByVal varp As Integer, ByVal md As Integer)
         Return modeRet(md, compare)
     End Function
@@ -458,7 +489,7 @@ Public Class graphV
         Select Case extd.vpmode
             Case 1
                 ' In mode 1, channel 2 shares the coupling entry of channel 1.
-                Return modeRet(md, CDbl(extd.data("coupling" & If(varp = 2, 1, varp).ToString)))
+                Return modeRet(md, CDbl(extd.data("vmode" & If(varp = 2, 1, varp).ToString)))
             Case Else
                 If varp < numch Then
                     Return modeRet(md, ch(varp).ext.acdcMode)

@@ -741,8 +741,8 @@ tstop:
                     ' bit.
                     For a = a To .bitgroupsep(bg) - 1
                         outps = .bitName(a)
-                        ' Unnamed bits are labelled with their index.
-                        If outps = "" Then outps = a.ToString
+                        ' Unnamed bits are labelled with their bit number.
+                        If outps = "" Then outps = .bitMap(a).ToString
                         g.DrawString(outps, nf, mbrush(bg), x3, CInt(yo), sf2)
                         yo += y1
                     Next
@@ -753,7 +753,7 @@ tstop:
                 If opMode = opModeE.singlebit Or opMode = 3 Then
                     ' The marker row is found by looking the bit up in bitMap.
                     Dim i As Integer = Array.IndexOf(.bitMap, bit)
-                    drawb(g, If(opMode = 3, compareValueC(compare), compareBitC(compare - 7)), Brushes.Black, x3, CInt(y + (i * y1)))
+                    drawb(g, compareBitC(compare - 7), Brushes.Black, x3, CInt(y + (i * y1)))
                 ElseIf opMode = opModeE.multibit Then
                     For j As Integer = 0 To .numbits - 1
                         ' Pattern index 31 - bit, as in fromVar.
@@ -854,23 +854,23 @@ tstop:
         extd.mainform.dothis(vpMode.DisplayV)
     End Function
 
-    Function getBit(ByVal varp As Integer) As Double
-        Return -bit
+    Function getBit(ByVal varp As Integer, ByVal md As Integer) As Object
+        Return mygraph.modeRet(md, -bit)
     End Function
 
-    Sub setBit(ByVal varp As Integer, ByVal v As Double)
-        bit = CInt(v)
+    Function setBit(ByVal varp As Integer, ByVal v As String) As Boolean
+        bit = vali(v)
         fromVar()
-    End Sub
-
-    Function getBaud(ByVal varp As Integer) As Double
-        Return -baud
     End Function
 
-    Sub setBaud(ByVal varp As Integer, ByVal v As Double)
-        baud = CInt(v)
+    Function getBaud(ByVal varp As Integer, ByVal md As Integer) As Object
+        Return mygraph.modeRet(md, -baud)
+    End Function
+
+    Function setBaud(ByVal varp As Integer, ByVal v As String) As Boolean
+        baud = vali(v)
         fromVar()
-    End Sub
+    End Function
 #End Region
     ''' <summary>
     ''' The order must match the compareValueC indices and, from 7 on, compareBitC. Values below 6

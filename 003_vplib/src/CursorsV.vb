@@ -24,9 +24,9 @@ Public Class CursorsV
     End Sub
     Public Overrides Function _updateRect(clip As Rectangle, Optional recurse As Boolean = True) As Boolean
         Dim fh As Integer = fontP.Height
-        ' One header row plus one row per label from index 5, e.g. nlabels 7 gives 3 rows of
-        ' fontP.Height.
-        scrR.Height = fh * (nlabels - 4)
+        ' One header row plus one row per label from index 5 to nlabels (the last index), e.g.
+        ' nlabels 6 gives 3 rows of fontP.Height.
+        scrR.Height = fh * (nlabels - 3)
     End Function
     Public Overrides Function _doMove(p As Point) As fentanor.moveres
         Dim res As fentanor.moveres = MyBase._doMove(p)
@@ -68,7 +68,7 @@ Public Class CursorsV
         Next
         'for each h/v line
         pch = scrR.Y
-        For i = 5 To nlabels - 1
+        For i = 5 To nlabels
             pch += fh
             tgfx.DrawLine(Pens.Gray, scrR.X, pch, scrR.Right, pch)
             Dim a As Integer = vali(cfg(i - 5))

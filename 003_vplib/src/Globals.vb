@@ -181,6 +181,7 @@ Partial Public Module Globals
         If mfvp IsNot mf Then Exit Sub
         With mfvp
             .CstatusL.Text = String.Empty
+            .CstatusL.Image = i
             .ToolStripStatusLabel3.Text = s
             .strip.Refresh()
         End With

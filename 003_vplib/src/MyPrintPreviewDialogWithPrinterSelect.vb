@@ -28,8 +28,10 @@ Partial Public Class MyPrintPreviewDialogWithPrinterSelect
         Me.dlgPrint.ShowNetwork = True
         ' Guarantees a document whose PrinterSettings the status text can read.
         If Me.Document Is Nothing Then Me.Document = New PrintDocument()
-        ' If "toolStrip1" is not found, tb is Nothing and the next line throws.
+        ' Mono's preview has a ToolBar and no "toolStrip1"; the printer button then gets a strip
+        ' of its own.
         Me.tb = DirectCast(Me.Controls("toolStrip1"), ToolStrip)
+        If Me.tb Is Nothing Then Me.tb = New ToolStrip() : Me.Controls.Add(Me.tb)
         Me.btPrint = DirectCast(Me.tb.Items("printToolStripButton"), ToolStripButton)
         Dim spacer As New ToolStripSeparator()
         Me.tb.Items.Add(spacer)

@@ -4,6 +4,10 @@ Imports fentanor
 Public Class Plugins
     Private Sub delpl(ByVal pllib As String)
         Try
+            ' A copy is kept in the sub folder the message names; if it cannot be made, nothing is removed.
+            Dim deldir As String = pcmb(extd.plugindir, "plplugindel")
+            Directory.CreateDirectory(deldir)
+            File.Copy(pllib, pcmb(deldir, Path.GetFileName(pllib)), True)
         Catch ex As Exception
             restartclean()
             Return
@@ -27,6 +31,8 @@ Public Class Plugins
         pluginfn = String.Empty
 
         Try
+            ' The plug-in is an assembly under another extension; its assembly name gives the file name.
+            pluginfn = Reflection.AssemblyName.GetAssemblyName(file_name).Name & ".dll"
         Catch ex As Exception
 
             Throw New vpex("Plugin file failed to import", ex)
@@ -35,9 +41,9 @@ Public Class Plugins
         If pluginfn = String.Empty Then
             Throw New vpex("Plugin file failed to import", Nothing)
         End If
-        pluginfn = pcmb(extd.appdir, pluginfn)
+        pluginfn = pcmb(extd.plugindir, pluginfn)
         ' This drops the last three characters. For example, "x.dll" gives "x.", so the copy
-        ' becomes "x.gen.dll" and the help file "x.html".
+        ' becomes "x.gen.dll" and the help file "x.gen.html", as the dialog lists and shows it.
         genf = pluginfn.Substring(0, Len(pluginfn) - 3)
 
 
@@ -50,7 +56,7 @@ Public Class Plugins
         Catch ex As Exception
 
         End Try
-        Help.ShowHelp(mf, genf & "html")
+        Help.ShowHelp(mf, genf & "gen.html")
 
 
         restartclean()
@@ -72,7 +78,7 @@ Public Class Plugins
         End If
 
         Dim pfn As String = pL.SelectedItem.ToString()
-        Help.ShowHelp(Me, String.Format("{0}{1}.html", extd.plugindir, pfn))
+        Help.ShowHelp(Me, pcmb(extd.plugindir, pfn & ".html"))
 
     End Sub
 
@@ -88,7 +94,7 @@ Public Class Plugins
         If (pL.SelectedItem Is Nothing) Then
             Return
         End If
-        delpl(String.Format("{0}{1}.dll", extd.plugindir, pL.SelectedItem.ToString()))
+        delpl(pcmb(extd.plugindir, pL.SelectedItem.ToString() & ".dll"))
     End Sub
 
     Private Sub Plugins_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -165,6 +171,6 @@ Public Class Plugins
         ' ToolStripItem.ToString returns the item's Text, which is the plugin name added by
         ' addmenu.
         Dim pfn As String = sender.ToString()
-        Help.ShowHelp(mf, String.Format("{0}{1}.html", extd.plugindir, pfn))
+        Help.ShowHelp(mf, pcmb(extd.plugindir, pfn & ".html"))
     End Sub
 End Class

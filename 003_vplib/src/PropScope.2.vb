@@ -168,16 +168,16 @@ Partial Public Class propscope
     Private Sub updatecpuRegs()
         Dim regval As Integer
         Try
-            Dim hi As Integer = CInt(extd.data("")) << 16
+            Dim hi As Integer = CInt(extd.data("exttrigger")) << 16
             Dim ratio As Double
             Try
-                If CDbl(extd.data("acdc0")) = 1 Then regval += 1
+                If CDbl(extd.data("vmode1")) = 1 Then regval += 1
                 ratio = CDbl(extd.data("vert1")) / extd.ch(9).pgain
                 regval += vertExt(ratio).iocfg
                 ' The channel-1 bits are shifted up one place before the channel-0 bits are added.
                 ' If any lookup fails, the bits gathered so far are still sent.
                 regval *= 2
-                If CDbl(extd.data("")) = 1 Then regval += 1
+                If CDbl(extd.data("vmode0")) = 1 Then regval += 1
                 ratio = CDbl(extd.data("vert0")) / extd.ch(8).pgain
                 regval += vertExt(ratio).iocfg
             Catch
@@ -462,9 +462,9 @@ Partial Public Class propscope
                 If varp = 3 Then extd.ch(3).editValue = v Else extd.ch(4).editValue = v
                 dothis(12)
             ElseIf varp = 7 Then
-                ' Turning ch(7) on forces acdc0 to 3, unless it is already 2.
-                If v = 1 AndAlso CInt(extd.data("acdc0")) <> 2 Then
-                    extd.data("acdc0") = 3
+                ' Turning ch(7) on forces vmode1 to 3, unless it is already 2.
+                If v = 1 AndAlso CInt(extd.data("vmode1")) <> 2 Then
+                    extd.data("vmode1") = 3
                     extd.ch(9).acdcMode = 2
                     extd.ch(10).acdcMode = 2
                 End If

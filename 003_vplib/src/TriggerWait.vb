@@ -2,7 +2,7 @@ Imports fentanor.globals
 Public Class TriggerWait
     ' The text shown in L1, set by whoever shows the dialog.
     Public trigStr As String = String.Empty
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         pio.doStopIO()
         Me.Close()
     End Sub
@@ -11,7 +11,7 @@ Public Class TriggerWait
         ' Close runs before ignoreA is set.
         pio.ignoreA = 2
     End Sub
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Me.Close()
         pio.ignoreA = 1
     End Sub

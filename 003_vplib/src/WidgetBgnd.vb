@@ -462,6 +462,11 @@ Public Class WidgetBgnd
         Dim root As xmlelement2 = CType(xml.DocumentElement, xmlelement2)
         If widgets IsNot Nothing Then widgets._del()
         widgets = newvisc(Nothing, root.Name)
+        ' The view's own handlers, found by the widgets below through their parent chain.
+        widgets.addFunc("MainSwitch", "connect or disconnect", AddressOf getMainSwitch, AddressOf setMainSwitch)
+        widgets.addFunc("AltChop", "alternate or chopped channels", AddressOf getAltChop, AddressOf setAltChop)
+        widgets.addFunc("formfile", "open the function generator", Nothing, AddressOf setformfile)
+        widgets.addFunc("doPrint", "print the view", Nothing, AddressOf doPrint)
         widgets.fromXML(root, Nothing, Nothing, True)
         If Not widgets.relR.IsEmpty Then ps = Size.Round(widgets.relR.Size)
         extd.bigr = True

@@ -38,7 +38,7 @@ Public Class WidgetDialog
         cb.SelectedItem = type
     End Sub
 
-    Private Sub okB_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub okB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles okB.Click
         If cb.SelectedItem IsNot Nothing Then type = CStr(cb.SelectedItem)
     End Sub
 End Class

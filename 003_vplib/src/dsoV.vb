@@ -71,10 +71,10 @@ Public Class dsoV : Inherits baseGraphV
             tn = 100
             For Each t In mygraph.ch ' check trace-specific buttons
                 With t
-                    If scalechU(c2).Contains(p) Then
+                    If scalechU(trnum).Contains(p) Then
                         tn = 30 + trnum
                     End If
-                    If scalechD(c2).Contains(p) Then
+                    If scalechD(trnum).Contains(p) Then
                         tn = 40 + trnum
                     End If
                 End With
@@ -119,7 +119,7 @@ Public Class dsoV : Inherits baseGraphV
             Case Is < 0
                 MyBase._doclick(p)
             Case Is < 10
-                If extd.curmode >= 0 And extd.curmode <= mygraph.ch.Count Then
+                If extd.curmode >= 0 And extd.curmode < mygraph.ch.Count Then
                     ' The selected channel is also the one doPersist traces.
                     mygraph.selch = mygraph.ch(extd.curmode)
                     mygraph.selchn = extd.curmode
@@ -128,10 +128,10 @@ Public Class dsoV : Inherits baseGraphV
             ' No action on click; the trigger level is set in _dopostclick.
             Case 20, 21 ' trace intensity && trigger level
             Case Is < 40
-                mygraph.changeTraceScale(extd.curmode - 10, 2)
+                mygraph.changeTraceScale(extd.curmode - 30, 2)
                 mygraph.grmode = 1
             Case Is < 50
-                mygraph.changeTraceScale(extd.curmode - 20, 1 / 2)
+                mygraph.changeTraceScale(extd.curmode - 40, 1 / 2)
                 mygraph.grmode = 1
         End Select
     End Sub

@@ -32,7 +32,7 @@ Public Class fileio
         For i = 1 To sall.Length - 1
             Dim s As String = sall(i).ToLower()
             ' A failing .vph add-on is swallowed so the remaining arguments are still handled.
-            If sall(i).EndsWith(".vph") Then
+            If s.EndsWith(".vph") Then
                 Try
                     Plugins.addNewComp(sall(i))
                 Catch ex As Exception
@@ -321,11 +321,8 @@ Public Class fileio
             End If
 
 
-            ' Together with the next two lines this reduces to timeScreen / (numpts + 1). For
-            ' example, timeScreen 0.01 s with numpts 999 gives 1e-5 s per row.
-            Dim multx As Double = extd.framesamples / (extd.allgraphs(0).numpts + 1)
-            multx *= extd.allgraphs(0).timeScreen / extd.timeFrame
-            Dim timescale As Double = extd.timeFrame / extd.framesamples * multx
+            ' One screen point per row: timeScreen 0.01 s with numpts 999 gives 1e-5 s per row.
+            Dim timescale As Double = extd.allgraphs(0).timeScreen / (extd.allgraphs(0).numpts + 1)
 
             Dim nowtime As Double = 0
             Dim g As graphV = extd.allgraphs(0)

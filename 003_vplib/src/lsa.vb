@@ -107,8 +107,8 @@ Public Class lsaV : Inherits baseGraphV
 
     Public lpts() As Point
     ''' <summary>
-    ''' Per bit (0 to 32), the doubled x of each sample where that bit changes, up to 703 entries
-    ''' per bit.
+    ''' Per bit (0 to 32), the doubled x of each sample where that bit changes; drawGraph widens it
+    ''' to one entry per point shown.
     ''' </summary>
     Private lbs(32, 702) As Integer
 
@@ -141,6 +141,7 @@ Public Class lsaV : Inherits baseGraphV
         Dim rg As graphV = Me.mygraph
 
         ' prepare arrayx
+        If UBound(lbs, 2) < rg.rightx - rg.leftx Then ReDim lbs(32, rg.rightx - rg.leftx)
         For xa = rg.leftx To rg.rightx
             b = rg.selch.forx(xa)
             ' XOR with the previous sample leaves set only the changed bits. pb starts at 0, so a

@@ -91,7 +91,7 @@ Partial Public Class m1
 
 
         fentanor.globals.extd.obj("gen") = New generator
-        fentanor.globals.extd.obj("ext") = New extra
+        fentanor.globals.extd.obj("extra") = New extra
         ' The redraw loop runs on its own thread so the UI thread stays free; as a background
         ' thread it will not keep the process alive on exit.
         Globals.redrawThread = New Thread(AddressOf PicRedraw)

@@ -36,7 +36,7 @@ Public Class manageprobes
         CancelButton = cancelB
     End Sub
 
-    Private Sub okB_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub okB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles okB.Click
         My.Settings.pgain1 = Val(g1.Text)
         My.Settings.pgain2 = Val(g2.Text)
         My.Settings.Save()

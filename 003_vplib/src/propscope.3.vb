@@ -455,8 +455,8 @@ Partial Public Class propscope
     Private Sub doV2help(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpToolStripMenuItem1.Click
         Dim htmlloc As String = "http://www.vendor.example/help.php?ver={0}"
         Dim vn As String
-        vn = String.Format(htmlloc, "", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
-        Globals.getURL("http://www.vendor.example/help.php?ver=" & vn)
+        vn = String.Format("{0}.{1}.{2}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
+        Globals.getURL(String.Format(htmlloc, vn))
     End Sub
     Private Sub doV2introvideo(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpManualPDFToolStripMenuItem.Click
         Help.ShowHelp(Me, "http://www.vendor.example/bestpracticesLogger.html")
@@ -517,7 +517,7 @@ Partial Public Class propscope
         inmsg = False
 
     End Sub
-    Private Sub Labtime_MouseHover(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Labtime_MouseHover(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RLabel.MouseHover
         CType(sender, ToolStripStatusLabel).ToolTipText = Now.ToLocalTime.ToLongTimeString
     End Sub
     Private Sub dotoggleconnect2scope(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -549,7 +549,7 @@ Partial Public Class propscope
     Private Sub doGroupMgr(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckForUpdatesToolStripMenuItem.Click
         Try
             Dim vn As String
-            vn = String.Format("http://www.vendor.example/help.php?ver={0}", "", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
+            vn = String.Format("{0}.{1}.{2}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
             Globals.getURL("http://www.vendor.example/groups.php?ver=" & vn)
         Catch ex As Exception
             extd.errmsg(ex, "group mgr")
@@ -641,6 +641,8 @@ Partial Public Class propscope
         Channel2ToolStripMenuItem.Checked = False
         ExternalToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
+        ' The choice goes to the frame trigger: source 0, 1 or 2 (external).
+        extd.framegraph.tr.setSource(0, System.Array.IndexOf({Channel1ToolStripMenuItem, Channel2ToolStripMenuItem, ExternalToolStripMenuItem}, sender).ToString)
     End Sub
     Private Sub doCheckGroup2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem2.Click, ToolStripMenuItem3.Click, ToolStripMenuItem4.Click
         ToolStripMenuItem2.Checked = False
@@ -652,17 +654,20 @@ Partial Public Class propscope
         RiseToolStripMenuItem.Checked = False
         FallToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
+        extd.framegraph.tr.setEdge(0, If(sender Is FallToolStripMenuItem, "1", "0"))
     End Sub
     Private Sub doCheckGroup4(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutomaticToolStripMenuItem.Click, ManualToolStripMenuItem.Click
         AutomaticToolStripMenuItem.Checked = False
         ManualToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
+        extd.framegraph.tr.setmode(0, If(sender Is ManualToolStripMenuItem, "1", "0"))
     End Sub
     Private Sub doCheckGroup5(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContinuousToolStripMenuItem.Click, StoppedToolStripMenuItem.Click, SingleShotToolStripMenuItem.Click
         ContinuousToolStripMenuItem.Checked = False
         StoppedToolStripMenuItem.Checked = False
         SingleShotToolStripMenuItem.Checked = False
         CType(sender, ToolStripMenuItem).Checked = True
+        If sender Is SingleShotToolStripMenuItem Then extd.framegraph.tr.takestep(0, "") Else extd.framegraph.tr.setrunmode(0, If(sender Is ContinuousToolStripMenuItem, "1", "0"))
     End Sub
     Private Sub doCheckGroup6(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HorizontalToolStripMenuItem.Click, VerticalToolStripMenuItem.Click, BothToolStripMenuItem.Click, NoneToolStripMenuItem.Click
         HorizontalToolStripMenuItem.Checked = False
@@ -676,6 +681,9 @@ Partial Public Class propscope
         ElseIf sender IsNot NoneToolStripMenuItem Then
             CType(sender, ToolStripMenuItem).Checked = True
         End If
+        ' Vertical cursors are the time lines (curshow 0), horizontal ones the level lines.
+        extd.framegraph.setcursor(0, If(VerticalToolStripMenuItem.Checked, "1", "0"))
+        extd.framegraph.setcursor(1, If(HorizontalToolStripMenuItem.Checked, "1", "0"))
     End Sub
 #End Region
 End Class

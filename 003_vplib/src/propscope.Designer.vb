@@ -228,6 +228,7 @@ Partial Class propscope
         StatusStrip1.Dock = System.Windows.Forms.DockStyle.None
         StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RLabel, Me.HelpStatus, Me.HelpL})
         StatusStrip1.Name = "StatusStrip1"
+        StatusStrip1.ShowItemToolTips = True
         Me.RLabel.Name = "RLabel"
         Me.HelpStatus.Name = "HelpStatus"
         Me.HelpL.Name = "HelpL"
