@@ -3,6 +3,8 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+# The tests save settings: each run starts from none.
+export XDG_DATA_HOME="$(mktemp -d)"
 bash stubs/build.sh
 dotnet build -nologo -v q 002_starter/src/starter.vbproj
 

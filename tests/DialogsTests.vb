@@ -174,4 +174,22 @@ Public Class DialogsTests
             settings("codeReg") = old(0) : settings("emailReg") = old(1)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SavedSettingsReadBackWithTheirDefaults()
+        settings.Save()
+        settings.Reload()
+        Assert.Equal("AUTO", settings("port"))
+        Assert.Equal(1000000, settings("baud"))
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheShippedLogo()
+        q.visdir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../002_starter/src/visual")
+        Using a As New About
+            a.Show()
+            Dim logo As PictureBox = a.GetType.GetProperty("LogoPictureBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(a)
+            Assert.NotNull(logo.Image)
+        End Using
+    End Sub
 End Class

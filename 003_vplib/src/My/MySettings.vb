@@ -56,6 +56,16 @@ Partial Friend NotInheritable Class MySettings
     End Property
 
     ''' <summary>
+    ''' Mono writes a setting that still holds its default, or was never read, as an empty value,
+    ''' so each value is set to itself before the settings are saved.
+    ''' </summary>
+    Private Sub MySettings_SettingsSaving(ByVal sender As Object, ByVal e As Global.System.ComponentModel.CancelEventArgs) Handles Me.SettingsSaving
+        For Each v As Global.System.Configuration.SettingsPropertyValue In PropertyValues
+            v.PropertyValue = v.PropertyValue
+        Next
+    End Sub
+
+    ''' <summary>
     ''' User-scoped, so each Windows user has a separate stored value. Only user-scoped settings can
     ''' be changed and saved at run time.
     ''' </summary>
