@@ -28,6 +28,31 @@ Public Class fentanorTests
         Dim e As New editCh
         e.parse("adc(mode=[textbox,scroller],view=hi,sync=2.5,label=[a,b])")
         Assert.Equal("adc(mode=[textbox,scroller],view=hi,sync=2.5,label=[a,b])", e.ToString)
+        ' Unnamed bits that are not consecutive stay a list.
+        setChannels("adc(bits=[g[1,3],5..6])")
+        Assert.Equal("adc(bits=[g[1,3],5..6])", extd.ch(0).ToString)
+        ' A very small scale is written in exponent form and read back.
+        Dim c As New extch
+        c.parse("x(f=0.00001*x+0.5)")
+        c.parse(c.ToString)
+        Assert.Equal(0.00001, c.scal, 12)
+        Assert.Equal(0.5, c.offset, 12)
+        ' Under a comma-decimal culture the texts still read back.
+        Dim old As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            setChannels("adc(f=0.5*x-0.25,min=0.5,max=10.5)")
+            Assert.Equal("adc(f=0.5*x-0.25,min=0.5,max=10.5)", extd.ch(0).ToString)
+            g.parse("adc(offset=2.5,scale=0.5)")
+            Assert.Equal("adc(offset=2.5,scale=0.5)", g.ToString)
+            e = New editCh
+            e.parse("adc(sync=2.5)")
+            Assert.Equal("adc(sync=2.5)", e.ToString)
+            e.parse("adc(default=1.5)")
+            Assert.Equal("adc(default=1.5)", e.ToString)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = old
+        End Try
     End Sub
 
     <Fact>
@@ -67,6 +92,48 @@ Public Class fentanorTests
             Assert.Throws(Of Exception)(Sub() .cfgstr = "nosuch>1")
             Assert.Throws(Of Exception)(Sub() .cfgstr = "adc")
         End With
+        Dim old As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            gr.cursS = "[on,0.250,0.750,off,0.200,0.800]"
+            gr.cursS = gr.cursS
+            Assert.Equal(0.75, gr.curx(1), 9)
+            Assert.Equal("[on,0.250,0.750,off,0.200,0.800]", gr.cursS)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = old
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AutoRangeWithoutLimitsSpansZeroToHundred()
+        setChannels("adc")
+        Dim gr As New graphV
+        gr.viewS = "adc"
+        gr.grmode = 2
+        Dim p As New baseGraphV With {.mygraph = gr, .grid = New Rectangle(0, 0, 400, 400)}
+        p.updatescr()
+        Assert.Equal(400.0, p.valToScrY(0, 0), 9)
+        Assert.Equal(0.0, p.valToScrY(0, 100), 9)
+        extd.ch(0).maxv = 50
+        p.updatescr()
+        Assert.Equal(0.0, p.valToScrY(0, 50), 9)
+        Assert.Equal(400.0, p.valToScrY(0, 0), 9)
+    End Sub
+
+    <Fact>
+    Public Sub RemovedChannelLeavesTheView()
+        setChannels("adc", "bits")
+        Dim gr As New graphV
+        gr.mygraph = gr
+        gr.viewS = "[adc,bits]"
+        gr.rmView(extd.ch(0))
+        Assert.Equal(1, gr.numch)
+        Assert.Equal("bits", gr.viewS)
+        gr.toggle(0, 0)
+        Assert.Equal("[bits,adc]", gr.viewS)
+        gr.viewS = "adc"
+        gr.rmView(extd.ch(0))
+        Assert.Equal("", gr.viewS)
     End Sub
 
     <Fact>

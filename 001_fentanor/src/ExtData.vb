@@ -314,7 +314,7 @@ Partial Public Class ExtData
                 If df > -1 And df < 10 Then
                     sl = sl.Substring(df + 1)
                     df = sl.LastIndexOf("*")
-                    If df > 5 Then
+                    If df > -1 Then
                         sl = sl.Substring(0, df)
                     End If
                     sl = Trim(sl)

@@ -146,10 +146,10 @@ Public Class baseGraphV : Inherits wc
                 For Each trace As graphCh In mygraph.ch
                     ' Auto range: ten divisions span minv to maxv, and the offset puts minv on the
                     ' bottom row. With a 400 px grid, minv 0 and maxv 100, cntPdiv is 10 and the
-                    ' scale is 4 px per count. If both limits are NaN, both become 100, cntPdiv is
-                    ' 0 and the check below throws.
+                    ' scale is 4 px per count. A limit that is NaN is taken as 0 for minv and 100
+                    ' for maxv.
                     maxv = If(Double.IsNaN(trace.ext.maxv), 100, trace.ext.maxv)
-                    minv = If(Double.IsNaN(trace.ext.minv), 100, trace.ext.minv)
+                    minv = If(Double.IsNaN(trace.ext.minv), 0, trace.ext.minv)
                     trace.cntPdiv = (maxv - minv) / 10
                     If trace.cntPdiv = 0 Then
                         Throw New vpex("Count/Div must be non-zero", Nothing)
@@ -233,7 +233,7 @@ Public Class baseGraphV : Inherits wc
     End Function
 
     Public Function scaleValtoScr(ByVal n As Integer, ByVal val As Integer) As Integer
-        Return CInt(val / vscrscale(n))
+        Return CInt(val * vscrscale(n))
     End Function
 
     Public Function scaleScrToVal(ByVal n As Integer, ByVal scrh As Integer) As Double

@@ -27,8 +27,8 @@ Public Class editCh
         If vch IsNot Nothing Then lst.Add(String.Format("view={0}", vch.name))
         ' setVal 1 means default and 2 means sync. Values are printed with one decimal, so finer
         ' values are rounded in the text.
-        If ext.setVal = 1 Then lst.Add(String.Format("default={0:f1}", ext.defaultValue))
-        If ext.setVal = 2 Then lst.Add(String.Format("sync={0:f1}", ext.editValue))
+        If ext.setVal = 1 Then lst.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "default={0:f1}", ext.defaultValue))
+        If ext.setVal = 2 Then lst.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "sync={0:f1}", ext.editValue))
         If labelstr IsNot Nothing AndAlso labelstr > "" Then
             lst.Add(String.Format("label=[{0}]", labelstr))
         End If

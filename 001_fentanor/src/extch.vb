@@ -203,7 +203,7 @@ Public Class extch
                 End Select
             Else
                 If scal <> 1 Then
-                    m = scal.ToString()
+                    m = scal.ToString(Globalization.CultureInfo.InvariantCulture)
                 Else
                     m = "1"
                 End If
@@ -217,9 +217,9 @@ Public Class extch
                 End Select
             Else
                 If offset > 0 Then
-                    o = "+" + offset.ToString()
+                    o = "+" + offset.ToString(Globalization.CultureInfo.InvariantCulture)
                 ElseIf offset < 0 Then
-                    o = offset.ToString()
+                    o = offset.ToString(Globalization.CultureInfo.InvariantCulture)
                 Else
                     o = ""
                 End If
@@ -251,7 +251,7 @@ Public Class extch
             replScale = Nothing
             ' Spaces are removed so the patterns need not allow for them.
             value = value.Replace(" ", "")
-            numberexp = "([+-]?([0-9]*\.)?[0-9]+)"
+            numberexp = "([+-]?([0-9]*\.)?[0-9]+([eE][+-]?[0-9]+)?)"
             access = "{([^}]+)}"
             numbergroup = "(([0-9]*\.)?[0-9]+)"
             replscmode = 0
@@ -363,8 +363,8 @@ Public Class extch
         If fstr <> "" Then lst.Add("f=" + fstr)
         If type = 2 And base <> 16 Then lst.Add("base=" + CStr(base))
         If Not isframe And base <> 10 Then lst.Add("base=" + CStr(base))
-        If Not Double.IsNaN(minv) Then lst.Add("min=" + CStr(minv))
-        If Not double.IsNaN(maxv) Then lst.Add("max=" + CStr(maxv))
+        If Not Double.IsNaN(minv) Then lst.Add("min=" + minv.ToString(Globalization.CultureInfo.InvariantCulture))
+        If Not double.IsNaN(maxv) Then lst.Add("max=" + maxv.ToString(Globalization.CultureInfo.InvariantCulture))
         If islog Then lst.Add("mode=log")
         If acdcMode > 0 Then lst.Add("acdc=" + [Enum].GetName(GetType(extch.couplinge), acdcMode))
         If lst.Count > 0 Then
@@ -476,14 +476,15 @@ Public Class extch
     End Sub
 
     ''' <summary>
-    ''' Formats bits st to e-1 and advances st to e for the next group. If any bit has a name, each
-    ''' bit is listed as number plus name. Otherwise the group is shortened to first..last.
+    ''' Formats bits st to e-1 and advances st to e for the next group. If any bit has a name, or the
+    ''' bit numbers are not consecutive, each bit is listed as number plus name. Otherwise the group
+    ''' is shortened to first..last.
     ''' </summary>
     Private Function getbitnames(ByRef st As Integer, ByVal e As Integer) As String
         Dim lst As List(Of String)
         Dim i As Integer
         Dim ret As String
-        Dim named As Boolean
+        Dim named, gap As Boolean
         lst = New List(Of String)
         For i = st To e - 1
             ' Bits from a range are named with their own number, so the digit test treats them as
@@ -494,8 +495,9 @@ Public Class extch
             Else
                 lst.Add(String.Format("{0}", bitMap(i)))
             End If
+            If i > st AndAlso bitMap(i) <> bitMap(i - 1) + 1 Then gap = True
         Next
-        If named Then
+        If named Or gap Then
             st = i
             Return Join(lst.ToArray, ",")
         Else

@@ -22,8 +22,8 @@ Public Class graphCh
         Dim lst As List(Of String)
 
         lst = New List(Of String)
-        lst.Add(String.Format("offset={0:G3}", cntmid))
-        lst.Add(String.Format("scale={0:G3}", cntPdiv))
+        lst.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "offset={0:G3}", cntmid))
+        lst.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "scale={0:G3}", cntPdiv))
         Return String.Format("{0}({1})", ext.name, Join(lst.ToArray, ","))
     End Function
     Public Sub parse(ByVal value As String)

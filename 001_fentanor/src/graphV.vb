@@ -211,7 +211,7 @@ Public Class graphV
                 If selch IsNot Nothing Then
                     ' In VB, True is -1, so -curshow gives the index 1 and "on". An example output
                     ' is "[on,0.200,0.800,off,0.200,0.800]".
-                    Return String.Format("[{0},{1:f3},{2:f3},{3},{4:f3},{5:f3}]", os(-curshow(0)), curx(0), curx(1), os(-curshow(1)), cury(0), cury(1))
+                    Return String.Format(Globalization.CultureInfo.InvariantCulture, "[{0},{1:f3},{2:f3},{3},{4:f3},{5:f3}]", os(-curshow(0)), curx(0), curx(1), os(-curshow(1)), cury(0), cury(1))
                 End If
             Catch ex As Exception
                 Throw New wdgtex("Cursor", Me, ex)
@@ -257,6 +257,7 @@ Public Class graphV
         For Each gc In Me.ch
             If gc.ext Is c Then
                 Me.ch.Remove(gc)
+                numch -= 1
                 Exit For
             End If
         Next

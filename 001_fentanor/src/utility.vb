@@ -240,7 +240,7 @@ Public Class compileParseItem
     Public Sub tostr(ByVal m As Match, ByRef r As ExtData.CompileErr)
         ' Groups msg1, msg2 and msg3 are concatenated in that order, and -1 skips one. The line
         ' group is 1-based and stored zero-based, so "12" becomes 11. An empty or zero line gives
-        ' -1, which CUInt rejects with OverflowException.
+        ' 0.
         If r.Error > "" Then Return
         Dim aa1$ = ""
         aa1 &= If(msg1 = -1, "", m.Groups(msg1).Value)
@@ -250,7 +250,7 @@ Public Class compileParseItem
             r.ScrFile = m.Groups(file).Value
         End If
         If line > -1 Then
-            r.ScrStart = CUInt(Val(m.Groups(line).Value) - 1)
+            r.ScrStart = CUInt(Math.Max(0, Val(m.Groups(line).Value) - 1))
             r.ScrCount = 0
         End If
         r.Error = aa1
