@@ -41,8 +41,9 @@ Public Class fentanorTests
         Dim old As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-            setChannels("adc(f=0.5*x-0.25,min=0.5,max=10.5)")
+            setChannels("adc(f=0.5*x-0.25,min=0.5,max=10.5)", "b(f=x+0.5)")
             Assert.Equal("adc(f=0.5*x-0.25,min=0.5,max=10.5)", extd.ch(0).ToString)
+            Assert.Equal("b(f=x+0.5)", extd.ch(1).ToString)
             g.parse("adc(offset=2.5,scale=0.5)")
             Assert.Equal("adc(offset=2.5,scale=0.5)", g.ToString)
             e = New editCh
