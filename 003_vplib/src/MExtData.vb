@@ -32,11 +32,13 @@ Public Class MExtData
                         ' boffset counts 32-bit words and is shifted by 2 to a byte address.
                         ' setVal 1 sends the default once and clears the flag, setVal 2 resends
                         ' the edited value on every call, and setVal 0 only reads back. editValue
-                        ' becomes div of the integer that was sent.
-                        .editValue = .div(CType(send(extd.varptr + (.boffset << 2), .mul(.defaultValue), True), Double))
+                        ' becomes div of the integer that was sent, negative ones included.
+                        send(extd.varptr + (.boffset << 2), .mul(.defaultValue), True)
+                        .editValue = .div(CType(.mul(.defaultValue), Integer))
                         .setVal = 0
                     Case 2
-                        .editValue = .div(CType(send(extd.varptr + (.boffset << 2), .mul(.editValue), True), Double))
+                        send(extd.varptr + (.boffset << 2), .mul(.editValue), True)
+                        .editValue = .div(CType(.mul(.editValue), Integer))
                     Case 0
                         .editValue = .div(getVal(c))
                 End Select
@@ -553,17 +555,19 @@ Public Class MExtData
             End Try
         End With
 
-        ' The loop ends only after the process has exited and both streams are drained, taking one
-        ' line from each stream in turn. The exit code is not checked; errors reach r only through
-        ' compileParseItem.check.
-        Do Until Proc.HasExited And Proc.StandardOutput.EndOfStream And Proc.StandardError.EndOfStream
+        ' The error stream is read in the background, so neither pipe can fill up and stall the
+        ' process. The loop ends only after the process has exited and the output is drained; the
+        ' error lines follow the output lines. The exit code is not checked; errors reach r only
+        ' through compileParseItem.check.
+        Dim errText As Threading.Tasks.Task(Of String) = Proc.StandardError.ReadToEndAsync()
+        Do Until Proc.HasExited And Proc.StandardOutput.EndOfStream
             If Proc.StandardOutput.EndOfStream = False Then
                 writeToTextBox(tb, Proc.StandardOutput.ReadLine, r, cdd)
             End If
-            If Proc.StandardError.EndOfStream = False Then
-                writeToTextBox(tb, Proc.StandardError.ReadLine, r, cdd)
-            End If
         Loop
+        For Each l As String In errText.Result.Split(New String() {vbCrLf, vbCr, vbLf}, StringSplitOptions.None)
+            writeToTextBox(tb, l, r, cdd)
+        Next
         Return True
     End Function
     Private Sub writeToTextBox(ByVal a As TextBox, ByVal b As String, ByRef c As CompileErr, ByVal d As List(Of compileParseItem))
