@@ -41,7 +41,7 @@ Public Class ScopeViewTests
     ''' <summary>
     ''' Channels as a config leaves them: a frame array and a 10-bit channel decoded from it.
     ''' </summary>
-    Private Shared Function frameView(ByVal trig As String) As WidgetBgnd
+    Private Shared Function frameView(ByVal trig As String, Optional ByVal xml As String = Nothing) As WidgetBgnd
         extd.array.Clear()
         extd.array.Add(New ExtData.extArray With {.type = 1, .len = 8, .data = extd.vals})
         extd.array.Add(New ExtData.extArray With {.type = 2, .len = extd.smallFrame, .boffset = 0, .data = extd.qsdata})
@@ -53,7 +53,7 @@ Public Class ScopeViewTests
         Next
         extd.cfg("g1") = New Dictionary(Of String, String) From {{"view", "[ch1(offset=500,scale=100),adc(offset=500,scale=100)]"},
                                                                 {"trigger", trig}, {"timescale", "1ms"}, {"ymode", "manual"}}
-        Dim wb As WidgetBgnd = load(view)
+        Dim wb As WidgetBgnd = load(If(xml, view))
         extd.cfg.Remove("g1")
         Return wb
     End Function
@@ -149,6 +149,149 @@ Public Class ScopeViewTests
         Assert.True(g.ch(0).cntPdiv < 100)
         extd.curmode = 2 : d._doclick(Point.Empty)
         Assert.Same(g.ch(0), g.selch)
+        ' Hovering trace 1's scale buttons gives 31 and 41.
+        d.scalechU(1) = New Rectangle(d.grid.Left + 100, d.grid.Top + 10, 10, 10)
+        d.scalechD(1) = New Rectangle(d.grid.Left + 100, d.grid.Top + 30, 10, 10)
+        Assert.Equal(31, d._doMove(New Point(d.grid.Left + 105, d.grid.Top + 15)).nn)
+        Assert.Equal(41, d._doMove(New Point(d.grid.Left + 105, d.grid.Top + 35)).nn)
+    End Sub
+
+    <Fact>
+    Public Sub LimitLinesAndPersistenceLandOnTheTrace()
+        ' Limit lines sit at the values vmin and vmax of the trace.
+        Dim wb As WidgetBgnd = frameView("")
+        Dim g As graphV = CType(wb.widgets.gChild(0), graphV)
+        Dim d As dsoV = CType(g.gChild(0), dsoV)
+        g.ch(0).ext.vmin = 300 : g.ch(0).ext.vmax = 700
+        Using bmp As New Bitmap(800, 600), gr As Graphics = Graphics.FromImage(bmp)
+            wb.widgets._Paintimg(gr)
+            gr.Clear(Color.White)
+            d.drawGraph(gr)
+            For Each v As Double In {300, 700}
+                Dim y As Integer = CInt(d.valToScrY(0, v)), n As Integer = 0
+                For x As Integer = d.grid.Left To d.grid.Right - 1
+                    For r As Integer = y - 1 To y + 1
+                        If bmp.GetPixel(x, r).ToArgb <> Color.White.ToArgb Then n += 1
+                    Next
+                Next
+                Assert.True(n > 150, v & ": " & n)
+            Next
+        End Using
+        ' Persistence marks the selected trace on a white seed: one mark a sample, 2 px apart,
+        ' in its grid row; samples below the grid mark the last row.
+        Dim seed As String = Path.Combine(Path.GetTempPath, "scopetest_seed.png")
+        Using b As New Bitmap(800, 600), gb As Graphics = Graphics.FromImage(b)
+            gb.Clear(Color.White)
+            b.Save(seed, Imaging.ImageFormat.Png)
+        End Using
+        wb = frameView("ch1>500", view.Replace(arrows, seed & "," & arrow("dn")))
+        g = CType(wb.widgets.gChild(0), graphV)
+        d = CType(g.gChild(0), dsoV)
+        Using bmp As New Bitmap(800, 600), gr As Graphics = Graphics.FromImage(bmp)
+            For n As Integer = 1 To 2
+                wb.widgets._Paintimg(gr)
+                wb.widgets._PaintImgF(gr)
+            Next
+            g.selch = g.ch(0) : g.selchn = 0 : g.persist = 1
+            g.ch(0).cntmid = 1200
+            d.updatescr()
+            gr.Clear(Color.White)
+            d.doPersist(gr, 16)
+            Dim low As Integer = 0
+            For Each i As Integer In {0, 5, 40, 70, 100}
+                Dim y As Double = d.valToScrY(0, g.ch(0).forx(i))
+                If y >= d.grid.Bottom Then low += 1
+                Dim p As Color = bmp.GetPixel(d.grid.Left + 2 * i, CInt(Math.Min(d.grid.Bottom - 1, y)))
+                Assert.True(p.B > 200 And p.R < 200 And p.G < 200, i & ": " & p.ToString)
+            Next
+            Assert.True(low > 0)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TerminalClearsAndPlacesTheCaretOnTextLines()
+        Dim t As New textV
+        t._fromXML(Nothing)
+        t.tt.Size = New Size(100, 200)
+        t.tt.CreateControl()
+        Dim feed = Sub(s As String)
+                       For Each c As Char In s
+                           extd.terminalIn(extd.termIdx) = CByte(AscW(c))
+                           extd.termIdx = (extd.termIdx + 1) Mod 1000
+                       Next
+                       t._PaintF(Nothing)
+                   End Sub
+        extd.termIdx = 0
+        feed("abc")
+        Assert.Equal("abc", t.tt.Text)
+        ' Clear, then new text: only the new text shows.
+        For Each mi As MenuItem In t.tt.ContextMenu.MenuItems
+            If mi.Text = "Clear" Then mi.PerformClick()
+        Next
+        Assert.Equal("", t.tt.Text)
+        feed("de")
+        Assert.Equal("de", t.tt.Text)
+        ' A line wider than the box, a second line, then column 3 of row 1.
+        t.tt.Text = New String("w"c, 60) & vbCrLf & "second"
+        feed(ChrW(2) & ChrW(3) & ChrW(1) & "X")
+        Assert.Equal("secXond", t.tt.Lines(1))
+        Assert.Equal(New String("w"c, 60), t.tt.Lines(0))
+    End Sub
+
+    <Fact>
+    Public Sub ValueListHoverStopsAtItsLastRow()
+        frameView("")
+        Dim key As String = StringTable.GetString(1354173305)
+        Dim x As New extra
+        x.overview.Add(0)
+        extd.obj(key) = x
+        Dim v As New viewvalV
+        extd.obj.Remove(key)
+        v.scrR = New Rectangle(0, 0, 300, 200)
+        v.scrP = {New Point(0, 0), New Point(100, 0), New Point(150, 0), New Point(250, 0)}
+        v._updateRect(v.scrR)
+        Dim h As Integer = v.fontP.Height
+        Assert.True(extd.ch.Count > 1)
+        Assert.Equal(100, v._doMove(New Point(120, h + 1)).nn)
+        Assert.Null(v._doMove(New Point(120, 2 * h + 1)))
+    End Sub
+
+    <Fact>
+    Public Sub EditorLooksUpAfterAnEntryIsRemoved()
+        frameView("")
+        Dim old As Object = extd.editor
+        Try
+            Dim ed As New editorV
+            For Each n As String In {"adc", "ch1"}
+                Dim c As New editCh
+                c.parse(n)
+                ed.ch.Add(c) : ed.numch += 1
+            Next
+            ed.rmEdit(0)
+            Assert.Equal(0, ed.lookup("ch1"))
+            Dim ex As Exception = Assert.Throws(Of Exception)(Function() ed.lookup("adc"))
+            Assert.Contains("adc", ex.Message)
+        Finally
+            extd.editor = old
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TabPaintsWithAPageIndexPastItsPages()
+        Dim tv As New tabV
+        tv.gChild = New List(Of wc) From {New tabPageV, New tabPageV}
+        Dim page As Integer = 1
+        tv.getFunc = Function(vp As Integer, md As Integer) page
+        Using bmp As New Bitmap(100, 100), gr As Graphics = Graphics.FromImage(bmp)
+            tv._PaintImgF(gr)
+            page = 5
+            tv._Paintimg(gr)
+            Assert.Null(Record.Exception(Sub() tv._PaintImgF(gr)))
+            ' Hovering it still reports the tab.
+            tv.scrR = New Rectangle(0, 0, 100, 100)
+            tv.labelstr = "" : tv.parselabel(0)
+            Assert.Same(tv, tv._doMove(New Point(50, 50)).o)
+        End Using
     End Sub
 
     <Fact>

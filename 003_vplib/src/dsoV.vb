@@ -65,17 +65,20 @@ Public Class dsoV : Inherits baseGraphV
             End With
             Return New moveres(Cursors.Hand, Me, tn)
         Else  ' if we're in the grid area, we're on a trace
-            ' tnc starts larger than any pixel distance, so the first visible trace always wins;
-            ' tn stays 100 when nothing is hit.
+            ' tnc starts larger than any pixel distance, so the first visible trace wins unless a
+            ' scale button is hit; tn stays 100 when nothing is hit.
             tnc = 21150
             tn = 100
             For Each t In mygraph.ch ' check trace-specific buttons
                 With t
+                    ' A hit button takes the hover the way a name label does, with tnc 0.
                     If scalechU(trnum).Contains(p) Then
                         tn = 30 + trnum
+                        tnc = 0
                     End If
                     If scalechD(trnum).Contains(p) Then
                         tn = 40 + trnum
+                        tnc = 0
                     End If
                 End With
                 trnum += 1
@@ -199,6 +202,7 @@ Public Class dsoV : Inherits baseGraphV
         ' image.
         If mygraph.persist > 0 Then
             iq = New Bitmap(grid.Width, grid.Height)
+            ip = New BitmapBytesRGB24(iq)
             ir = Drawing.Graphics.FromImage(iq)
             ir.DrawImageUnscaled(parts(0), 0, 0)
         End If
@@ -215,14 +219,15 @@ Public Class dsoV : Inherits baseGraphV
             _updateRect(extd.scrr)
         End If
         Try
-            ' Each row is walked with one extra byte after it, matching the i += 1 at the end of
+            ' Each row is walked with the bitmap's padding after it, matching the step at the end of
             ' each row below.
-            stride = grid.Width * 3 + 1
+            stride = ip.RowSizeBytes
             With mygraph.selch
                 ip.LockBitmap()
                 For x = 0 To grid.Width - 1
-                    ' Screen Y of the selected trace at column x, clamped to 0..grid.Height.
-                    y = CInt(Math.Min(grid.Height, Math.Max(0, vscroffset(mygraph.selchn) - .forx(x) * vscrscale(mygraph.selchn))))
+                    ' Grid row of the selected trace at column x, where samples sit 2 px apart,
+                    ' clamped to 0..grid.Height - 1.
+                    y = CInt(Math.Min(grid.Height - 1, Math.Max(0, vscroffset(mygraph.selchn) - grid.Top - .forx(x \ 2) * vscrscale(mygraph.selchn))))
                     i = y * stride + x * 3
                     b = CInt(ip.ImageBytes(i + 1))
                     ' The trace pixel's bytes 1 and 2 drop by 128, floored at 0. Byte 0 is left as
@@ -244,7 +249,7 @@ Public Class dsoV : Inherits baseGraphV
                         End If
                         i += 3
                     Next
-                    i += 1
+                    i += stride - grid.Width * 3
                 Next
             End With
         Catch ex As Exception
@@ -329,12 +334,12 @@ Public Class dsoV : Inherits baseGraphV
                     ' Dotted vmin/vmax limit lines are drawn only when vmax is positive, and each
                     ' only if it lands inside the grid.
                     If i2.ext.vmax > 0 Then
-                        tn = CInt(vscroffset(trnum) + i2.ext.vmin * vscrscale(trnum))
+                        tn = CInt(vscroffset(trnum) - i2.ext.vmin * vscrscale(trnum))
                         pen.DashPattern = New Single() {1, 5}
                         If tn > grid.Top And tn < grid.Bottom Then
                             gfx.DrawLine(pen, grid.Left, tn, grid.Right, tn)
                         End If
-                        tn = CInt(vscroffset(trnum) + i2.ext.vmax * vscrscale(trnum))
+                        tn = CInt(vscroffset(trnum) - i2.ext.vmax * vscrscale(trnum))
                         If tn > grid.Top And tn < grid.Bottom Then
                             gfx.DrawLine(pen, grid.Left, tn, grid.Right, tn)
                         End If

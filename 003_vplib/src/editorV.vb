@@ -60,6 +60,7 @@ Public Class editorV : Inherits wc
     End Sub
     Public Sub rmEdit(ByVal id As Integer)
         ch.RemoveAt(id)
+        numch -= 1
     End Sub
     Public Function lookup(ByVal s As String) As Integer
         For i35 = 0 To numch - 1

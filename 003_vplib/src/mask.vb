@@ -118,7 +118,10 @@ Public Class tabV
         bfntP = scalefont(bigfontr, Min(scrScale.X, scrScale.Y))
     End Function
     Public Overrides Sub _PaintF(ByVal tgfx As System.Drawing.Graphics)
-        gChild.Item(CInt(getFunc(vvarp, 1)))._PaintImgF(tgfx)
+        Try
+            gChild.Item(CInt(getFunc(vvarp, 1)))._PaintImgF(tgfx)
+        Catch
+        End Try
     End Sub
     Public Overrides Sub _toXML(ByVal obj As fentanor.xmlelement2)
         value2XML(obj, bfont, font2str(bigfontr))
@@ -169,7 +172,10 @@ Public Class tabV
             End If
         Next
         ' Off the headers, the current page's children get the pointer.
-        mr = gChild.Item(value)._doMove(p)
+        Try
+            mr = gChild.Item(value)._doMove(p)
+        Catch
+        End Try
         If mr IsNot Nothing Then Return mr
         If scrR.Contains(p) Then
             Return New moveres(Cursors.Default, Me, 0)

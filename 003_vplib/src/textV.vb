@@ -28,7 +28,7 @@ Public Class textV
             Case "Cut" : tt.Cut()
             Case "Copy" : tt.Copy()
             Case "Paste" : tt.Paste()
-            Case "Clear" : tt.Text = String.Empty : extd.termIdx = 0
+            Case "Clear" : tt.Text = String.Empty : extd.termIdx = 0 : nterminalchars = 0
             Case "Undo" : tt.Undo()
         End Select
     End Sub
@@ -43,6 +43,8 @@ Public Class textV
         Next
         tt = New TextBox
         tt.Multiline = True
+        ' Cursor codes address text lines, so lines are not wrapped into more display lines.
+        tt.WordWrap = False
         tt.ScrollBars = ScrollBars.Vertical
         tt.AcceptsReturn = True
         tt.ContextMenu = termmenu

@@ -59,7 +59,7 @@ Public Class viewvalV : Inherits wc
         ' gives 24, which is row 1.
         ynum = p.Y - scrR.Y - chheight
 
-        If ynum < 0 Or ynum >= extd.ch.Count * chheight Then Return Nothing
+        If ynum < 0 Or ynum >= xtra.overview.Count * chheight Then Return Nothing
         ynum \= chheight
 
         ' The hover code keeps the row in its last two digits, so the row count must stay below
