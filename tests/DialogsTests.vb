@@ -110,6 +110,15 @@ Public Class DialogsTests
             Assert.True(File.Exists(dll))
             Assert.Equal(spin, settings("spinFname"))
             Assert.True(doedit)
+            ' A second launch hands its arguments (without the program's path) to the running copy.
+            File.Delete(dll) : settings("spinFname") = oldFn : doedit = False
+            Dim starter As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../002_starter/src/bin/Debug/net48/starter.exe"))
+            Dim app As Object = Activator.CreateInstance(starter.GetType("starter.Singlecon"))
+            Dim e As New ApplicationServices.StartupNextInstanceEventArgs(New ObjectModel.ReadOnlyCollection(Of String)({plugin("again.vph"), spin}), False)
+            app.GetType.GetMethod("OnStartupNextInstance", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, New Object() {e})
+            Assert.True(File.Exists(dll))
+            Assert.Equal(spin, settings("spinFname"))
+            Assert.True(doedit)
         Finally
             settings("spinFname") = oldFn
             doedit = False
@@ -123,6 +132,12 @@ Public Class DialogsTests
         Assert.Equal(String.Format(q.weburl, "quickstart.htm"), shown(1).Last)
         Plugins.downloadnew()
         Assert.Equal("http://vendor.example/voltpaper.htm", shown(2).Last)
+        ' The main window's group manager item: the groups page for this version.
+        Dim v As Version = GetType(propscope).Assembly.GetName.Version
+        Using p As New propscope
+            CType(p.MainMenuStrip.Items("HelpMenu"), ToolStripMenuItem).DropDownItems("CheckForUpdatesToolStripMenuItem").PerformClick()
+        End Using
+        Assert.Equal(String.Format("http://www.vendor.example/groups.php?ver={0}.{1}.{2}", v.Major, v.Minor, v.Build), shown(3).Last)
         Assert.Empty(q.said)
     End Sub
 

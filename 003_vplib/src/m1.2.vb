@@ -24,7 +24,7 @@ Partial Public Class m1
     Friend WithEvents msEnableFilter As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents msDynFilter As System.Windows.Forms.ToolStripMenuItem
 
-    Private Sub init_main(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, Me.DragEnter
+    Private Sub init_main(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             fentanor.globals.extd.mainform = Me
             mf = Me
@@ -195,7 +195,7 @@ Partial Public Class m1
                             seconds = fentanor.globals.extd.nowintidx \ fentanor.globals.extd.intspacket \ fentanor.globals.extd.samplehz
                         End If
                         Dim tspan = New TimeSpan(0, 0, seconds)
-                        tlabel.Text = String.Format(My.Resources.timestamp, tspan.TotalHours, tspan.Minutes, tspan.Seconds)
+                        tlabel.Text = String.Format(My.Resources.timestamp, Math.Floor(tspan.TotalHours), tspan.Minutes, tspan.Seconds)
                     End If
                     fentanor.globals.extd.doAC()
                     If fentanor.globals.extd.frametriggered Then
@@ -242,7 +242,7 @@ Partial Public Class m1
     End Sub
 
     Public Sub donewtab()
-        Dim itemidx As Integer
+        Static itemidx As Integer
         With nctrl
             ' A control that is not licensed is never parented, and its tab and menus are not
             ' added.
@@ -372,8 +372,6 @@ Partial Public Class m1
 
     Private Sub m1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
-            ' Clearing the flag ends the redraw loop before the join below.
-            fentanor.globals.extd.running = False
             For Each dr As fentanor.ExtData.doer In fentanor.globals.extd.obj.Values
                 ' A doer that answers 1 cancels the close, and every later step, including saving
                 ' settings, is skipped.
@@ -382,6 +380,8 @@ Partial Public Class m1
                     Return
                 End If
             Next
+            ' Clearing the flag ends the redraw loop before the join below.
+            fentanor.globals.extd.running = False
             ' Waits at most one second for the redraw thread to finish.
             Globals.redrawThread.Join(1000)
             If Me.WindowState = FormWindowState.Maximized Then

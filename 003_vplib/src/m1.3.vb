@@ -232,8 +232,10 @@ Partial Public Class m1
         ' and edit mode, inmsg and visibility are restored. If the failure came before
         ' oldeditmode was read, edit mode comes back as False.
         Try
-            gr.Parent = tp
-            gr.resizeP(tp.Size, True)
+            If gr IsNot Nothing Then
+                gr.Parent = tp
+                gr.resizeP(tp.Size, True)
+            End If
             vfs = Nothing
             extd.editing = oldeditmode
             inmsg = False
