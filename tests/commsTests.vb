@@ -32,6 +32,9 @@ Public Class commsTests
         Public Overrides Sub Close()
             log.Add("close")
         End Sub
+        Public Overrides Sub Open(ByVal portN As String, ByVal baud As Integer)
+            log.Add("open " & portN)
+        End Sub
     End Class
 
     Private ReadOnly oldCom As PData, oldMf As Form
@@ -184,6 +187,68 @@ Public Class commsTests
         ' The two packets of the first segment went one row apart, before packet 4.
         Assert.Equal(Packet(1)(366), extd.vals(extd.nowintidx - extd.intspacket))
         Assert.Equal(Packet(0)(369), extd.vals(extd.nowintidx - 2 * extd.intspacket + 3))
+
+        ' Single shot on a frame trigger: a new frame stops the board, and the rest of that packet
+        ' still decodes.
+        extd.framegraph = New graphV
+        extd.framegraph.tr.runMode = Trigger.runModeE.singleshot
+        extd.frametriggered = True
+        s = Segment(&H1A, Packet(5), Packet(6))
+        s.AddRange(Mark(&H1A)) : s.Add(2)
+        s.AddRange(New Byte(15) {})
+        FeedInChunks(s, 701)
+        extd.frametriggered = False : extd.framegraph = Nothing
+        Assert.Contains("close", p.log)
+        last = Packet(6)
+        For i As Integer = 0 To 3
+            Assert.Equal(CDbl(last(366 + i)), extd.getVal(extd.lookup(names(i))))
+        Next
+        Assert.Equal(CDbl(last(370)), extd.getVal(extd.lookup("ex")))
+        Assert.Equal(Packet(5)(366), extd.vals(extd.nowintidx - extd.intspacket))
+    End Sub
+
+    <Fact>
+    Public Sub MemoryReplyIsCopiedFromAfterItsLengthWord()
+        ' Reply to command 1: a length word counting itself, then the memory; three copies behind
+        ' E4 markers, after some bytes still coming from before.
+        extd.changeBufferSize("Auto")
+        Dim mem(99) As Byte
+        For i As Integer = 0 To 99 : mem(i) = CByte((i * 7 + 3) Mod 256) : Next
+        Dim s As New List(Of Byte)({5, 6, 7})
+        For k As Integer = 0 To 2
+            s.AddRange(Mark(&HE4)) : s.AddRange(BitConverter.GetBytes(104)) : s.AddRange(mem)
+        Next
+        p.iomode = PData.iom.ReadMem
+        p.Feed(s)
+        Assert.Equal(PData.iom.doNothing, CType(p.iomode, PData.iom))
+        Assert.Equal(100, pio.memlen)
+        Dim got(99) As Byte
+        Buffer.BlockCopy(extd.vals, 0, got, 0, 100)
+        Assert.Equal(mem, got)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectInMode0ReportsTheConnection()
+        Dim settings As Configuration.ApplicationSettingsBase = CType(GetType(PCom).Assembly.GetType("vplib.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim oldport As Object = settings("port"), oldtabs As TabControl = vplib.Globals.gtabs
+        Dim oldgraphs As New List(Of graphV)(extd.allgraphs)
+        ' The board answers with the config already applied, so nothing is reconfigured.
+        extd.mode = 0 : extd.connected = False
+        settings("port") = "ttyT"
+        p.cfg = {"cfg: a"} : extd.cfgcurrent = p.cfg : pio.conduitstate = 7
+        vplib.Globals.gtabs = New TabControl
+        vplib.Globals.gtabs.TabPages.Add(New TabPage) : vplib.Globals.gtabs.TabPages.Add(New TabPage)
+        vplib.Globals.gtabs.SelectedIndex = 1
+        extd.allgraphs.Clear()
+        Try
+            Assert.True(pio.startIO(0))
+            Assert.True(extd.connected)
+            Assert.Contains("open ttyT", p.log)
+        Finally
+            settings("port") = oldport : vplib.Globals.gtabs = oldtabs
+            extd.allgraphs.AddRange(oldgraphs)
+            extd.connected = False : extd.cfgcurrent = Nothing
+        End Try
     End Sub
 
     <Fact>

@@ -107,6 +107,23 @@ Public Class fileioTests
                 Assert.Equal(orig(offs(c) + k * 2), extd.vals(c + k * 3))
             Next
         Next
+
+        ' A file from another program may keep a channel as double (type 0) or integer (type 20).
+        Using w As New BinaryWriter(File.Create(f))
+            For Each c As Tuple(Of String, Integer) In {Tuple.Create("d", 0), Tuple.Create("s", 10), Tuple.Create("n", 20)}
+                For Each x As Integer In {c.Item2, 3, 1, 0, 2} : w.Write(x) : Next
+                w.Write(c.Item1.ToCharArray) : w.Write(CByte(0))
+                For k As Integer = 1 To 3
+                    If c.Item2 = 0 Then w.Write(k + 0.25) Else If c.Item2 = 10 Then w.Write(CSng(-k)) Else w.Write(k * 2)
+                Next
+            Next
+        End Using
+        fileio.openmat(f)
+        Assert.Equal(3, extd.numCh)
+        Assert.Equal({"d", "s", "n"}, {extd.ch(0).name, extd.ch(1).name, extd.ch(2).name})
+        For k As Integer = 1 To 3
+            Assert.Equal({CInt((k + 0.25) * 1000), -k * 1000, k * 2000}, {extd.vals((k - 1) * 3), extd.vals((k - 1) * 3 + 1), extd.vals((k - 1) * 3 + 2)})
+        Next
         File.Delete(f)
     End Sub
 

@@ -2,10 +2,11 @@ Public Class PCom : Inherits vplib.PData
   Private mux As Object = New Object
   Private WithEvents COMPort As DisposableSerialPort
   ''' <summary>
-  ''' Creates a new port on every Open and attaches the receive and error handlers.
+  ''' Creates a new port on every Open, releasing the old one, and attaches the receive and error handlers.
   ''' </summary>
   Public Sub New2()
     Try
+      If COMPort IsNot Nothing Then COMPort.Dispose()
       COMPort = New DisposableSerialPort
       AddHandler COMPort.DataReceived, AddressOf SerialDataReceived
       AddHandler COMPort.ErrorReceived, AddressOf COMPort_ErrorReceived

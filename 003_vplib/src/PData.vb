@@ -527,6 +527,7 @@ Public Class PData
         copy((ap1 + triggerIdx), extd.qsdata, 0, extd.qslen - mark)
         If extd.frametriggered AndAlso extd.framegraph.tr.runMode = Trigger.runModeE.singleshot Then
           pio.doStopIO()
+          ap1 += extd.qslen
           Exit Sub
         End If
       End If
@@ -540,13 +541,13 @@ Public Class PData
   Protected Function ioMem(ByVal p As Integer, ByVal pend As Integer) As Boolean
     Try
       ' The first word counts its own four bytes. For example, a 104-byte reply holds 100 bytes of
-      ' memory.
+      ' memory. pend is the reply's last byte.
       pio.memlen = BitConverter.ToInt32(b, p) - 4
-      If pio.memlen + 4 <> (pend - p) Then
+      If pio.memlen + 4 <> (pend - p + 1) Then
         Tracer(String.Format("Mem len was {0} MemReply len {1} ", pio.memlen, pend - p), 1)
         Exit Function
       End If
-      copy(0, extd.vals, 0, pio.memlen)
+      copy(p + 4, extd.vals, 0, pio.memlen)
       Tracer(String.Format("memlen {0}", pio.memlen), 0)
       ' After one good reply, further input is ignored.
       iomode = iom.doNothing

@@ -145,7 +145,7 @@ Public Class PropIO
             compileParseItem.load(extd.plugindir & StringTable.GetString(1354188787), cplist)
 
             rs.ScrFile = fname : fn = Path.GetFileNameWithoutExtension(fname)
-            fp = Path.GetDirectoryName(fname)
+            fp = Path.GetDirectoryName(fname) : outputdir = fp
             Dim ccexe As String = My.Settings.ccompiler
             Dim ccdir As String = Path.GetDirectoryName(ccexe)
             envvars.Item(StringTable.GetString(1354188676)) = StringTable.GetString(1354188703) & Path.GetDirectoryName(ccexe)
@@ -388,6 +388,7 @@ Public Class PropIO
             st.ShowDialog(Globals.mf)
             lresult.tip.AppendLine(StringTable.GetString(1354188159))
             extd.loaded = extd.loadmsg(lresult, True)
+            Return extd.loaded
         End If
     End Function
 

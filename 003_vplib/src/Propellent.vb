@@ -7,7 +7,7 @@ Imports Microsoft.Win32
 Public Class Propellent
 
     <DllImport("Propellent.dll", EntryPoint:="InitPropellent", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
-    Private Shared Sub InitPropellent(ByVal p0 As IntPtr, ByVal p1 As Boolean, ByVal p2 As IntPtr)
+    Private Shared Sub InitPropellent(ByVal p0 As IntPtr, ByVal p1 As Boolean, ByVal p2 As StringBuilder)
     End Sub
     <DllImport("Propellent.dll", EntryPoint:="FinalizePropellent", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)>
     Private Shared Sub FinalizePropellent()
@@ -81,7 +81,7 @@ Public Class Propellent
         Dim ns As String = "Init"
         Try
             Pc = New StringBuilder(PChar)
-            InitPropellent(Winhandel, StorePrefs, IntPtr.Zero)
+            InitPropellent(Winhandel, StorePrefs, If(PChar = String.Empty, Nothing, Pc))
             SetGUIMode(GUIMode.OFF)
             Try
                 Pc = New StringBuilder(getlibdir())

@@ -587,7 +587,7 @@ Public Class fileio
                         stime = matread(regR, h(0))
                     Case Else
                         'assume channel
-                        regR.BaseStream.Seek(h(1) * 4, SeekOrigin.Current)
+                        regR.BaseStream.Seek(h(1) * If(h(0) = matfmt.mdouble, 8, 4), SeekOrigin.Current)
                         extd.ch(extd.numCh).name = varName
                         extd.numCh += 1
                 End Select
@@ -619,12 +619,11 @@ Public Class fileio
 
                         'assume channel
                         fin = chS
-                        ' Only single-precision channels are loaded. Each value is multiplied by
-                        ' 1000 and rounded, so 1.2345 gives 1235.
+                        ' Each value is multiplied by 1000 and rounded, so 1.2345 gives 1235.
                         Select Case h(0)
-                            Case matfmt.msingle
+                            Case matfmt.msingle, matfmt.mdouble, matfmt.minteger
                                 For i = 1 To h(1)
-                                    extd.vals(fin) = CInt(CSng(regR.ReadSingle * 1000))
+                                    extd.vals(fin) = CInt(CSng(matread(regR, h(0)) * 1000))
                                     ' Channel chS fills vals at chS, chS+numCh, chS+2*numCh and so
                                     ' on.
                                     fin += extd.numCh
