@@ -209,6 +209,14 @@ Public Class commsTests
 
     <Fact>
     Public Sub MemoryReplyIsCopiedFromAfterItsLengthWord()
+        ' The request, command 1, goes out to the board (no board answers here, so nothing is shown).
+        extd.running = False : extd.memptr = &H100 : extd.connected = True
+        Try
+            pio.getMem()
+            Assert.Contains(BitConverter.ToString(New Byte() {0, 0, 0, 1, 0, 0, 0, &HFF}), p.log)
+        Finally
+            extd.running = True : extd.memptr = 0 : extd.connected = False
+        End Try
         ' Reply to command 1: a length word counting itself, then the memory; three copies behind
         ' E4 markers, after some bytes still coming from before.
         extd.changeBufferSize("Auto")

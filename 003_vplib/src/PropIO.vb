@@ -651,7 +651,7 @@ cktreturn:
 
             ' Up to three requests, each given 200 ms to switch iomode to 4.
             For vx = 0 To 2
-                com.iomode = 3 : com.Send(-1, 1)
+                com.iomode = 3 : com.Send(-1, 1, True)
                 Threading.Thread.Sleep(200)
                 If com.iomode = 4 Then
                     rbx.AppendFormat(StringTable.GetString(1354190650), memlen, extd.wirePacketLen \ 4, memlen \ extd.wirePacketLen)
