@@ -238,7 +238,7 @@ Public Class commsTests
     <Fact>
     Public Sub ConnectInMode0ReportsTheConnection()
         Dim settings As Configuration.ApplicationSettingsBase = CType(GetType(PCom).Assembly.GetType("vplib.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
-        Dim oldport As Object = settings("port"), oldtabs As TabControl = vplib.Globals.gtabs
+        Dim oldport As Object = settings("port"), oldbaud As Object = settings("baud"), oldtabs As TabControl = vplib.Globals.gtabs
         Dim oldgraphs As New List(Of graphV)(extd.allgraphs)
         ' The board answers with the config already applied, so nothing is reconfigured.
         extd.mode = 0 : extd.connected = False
@@ -253,9 +253,9 @@ Public Class commsTests
             Assert.True(extd.connected)
             Assert.Contains("open ttyT", p.log)
         Finally
-            settings("port") = oldport : vplib.Globals.gtabs = oldtabs
+            settings("port") = oldport : settings("baud") = oldbaud : vplib.Globals.gtabs = oldtabs
             extd.allgraphs.AddRange(oldgraphs)
-            extd.connected = False : extd.cfgcurrent = Nothing
+            extd.connected = False : extd.loaded = False : extd.cfgcurrent = Nothing
         End Try
     End Sub
 
