@@ -29,7 +29,13 @@ Public NotInheritable Class About
         Me.TextBoxDescription.Text = My.Application.Info.Description
         ' Image.FromFile throws if the logo file is missing, and keeps the file locked until the
         ' image is disposed.
-        Me.LogoPictureBox.Image = Image.FromFile(Globals.pcmb(extd.visdir, "VisionProbe Logo DEMO.png"))
+        myimage = Image.FromFile(Globals.pcmb(extd.visdir, "VisionProbe Logo DEMO.png"))
+        Me.LogoPictureBox.Image = myimage
+    End Sub
+
+    Private Sub About_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        Me.LogoPictureBox.Image = Nothing
+        If myimage IsNot Nothing Then myimage.Dispose()
     End Sub
 
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click

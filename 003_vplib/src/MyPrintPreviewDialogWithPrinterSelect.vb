@@ -55,6 +55,7 @@ Partial Public Class MyPrintPreviewDialogWithPrinterSelect
             ' Landscape is forced after every printer choice, whatever the dialog returned.
             Me.Document.DefaultPageSettings.Landscape = True
             Me.sslStatus.Text = Me.Document.PrinterSettings.PrinterName
+            Me.PrintPreviewControl.InvalidatePreview()
         End If
     End Sub
 

@@ -134,9 +134,9 @@ Partial Public Class OpenCV
 
                     descrpos += yinc
                 Catch ex As Exception
-                    ' Any bad setting aborts the whole tab. The message carries the rest of the
-                    ' layout text, not the inner exception.
-                    Throw New Exception(String.Format("invalid setting {0}/{1}", tpage.Name, ttitle))
+                    ' Any bad setting aborts the whole tab. The message carries the tab title and
+                    ' the rest of the layout text, with the inner exception.
+                    Throw New Exception(String.Format("invalid setting {0}/{1}", tpage.Text, ttitle), ex)
                 End Try
 
             Next
@@ -168,7 +168,7 @@ Partial Public Class OpenCV
             If .source = "true color" Then
                 srcPropR.Checked = True
             ElseIf .source.StartsWith("file:") Then
-                camT.Text = .source.Substring(6)
+                camT.Text = .source.Substring(5)
                 srcWebR.Checked = True
                 srcchanged(srcWebR, Nothing)
             Else
@@ -248,7 +248,7 @@ Partial Public Class OpenCV
         For Each ctl In Tabs.SelectedTab.Controls
             If TypeOf ctl Is System.Windows.Forms.ScrollBar Then
                 Dim ctltag As String = ctl.Tag
-                Dim cid As Int32 = vali(ctltag.Split(":"c)(1))
+                Dim cid As Int32 = vali(ctltag.Split(","c)(1))
                 Dim i = 0
                 ' sname is the preset's id list split on whitespace; the position of the matching
                 ' id picks which hvals entry goes into this scroll bar.

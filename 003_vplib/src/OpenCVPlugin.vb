@@ -472,7 +472,7 @@ Public Class OverviewV
   If Not m Is Nothing Then Return m
   If Not scrR.Contains(p) Then Return Nothing
   ' Row 0 is the header, so each later row maps to an overview position.
-  Dim k As Integer = (p.Y - scrR.Y - lines) \ lines
+  Dim k As Integer = (p.Y - scrR.Y) \ lines - 1
   If k < 0 Or k >= ov.overview.Count Then Return Nothing
   k = ov.overview(k)
   ' hovmode holds the channel index, plus 100 over the graph column or 200 over the editor

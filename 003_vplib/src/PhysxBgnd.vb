@@ -110,7 +110,7 @@ Public Class PhysxBgnd
         Dim offsc As Integer
         Dim outPtr = GCHandle.Alloc(outV, GCHandleType.Pinned)
         Globals.Tracer("Physx Bground", 0)
-        Dim cfg As IntPtr
+        Dim cfg, cvD, output As IntPtr
         Try
             cfg = cv4vpGetCfg()
         Catch ex As Exception
@@ -118,17 +118,17 @@ Public Class PhysxBgnd
             Return
         End Try
         Try
-            checkstat(cv4vpInit(0, IntPtr.Zero, Nothing, Nothing, IntPtr.Zero), "Init")
+            checkstat(cv4vpInit(0, cfg, cvD, output, IntPtr.Zero), "Init")
             ' This loop has no exit. It ends only through an exception or an abort, and either way
             ' Finally disposes the native state.
             Do
                 offsc = 0
                 For Each x As fentanor.extch In inch
-                    outV(offsc) = fentanor.globals.extd.getVal(x)
+                    inV(offsc) = fentanor.globals.extd.getVal(x)
                     offsc += 1
                 Next
                 Try
-                    checkstat(cv4vpProcess(IntPtr.Zero, IntPtr.Zero, inPtr.AddrOfPinnedObject, outPtr.AddrOfPinnedObject), "Proc")
+                    checkstat(cv4vpProcess(cvD, IntPtr.Zero, inPtr.AddrOfPinnedObject, outPtr.AddrOfPinnedObject), "Proc")
                 Catch ex As Exception
                     status = "Serious Error: " & ex.Message
                     Threading.Thread.Sleep(1000)
@@ -147,7 +147,7 @@ Public Class PhysxBgnd
             Loop
         Catch ex As Exception
         Finally
-            cv4vpDispose(IntPtr.Zero)
+            cv4vpDispose(cvD)
         End Try
         inPtr.Free()
         outPtr.Free()

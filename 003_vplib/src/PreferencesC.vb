@@ -109,6 +109,7 @@ Public Class PreferencesC
                     baudB.SelectedIndex = 1
             End Select
             With folderL
+                .Items.Clear()
                 For Each s As String In My.Settings.otherfirmware.Split("|"c)
                     .Items.Add(s)
                 Next

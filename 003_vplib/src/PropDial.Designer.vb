@@ -25,6 +25,7 @@ Partial Class PropDial
         '
         'Button1
         '
+        Me.Button1.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Button1.Location = New System.Drawing.Point(265, 277)
         Me.Button1.Name = "Button1"
         Me.Button1.Size = New System.Drawing.Size(77, 26)
@@ -35,6 +36,7 @@ Partial Class PropDial
         'cancelb
         '
         Me.cancelb.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.cancelb.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.cancelb.Location = New System.Drawing.Point(348, 277)
         Me.cancelb.Name = "cancelb"
         Me.cancelb.Size = New System.Drawing.Size(77, 26)

@@ -222,9 +222,10 @@ Public Class WelViewPort
 		combo = Me.folderL
 		' This is a rough count of characters that fit in the combo, with a floor of 10. For
 		' example, 400 px wide and an "A" of 10 px gives 320.
-		lastshort = Math.Max(10, CInt(combo.Width * 8 / _
-		  Graphics.FromImage(New Bitmap(1, 1)).MeasureString("A", _
-		  combo.Font).Width))
+		Using bm As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bm)
+			lastshort = Math.Max(10, CInt(combo.Width * 8 / _
+			  g.MeasureString("A", combo.Font).Width))
+		End Using
 
 		Dim linesData As New List(Of String)
 		Dim strLine As String

@@ -256,13 +256,10 @@ Public Class WidgetBgnd
             If Not extd.curctrl Is Nothing Then
                 Parent.Focus()
 
-                If Not extd.curctrl Is Nothing Then
-                    extd.curctrl._doclick(e.Location)
-                    extd.bigr = True
-                ElseIf TypeOf Me.Parent Is FullScreen Then
-                    RaiseEvent Done()
-                End If
-
+                extd.curctrl._doclick(e.Location)
+                extd.bigr = True
+            ElseIf TypeOf Me.Parent Is FullScreen Then
+                RaiseEvent Done()
             End If
             ' Rerun hover handling so the cursor and hover state reflect the new selection.
             tpMouseMoveO(sender, e)
@@ -608,7 +605,7 @@ Public Class WidgetBgnd
         ' dfstr.xml holds allwidgets, then type elements keyed by nam, then saved widgets. The
         ' match is removed before appending so saves do not pile up.
         For Each xo As xmlelement2 In x.ChildNodes
-            If xo.Name = extd.curctrl.name Then
+            If xo.GetAttribute("nam") = extd.curctrl.name Then
                 x.RemoveChild(xo)
                 ' Leave at once because ChildNodes just changed under the loop.
                 Exit For
@@ -627,6 +624,7 @@ Public Class WidgetBgnd
     Public Sub setDefault()
         Dim dom As xmldocument2 = atp()
         Dim ss As xmlelement2 = getTypeList(dom, False)
+        If ss Is Nothing Then Exit Sub
         For Each x As xmlelement2 In ss.ChildNodes
             If x.GetAttribute("nam") = extd.curctrl.name Then
                 ' The replacement is built under the same parent before the old widget is removed

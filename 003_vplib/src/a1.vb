@@ -51,8 +51,10 @@ Partial Public Class Properties
             Dim x As Integer
             Dim v, t As String
             x = dg.CurrentCell.RowIndex()
+            ' The grid may be sorted, so the row comes from the grid row's bound item.
+            Dim r As DataRow = CType(dg.Rows(x).DataBoundItem, DataRowView).Row
 
-            With Me.l.Rows(x)
+            With r
                 v = .Item(1).ToString
                 t = .Item(2).ToString
             End With
@@ -76,7 +78,7 @@ Partial Public Class Properties
                 ' For other types, normal in-place text editing goes ahead.
                 Return
             End If
-            Me.l.Rows(x).Item(1) = v
+            r.Item(1) = v
             Try
                 RaiseEvent save(Me)
             Catch ex As Exception

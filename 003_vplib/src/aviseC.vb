@@ -108,7 +108,7 @@ putval:                 buff(myp) = ival And 255 : buff(myp + 1) = (ival >> 8) A
         Dim tt(24000) As Byte
         For i As Integer = 0 To 24000 : tt(i) = CByte(1 + i Mod 255) : Next
         tt(24000) = 0
-        Return tt.ToString
+        Return Encoding.GetEncoding(28591).GetString(tt)
     End Function
 
 End Class

@@ -114,7 +114,7 @@ Public Class physxCV
                 y += inc
             Catch ex As Exception
                 ' Any failure stops parsing, and this page is never added to Tabs.
-                Throw New Exception(String.Format("Parse of >{0}< >{1}< failed", tp.Name, ll))
+                Throw New Exception(String.Format("Parse of >{0}< >{1}< failed", tp.Text, ll), ex)
             End Try
         Next
         Tabs.TabPages.Add(tp)
