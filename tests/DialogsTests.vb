@@ -119,6 +119,8 @@ Public Class DialogsTests
             Assert.True(File.Exists(dll))
             Assert.Equal(spin, settings("spinFname"))
             Assert.True(doedit)
+            ' Each launch's plug-in shows its help page.
+            Assert.Equal(2, shown(2).Count(Function(l) l.EndsWith(".html")))
         Finally
             settings("spinFname") = oldFn
             doedit = False
