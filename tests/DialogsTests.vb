@@ -11,7 +11,7 @@ Public Class DialogsTests
     Implements IDisposable
 
     ''' <summary>Records the messages instead of showing them (MessageBox and ErrMsg are modal).</summary>
-    Private Class quietExt
+    Friend Class quietExt
         Inherits MExtData
         Public said As New List(Of String)
         Public Overrides Sub msg(ByVal str As String)
@@ -27,7 +27,7 @@ Public Class DialogsTests
     Private ReadOnly shownLog As String
     Private ReadOnly oldExtd As ExtData
     Private ReadOnly q As New quietExt
-    Private Shared ReadOnly settings As System.Configuration.ApplicationSettingsBase = CType(GetType(Plugins).Assembly.GetType("vplib.My.MySettings").GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
+    Friend Shared ReadOnly settings As System.Configuration.ApplicationSettingsBase = CType(GetType(Plugins).Assembly.GetType("vplib.My.MySettings").GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
 
     Public Sub New()
         If extd Is Nothing Then vplib.Globals.init()

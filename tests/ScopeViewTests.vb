@@ -28,7 +28,7 @@ Public Class ScopeViewTests
         Return fn
     End Function
 
-    Private Shared Function load(ByVal xml As String) As WidgetBgnd
+    Friend Shared Function load(ByVal xml As String) As WidgetBgnd
         Dim fn As String = Path.GetTempFileName
         File.WriteAllText(fn, xml)
         Dim wb As New WidgetBgnd

@@ -10,23 +10,9 @@ Imports System.Reflection
 Public Class widgetsTests
     Implements IDisposable
 
-    ''' <summary>Records the messages instead of showing them (MessageBox and ErrMsg are modal).</summary>
-    Private Class quietExt
-        Inherits MExtData
-        Public said As New List(Of String)
-        Public Overrides Sub msg(ByVal str As String)
-            said.Add(str)
-        End Sub
-        Public Overrides Function errmsg(ByVal ex As Exception, ByVal exp As String) As Boolean
-            said.Add(exp)
-            Return False
-        End Function
-    End Class
-
     Private ReadOnly tmp As String = Path.Combine(Path.GetTempPath(), "widgettest" & Guid.NewGuid.ToString("N"))
     Private ReadOnly oldExtd As ExtData
-    Private ReadOnly q As New quietExt
-    Private Shared ReadOnly settings As System.Configuration.ApplicationSettingsBase = CType(GetType(Plugins).Assembly.GetType("vplib.My.MySettings").GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
+    Private ReadOnly q As New DialogsTests.quietExt
 
     Public Sub New()
         If extd Is Nothing Then vplib.Globals.init()
@@ -53,16 +39,6 @@ Public Class widgetsTests
     Private Shared Sub raise(ByVal c As Control, ByVal handler As String, ByVal e As EventArgs)
         GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
     End Sub
-
-    Private Function load(ByVal xml As String) As WidgetBgnd
-        Dim fn As String = Path.Combine(tmp, "view.xml")
-        File.WriteAllText(fn, xml)
-        Dim wb As New WidgetBgnd
-        wb.init(fn)
-        wb.resizeP(New Size(800, 600), True)
-        wb.fromcfg()
-        Return wb
-    End Function
 
     <Fact>
     Public Sub VisionSettingsKeepCameraAndTakeColourPresets()
@@ -103,7 +79,7 @@ Public Class widgetsTests
 
     <Fact>
     Public Sub PreferencesDefaultsListTheFoldersOnce()
-        settings("otherfirmware") = "fw1|fw2"
+        DialogsTests.settings("otherfirmware") = "fw1|fw2"
         ' The program's main window (the status bar serves another form).
         Dim oldmf As Form = mf
         mf = New Form
@@ -113,7 +89,7 @@ Public Class widgetsTests
                 Dim folders As ListBox = ctl(p, "folderL")
                 Assert.Equal({"fw1", "fw2"}, folders.Items.Cast(Of String).ToArray)
                 CType(ctl(p, "defaultB"), Button).PerformClick()
-                Assert.Equal(CStr(settings("otherfirmware")).Split("|"c), folders.Items.Cast(Of String).ToArray)
+                Assert.Equal(CStr(DialogsTests.settings("otherfirmware")).Split("|"c), folders.Items.Cast(Of String).ToArray)
             End Using
         Finally
             mf.Dispose()
@@ -172,7 +148,7 @@ Public Class widgetsTests
     <Fact>
     Public Sub WidgetDefaultsAreSavedOnceAndReverted()
         File.WriteAllText(Path.Combine(tmp, "dfstr.xml"), "<allwidgets></allwidgets>")
-        Dim wb As WidgetBgnd = load("<cboxes nam=""v"" rect=""0,0,400,300""><verticalbar nam=""b1"" rect=""0,0,10,50"" pts=""0 0,10 50""/></cboxes>")
+        Dim wb As WidgetBgnd = ScopeViewTests.load("<cboxes nam=""v"" rect=""0,0,400,300""><verticalbar nam=""b1"" rect=""0,0,10,50"" pts=""0 0,10 50""/></cboxes>")
         Dim b1 As wc = wb.widgets.gChild(0)
         extd.curctrl = b1
         Try
@@ -203,7 +179,7 @@ Public Class widgetsTests
     Public Sub FullScreenEmptyClickIsDone()
         Dim oldmf As Form = mf
         If mf Is Nothing Then mf = New Form
-        Dim wb As WidgetBgnd = load("<cboxes nam=""v"" rect=""0,0,400,300""></cboxes>")
+        Dim wb As WidgetBgnd = ScopeViewTests.load("<cboxes nam=""v"" rect=""0,0,400,300""></cboxes>")
         Dim done As Integer = 0
         AddHandler wb.Done, Sub() done += 1
         Using fs As New FullScreen
