@@ -25,6 +25,7 @@ Public Class MExtData
         My.Settings.port = p
     End Sub
     Public Overrides Sub sendDefaults()
+        Dim sent As Integer
         For Each c As extch In extd.ch
             With c
                 Select Case .setVal
@@ -33,12 +34,14 @@ Public Class MExtData
                         ' setVal 1 sends the default once and clears the flag, setVal 2 resends
                         ' the edited value on every call, and setVal 0 only reads back. editValue
                         ' becomes div of the integer that was sent, negative ones included.
-                        send(extd.varptr + (.boffset << 2), .mul(.defaultValue), True)
-                        .editValue = .div(CType(.mul(.defaultValue), Integer))
+                        sent = CType(.mul(.defaultValue), Integer)
+                        send(extd.varptr + (.boffset << 2), sent, True)
+                        .editValue = .div(sent)
                         .setVal = 0
                     Case 2
-                        send(extd.varptr + (.boffset << 2), .mul(.editValue), True)
-                        .editValue = .div(CType(.mul(.editValue), Integer))
+                        sent = CType(.mul(.editValue), Integer)
+                        send(extd.varptr + (.boffset << 2), sent, True)
+                        .editValue = .div(sent)
                     Case 0
                         .editValue = .div(getVal(c))
                 End Select

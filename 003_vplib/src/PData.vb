@@ -544,7 +544,7 @@ Public Class PData
       ' memory. pend is the reply's last byte.
       pio.memlen = BitConverter.ToInt32(b, p) - 4
       If pio.memlen + 4 <> (pend - p + 1) Then
-        Tracer(String.Format("Mem len was {0} MemReply len {1} ", pio.memlen, pend - p), 1)
+        Tracer(String.Format("Mem len was {0} MemReply len {1} ", pio.memlen, pend - p + 1), 1)
         Exit Function
       End If
       copy(p + 4, extd.vals, 0, pio.memlen)
