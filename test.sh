@@ -10,4 +10,4 @@ dotnet build -nologo -v q 002_starter/src/starter.vbproj
 
 dotnet build -nologo -v q tests/tests.vbproj
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-xvfb-run -a mono "$runner" tests/bin/Debug/net48/tests.dll -parallel none "$@"
+LD_PRELOAD="$PWD/stubs/bin/libptyshim.so" xvfb-run -a mono "$runner" tests/bin/Debug/net48/tests.dll -parallel none "$@"

@@ -208,6 +208,32 @@ Public Class commsTests
     End Sub
 
     <Fact>
+    Public Sub StreamGoesOnAfterTheLineFilledWhileNothingRead()
+        ' The board stand-in on a pseudo-terminal (test.sh preloads the serial shim); PCom opens it as Connect does.
+        Dim link As String = Path.Combine(Path.GetTempPath(), "ttyTEST" & Process.GetCurrentProcess.Id)
+        Dim board As Process = Process.Start("mono", String.Format("""{0}"" --link {1}", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/bin/board.exe"), link))
+        Dim port As New PCom
+        Try
+            While Not File.Exists(link) : Threading.Thread.Sleep(50) : End While
+            com = port
+            port.Open(link, 1000000)
+            port.iomode = PData.iom.doNothing
+            port.Send(-1, 2, True)
+            ' The board streams until the line is full, while nothing reads it.
+            Threading.Thread.Sleep(1000)
+            port.iomode = PData.iom.ReadData
+            Threading.Thread.Sleep(500)
+            Dim got As Long = pio.bytesRcv
+            Threading.Thread.Sleep(500)
+            Assert.True(pio.bytesRcv > got)
+        Finally
+            port.Close()
+            board.Kill()
+            File.Delete(link)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MemoryReplyIsCopiedFromAfterItsLengthWord()
         ' The request, command 1, goes out to the board (no board answers here, so nothing is shown).
         extd.running = False : extd.memptr = &H100 : extd.connected = True

@@ -4,8 +4,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' The serial port PCom opens. Mono never raises SerialPort.DataReceived, so a background thread
-''' started by Open polls BytesToRead and raises DataReceived whenever more bytes are waiting than
-''' after the last check. Close and Dispose stop the thread.
+''' started by Open polls BytesToRead and raises DataReceived whenever bytes are waiting, also bytes
+''' that an earlier handler call left unread. Close and Dispose stop the thread.
 ''' </summary>
 Public Class DisposableSerialPort : Inherits SerialPort
   Public Shadows Event DataReceived As SerialDataReceivedEventHandler
@@ -41,15 +41,9 @@ Public Class DisposableSerialPort : Inherits SerialPort
     ' The event arguments have no public constructor.
     Dim args As SerialDataReceivedEventArgs = CType(Activator.CreateInstance(GetType(SerialDataReceivedEventArgs),
       BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {SerialData.Chars}, Nothing), SerialDataReceivedEventArgs)
-    Dim seen, n As Integer
     Try
       While reading
-        n = BytesToRead
-        If n > seen Then
-          RaiseEvent DataReceived(Me, args)
-          n = BytesToRead
-        End If
-        seen = n
+        If BytesToRead > 0 Then RaiseEvent DataReceived(Me, args)
         Thread.Sleep(2)
       End While
     Catch ex As Exception
