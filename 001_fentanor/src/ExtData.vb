@@ -91,11 +91,11 @@ Partial Public Class ExtData
                 Return descs
             End Get
         End Property
-        Public Sub New(ByVal a1 As Image, ByVal b2 As String, ByVal c2 As String, ByVal d2 As String)
-            Me.picI = a1
-            Me.names = b2
-            Me.descs = c2
-            Me.fname = d2
+        Public Sub New(ByVal icon As Image, ByVal appletName As String, ByVal appletDesc As String, ByVal fullPath As String)
+            Me.picI = icon
+            Me.names = appletName
+            Me.descs = appletDesc
+            Me.fname = fullPath
         End Sub
 
     End Class
@@ -255,25 +255,23 @@ Partial Public Class ExtData
     Public mainform As mform
     Public firmwareL As New List(Of firmwareData)
     Public topfile As New List(Of String)
-    Private Function makeTool(ByVal spinfname As String, ByRef lvd As firmwareData) As Boolean
+    Private Function makeTool(ByVal spinfname As String, ByRef entry As firmwareData) As Boolean
         Dim nam As String
-        Dim des As String = spinfname
         Dim pic As Image = greenL
-        Dim sl As String = ""
-        Dim s As String
+        Dim desc As String = ""
+        Dim text As String
         Dim lines As String()
         Dim img As String
-        Dim df As Integer
-        Dim nc As firmwareData
-        Dim fe As Boolean = False
+        Dim pos As Integer
+        Dim tagged As Boolean = False
         Dim sr As StreamReader
-        nam = des
+        nam = spinfname
 
 
         ' Names ending in "binary" are never opened.
         If spinfname.EndsWith("binary") Then
             spinfname = pcmb(extd.firmdir, spinfname)
-            lvd = New firmwareData(pic, nam, sl, spinfname)
+            entry = New firmwareData(pic, nam, desc, spinfname)
             Return False
         End If
 
@@ -283,51 +281,49 @@ Partial Public Class ExtData
 
         ' Read errors propagate, and findApplets catches them per file.
         sr = New StreamReader(spinfname)
-        s = sr.ReadToEnd
+        text = sr.ReadToEnd
         sr.Close()
         ' Splits only on CR LF. A file with bare LF line ends becomes one line and is treated as
         ' untagged.
-        lines = Split(s, vbCrLf)
+        lines = Split(text, vbCrLf)
         ' Needs at least five lines, since the tag is read from index 3 and the description from
         ' index 2.
         If UBound(lines) > 3 Then
-            df = lines(3).ToLower.IndexOf("appletimage=")
-            If df > -1 Then
-                img = lines(3).Substring(df + Len("appletimage="))
+            pos = lines(3).ToLower.IndexOf("appletimage=")
+            If pos > -1 Then
+                img = lines(3).Substring(pos + Len("appletimage="))
                 ' Only the first space-separated token after the tag names the image. It is looked
                 ' up in an images folder next to the source file, and a missing image keeps the
                 ' green icon.
                 img = img.Split(" ")(0)
                 img = pcmb(pcmb(Path.GetDirectoryName(spinfname), "images"), img.Trim)
                 If IO.File.Exists(img) Then
-                    Dim im1 As Image = Image.FromFile(img)
-                    pic = im1
+                    pic = Image.FromFile(img)
                 End If
 
                 nam = Path.GetFileNameWithoutExtension(spinfname)
 
-                sl = lines(2)
-                df = sl.IndexOf("*")
+                desc = lines(2)
+                pos = desc.IndexOf("*")
                 ' The description is the text between a '*' within the first 10 characters and the
                 ' last '*' after it. For example "'' * Blink demo *" gives "Blink demo". Without
                 ' an early '*' the description is empty.
-                If df > -1 And df < 10 Then
-                    sl = sl.Substring(df + 1)
-                    df = sl.LastIndexOf("*")
-                    If df > -1 Then
-                        sl = sl.Substring(0, df)
+                If pos > -1 And pos < 10 Then
+                    desc = desc.Substring(pos + 1)
+                    pos = desc.LastIndexOf("*")
+                    If pos > -1 Then
+                        desc = desc.Substring(0, pos)
                     End If
-                    sl = Trim(sl)
+                    desc = Trim(desc)
                 Else
-                    sl = ""
+                    desc = ""
                 End If
-                fe = True
+                tagged = True
             End If
         End If
 
-        nc = New firmwareData(pic, nam, sl, spinfname)
-        lvd = nc
-        Return fe
+        entry = New firmwareData(pic, nam, desc, spinfname)
+        Return tagged
     End Function
     ''' <summary>
     ''' Rebuilds firmwareL with tagged applets first, grouped in the extension order below, then all
@@ -337,29 +333,29 @@ Partial Public Class ExtData
     Public Sub findApplets()
 
         Dim di As New DirectoryInfo(extd.firmdir)
-        Dim lftool() As FileInfo
+        Dim files() As FileInfo
         Dim Fi As FileInfo
 
-        Dim lvd As firmwareData
-        Dim llastd As New List(Of firmwareData)
-        lvd = Nothing
+        Dim entry As firmwareData
+        Dim untagged As New List(Of firmwareData)
+        entry = Nothing
         extd.firmwareL.Clear()
         Try
-            For Each ss As String In "*.spin,*.12b,*.cbp,*.c,*.h".Split(",")
-                lftool = di.GetFiles(ss)
-                For Each Fi In lftool
+            For Each pattern As String In "*.spin,*.12b,*.cbp,*.c,*.h".Split(",")
+                files = di.GetFiles(pattern)
+                For Each Fi In files
                     Try
-                        If makeTool(Fi.Name, lvd) Then
-                            extd.firmwareL.Add(lvd)
+                        If makeTool(Fi.Name, entry) Then
+                            extd.firmwareL.Add(entry)
                         Else
-                            llastd.Add(lvd)
+                            untagged.Add(entry)
                         End If
-                    Catch rr As Exception
+                    Catch ex As Exception
 
                     End Try
                 Next
             Next
-            extd.firmwareL.AddRange(llastd)
+            extd.firmwareL.AddRange(untagged)
         Catch
 
         End Try

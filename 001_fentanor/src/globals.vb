@@ -35,7 +35,7 @@ Public Shared Function str2color(value As String) As Color
         Else
             ' Hex is read as a signed Int32, so "ffff0000" becomes -65536 and gives opaque red;
             ' eight digits with a leading "00" give a fully transparent color.
-            Return Color.FromArgb(CInt(Int32.Parse(value, System.Globalization.NumberStyles.HexNumber).ToString()))
+            Return Color.FromArgb(Int32.Parse(value, System.Globalization.NumberStyles.HexNumber))
         End If
     Catch ex As Exception
         ' Any failure, enum or hex, is reported with the original text.

@@ -192,13 +192,13 @@ Public Class compileParseItem
     ''' rule, and one that getxml rejects is skipped.
     ''' </summary>
     Public Shared Sub load(ByVal fn As String, ByVal cpl As List(Of compileParseItem))
-        Dim cpi1 As compileParseItem
-        Dim x1 As New XmlDocument
-        x1.Load(fn)
-        For Each xe As XmlElement In x1.SelectSingleNode("/regex").ChildNodes
-            cpi1 = New compileParseItem
-            If cpi1.getxml(xe, x1) Then
-                cpl.Add(cpi1)
+        Dim item As compileParseItem
+        Dim doc As New XmlDocument
+        doc.Load(fn)
+        For Each xe As XmlElement In doc.SelectSingleNode("/regex").ChildNodes
+            item = New compileParseItem
+            If item.getxml(xe, doc) Then
+                cpl.Add(item)
             End If
         Next
         Return
@@ -242,10 +242,10 @@ Public Class compileParseItem
         ' group is 1-based and stored zero-based, so "12" becomes 11. An empty or zero line gives
         ' 0.
         If r.Error > "" Then Return
-        Dim aa1$ = ""
-        aa1 &= If(msg1 = -1, "", m.Groups(msg1).Value)
-        aa1 &= If(msg2 = -1, "", m.Groups(msg2).Value)
-        aa1 &= If(msg3 = -1, "", m.Groups(msg3).Value)
+        Dim message$ = ""
+        message &= If(msg1 = -1, "", m.Groups(msg1).Value)
+        message &= If(msg2 = -1, "", m.Groups(msg2).Value)
+        message &= If(msg3 = -1, "", m.Groups(msg3).Value)
         If file > -1 Then
             r.ScrFile = m.Groups(file).Value
         End If
@@ -253,6 +253,6 @@ Public Class compileParseItem
             r.ScrStart = CUInt(Math.Max(0, Val(m.Groups(line).Value) - 1))
             r.ScrCount = 0
         End If
-        r.Error = aa1
+        r.Error = message
     End Sub
 End Class
