@@ -80,7 +80,7 @@ Public Class Trigger
     Sub sethorz(ByVal i As Integer)
         ' Places the trigger i divisions past the screen's time offset. E.g. offset 0 and i = 2
         ' give 2 * 32768 / 20 = 3276.8, stored as 3277.
-        horz = (mygraph.gettimeoffset(vpLoc.LT, vpLoc.LB) / mygraph.timeDiv + i) * 32768 / 20
+        horz = (mygraph.gettimeoffset(0, 2) / mygraph.timeDiv + i) * 32768 / 20
     End Sub
 
     Function gethorzstr() As String
@@ -116,15 +116,15 @@ Public Class Trigger
                 Else
                     With ch.ext
                         Select Case opMode
-                            Case 0
+                            Case opModeE.singlebit
                                 ' compare - 7 turns bitR or bitF back into an index of
                                 ' compareBitC.
                                 s = String.Format("{0}[{1}]{2}", .name, bit, compareBitC(compare - 7))
-                            Case 1
+                            Case opModeE.multibit
                                 s = .name & "[" & New String(bitpattern) & "]"
-                            Case 2
-                                s = String.Format("{0}{1}{2}", .name, compareValueC(compare), If(mode = 0, "auto", .tostrn(value)))
-                            Case 3
+                            Case opModeE.value
+                                s = String.Format("{0}{1}{2}", .name, compareValueC(compare), If(mode = modeE.auto, "auto", .tostrn(value)))
+                            Case opModeE.rs232
                                 s = String.Format("{0}(mode=rs232,bit={1},baud={2})", .name, bit, baud)
                         End Select
                     End With
@@ -152,15 +152,15 @@ Public Class Trigger
                     Else
                         With ch.ext
                             Select Case opMode
-                                Case 0
+                                Case opModeE.singlebit
                                     s = String.Format("{0}[{1}]{2}", .name, bit, compareBitC(compare - 7))
-                                Case 1
+                                Case opModeE.multibit
                                     s = .name & "[" & New String(bitpattern) & "]"
-                                Case 2
+                                Case opModeE.value
                                     ' Outside frame mode the stored level goes through ch.ext.div
                                     ' before formatting.
-                                    s = String.Format("{0}{1}{2}", .name, compareValueC(compare), If(mode = 0, "auto", .tostrn(If(extd.mode = vpMode.amFrame, value, ch.ext.div(value)))))
-                                Case 3
+                                    s = String.Format("{0}{1}{2}", .name, compareValueC(compare), If(mode = modeE.auto, "auto", .tostrn(If(extd.mode = vpMode.amFrame, value, ch.ext.div(value)))))
+                                Case opModeE.rs232
                                     s = String.Format("{0}(mode=rs232,bit={1},baud={2})", .name, bit, baud)
                             End Select
                         End With
@@ -290,7 +290,7 @@ Public Class Trigger
         Dim m As Integer
         With ch.ext
             Select Case opMode
-                Case 0 : If bit < 0 Or bit > 31 Then Throw New Exception("Bit out of range (legal=0-31): " & Str(bit))
+                Case opModeE.singlebit : If bit < 0 Or bit > 31 Then Throw New Exception("Bit out of range (legal=0-31): " & Str(bit))
                     ' The scans compare the earlier sample with v1 and the later with v2, so
                     ' falling is v1 = bit, v2 = 0.
                     m = 1 << bit
@@ -306,7 +306,7 @@ Public Class Trigger
                         Case Else
                             v1 = m : v2 = 0 : compare = compareE.bitF
                     End Select
-                Case 1
+                Case opModeE.multibit
                     Dim b As Integer = 1
                     Dim bitval As Integer = (0)
                     Dim bitvalOff As Integer = 0
@@ -334,8 +334,8 @@ Public Class Trigger
                     v1 = bitval
                     v2 = bitvalOff
                     compare = compareE.bitP
-                Case 2
-                Case 3
+                Case opModeE.value
+                Case opModeE.rs232
             End Select
 
 
@@ -363,13 +363,13 @@ Public Class Trigger
         ' bitMap turns the display row into a bit number.
         b = mygraph.ch(source).ext.bitMap(b)
         If b < 0 Or b > 31 Then Throw New Exception("Bit must be >0 and <32")
-        If Not (opMode = 0 Or opMode = 1) Then
+        If Not (opMode = opModeE.singlebit Or opMode = opModeE.multibit) Then
             ' bit -1 matches no row, so the click below starts a rising trigger on b.
-            opMode = 0 : bit = -1
+            opMode = opModeE.singlebit : bit = -1
         End If
         Select Case opMode
-            Case 0 'singlebit mode
-                If runMode = 0 Then
+            Case opModeE.singlebit 'singlebit mode
+                If runMode = runModeE.off Then
                     runMode = runModeE.continuous
                     ' Starting from off places the trigger one division past the offset.
                     sethorz(1)
@@ -385,7 +385,7 @@ Public Class Trigger
                     fromVar()
                     Return
                 End If
-            Case 1 'multibit mode
+            Case opModeE.multibit 'multibit mode
                 ' Index 31 - b holds bit b.
                 Dim bt As Integer = Array.IndexOf(compareBitC, bitpattern(31 - b))
                 If bt = -1 Then Throw New Exception("Illegal char in bitpattern: " & bitpattern(31 - b))
@@ -469,7 +469,7 @@ Public Class Trigger
             With ch.ext
                 ' Auto level applies only to compares below 6 (level compares): the mean of numpts
                 ' samples taken every 2 * xs backwards from x.
-                If mode = modeE.auto AndAlso compare < 6 Then
+                If mode = modeE.auto AndAlso compare < compareE.bitP Then
                     'first do autoscale on the trigger level
                     value = 0
                     t = x : t2 = xs * 2
@@ -580,7 +580,7 @@ tstop:
     ''' when a level compare finds nothing.
     ''' </summary>
     Function getFrameTrigger(ByVal ch As graphCh, ByVal skip As Double) As Long
-        If ch IsNot mygraph.tr.ch OrElse runMode = 0 Then Return 0
+        If ch IsNot mygraph.tr.ch OrElse runMode = runModeE.off Then Return 0
         Dim c, dp As Integer
         Dim tx As Integer
         Dim val As Integer, val2 As Integer
@@ -590,7 +590,7 @@ tstop:
 
             Dim avg As Long, ac As Integer
             ' Auto level is the mean of decoded samples 0 through framesamples - 50.
-            If mode = modeE.auto AndAlso compare < 6 Then
+            If mode = modeE.auto AndAlso compare < compareE.bitP Then
                 avg = 0
                 For tx = 0 To extd.framesamples - 50
                     val = .decode(extd.qsdata(tx))
@@ -748,9 +748,9 @@ tstop:
                     Next
                 Next
 
-                If runMode = 0 Then Exit Sub
+                If runMode = runModeE.off Then Exit Sub
 
-                If opMode = opModeE.singlebit Or opMode = 3 Then
+                If opMode = opModeE.singlebit Or opMode = opModeE.rs232 Then
                     ' The marker row is found by looking the bit up in bitMap.
                     Dim i As Integer = Array.IndexOf(.bitMap, bit)
                     drawb(g, compareBitC(compare - 7), Brushes.Black, x3, CInt(y + (i * y1)))
@@ -851,7 +851,7 @@ tstop:
 
     Function setExtLevel(ByVal varp As Integer, ByVal vs As String) As Boolean
         Trigger.extval = Val(vs)
-        extd.mainform.dothis(vpMode.DisplayV)
+        extd.mainform.dothis(ExtData.does.doupdate)
     End Function
 
     Function getBit(ByVal varp As Integer, ByVal md As Integer) As Object
@@ -894,9 +894,6 @@ tstop:
         auto = 0
         normal
     End Enum
-    ''' <summary>
-    ''' The Select Case blocks use the literals 0 to 3 for these.
-    ''' </summary>
     Enum opModeE ' as opmode
         singlebit = 0
         multibit = 1
