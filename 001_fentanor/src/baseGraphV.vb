@@ -142,7 +142,7 @@ Public Class baseGraphV : Inherits wc
         Dim visidx As Integer
         Dim frac As Double
         With mygraph
-            If .grmode = 2 Then
+            If .grmode = graphV.graphe.ranged Then
                 For Each trace As graphCh In mygraph.ch
                     ' Auto range: ten divisions span minv to maxv, and the offset puts minv on the
                     ' bottom row. With a 400 px grid, minv 0 and maxv 100, cntPdiv is 10 and the
@@ -160,7 +160,7 @@ Public Class baseGraphV : Inherits wc
                 Next
             Else
                 For f As Integer = 0 To .numch - 1
-                    If .ch(f).ext.acdcMode <> 2 Then
+                    If .ch(f).ext.acdcMode <> extch.couplinge.off Then
                         nvis += 1
                     End If
                 Next
@@ -169,7 +169,7 @@ Public Class baseGraphV : Inherits wc
                         Throw New vpex("Count/Fullscreen must be non-zero", Nothing)
                     End If
                     vscrscale(chn) = grid.Height / trace.cntPdiv / 10
-                    If .grmode = 2 Then
+                    If .grmode = graphV.graphe.ranged Then
                         trace.midy = (grid.Top + grid.Bottom) \ 2
                     Else
                         ' Visible channels get evenly spaced centre rows: with two visible
@@ -198,7 +198,7 @@ Public Class baseGraphV : Inherits wc
                         vscroffset(chn) = firstmid + trace.cntmid * vscrscale(chn)
                     End If
                     chn += 1
-                    If trace.ext.acdcMode <> 2 Then
+                    If trace.ext.acdcMode <> extch.couplinge.off Then
                         visidx += 1
                     End If
                 Next
@@ -251,7 +251,7 @@ Public Class baseGraphV : Inherits wc
             v = .forx((p.X - grid.X) \ 2)
             vscroffset(c) = p.Y + v * vscrscale(c)
             .cntmid = (vscroffset(c) - .midy) / vscrscale(c)
-            mygraph.grmode = 1
+            mygraph.grmode = graphV.graphe.manual
         End With
     End Sub
 
@@ -261,7 +261,7 @@ Public Class baseGraphV : Inherits wc
     ''' </summary>
     Public Sub changeTraceOffset(ByRef c As Integer, ByVal dPix As Double)
         Try
-            mygraph.grmode = 1
+            mygraph.grmode = graphV.graphe.manual
             With mygraph.ch(c)
                 .cntmid += dPix / vscrscale(c)
             End With
@@ -439,14 +439,14 @@ Public Class baseGraphV : Inherits wc
         margin = fontP.Height * 2
         br2 = Nothing
         ch1 = mygraph.ch(cn1)
-        show1 = Not (ch1.ext.acdcMode = 2)
+        show1 = Not (ch1.ext.acdcMode = extch.couplinge.off)
         Dim stp2 As Double = 0
         Dim stp1, pdiv As Double
         Dim sz As SizeF
         Dim xr As Integer
         If cn2 > -1 Then
             ch2 = mygraph.ch(cn2)
-            If ch2.ext.acdcMode = 2 Then
+            If ch2.ext.acdcMode = extch.couplinge.off Then
                 ch2 = Nothing
             Else
                 br2 = mbrush(cn2)
@@ -733,7 +733,7 @@ Public Class baseGraphV : Inherits wc
             End If
             .timescale = tscale
             .timeoffset = toff
-            .grmode = 1
+            .grmode = graphV.graphe.manual
         End With
     End Sub
 

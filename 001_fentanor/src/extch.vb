@@ -75,7 +75,7 @@ Public Class extch
     ''' </summary>
     Public Sub setDC(ByVal b As Integer)
         Select Case b
-            Case 0
+            Case couplinge.dc
                 offset = origOffset
         End Select
         acdcMode = b
@@ -357,11 +357,11 @@ Public Class extch
         Dim lst As List(Of String)
         lst = New List(Of String)
         If bitStr <> "[all[0..31]]" Then lst.Add("bits=" + bitStr)
-        If type = 3 Then lst.Add("decode=" + decodeS)
+        If type = typeE.decode Then lst.Add("decode=" + decodeS)
         If unit <> "" Then lst.Add("unit=" + unit)
         ' Reading fstr also resets offset to origOffset.
         If fstr <> "" Then lst.Add("f=" + fstr)
-        If type = 2 And base <> 16 Then lst.Add("base=" + CStr(base))
+        If type = typeE.frame And base <> 16 Then lst.Add("base=" + CStr(base))
         If Not isframe And base <> 10 Then lst.Add("base=" + CStr(base))
         If Not Double.IsNaN(minv) Then lst.Add("min=" + minv.ToString(Globalization.CultureInfo.InvariantCulture))
         If Not double.IsNaN(maxv) Then lst.Add("max=" + maxv.ToString(Globalization.CultureInfo.InvariantCulture))

@@ -97,7 +97,7 @@ Public Class graphV
             If numch = 0 Then Return ""
             Dim sl As New List(Of String)
             Dim chap As graphCh
-            If grmode = 0 Then
+            If grmode = graphe.autoscale Then
                 For Each chap In ch
                     sl.Add(chap.autocfgs)
                 Next
@@ -285,7 +285,7 @@ Public Class graphV
                 toggle(i, 0)
             End If
         Next
-        grmode = 0
+        grmode = graphe.autoscale
     End Sub
     Public Overrides Sub _fromXML(ByVal elem As xmlelement2)
         mygraph = Me
@@ -431,7 +431,7 @@ Public Class graphV
         If initLoop() Then
             doStats()
             ' Autoscale runs only when it is due and not in mode 1.
-            If (grmode = 0) AndAlso (Now() > extd.nextAutoScale) AndAlso (extd.mode <> 1) Then doPrettify()
+            If (grmode = graphe.autoscale) AndAlso (Now() > extd.nextAutoScale) AndAlso (extd.mode <> vpMode.amFrame) Then doPrettify()
         End If
         If plots.Count > 0 Then
             plots(0).calcCursors()
@@ -528,7 +528,7 @@ Public Class graphV
                     ch(varp).cntPdiv = Val(vPerDiv)
                 End If
                 ' Switches to manual mode so autoscale does not overwrite the new scale.
-                grmode = 1
+                grmode = graphe.manual
                 regraph()
         End Select
     End Function
@@ -557,15 +557,15 @@ Public Class graphV
         tabv = vali(v)
     End Function
     Public Function getautoscale(ByVal varp As Integer, ByVal md As Integer)
-        Return modeRet(md, grmode = 0)
+        Return modeRet(md, grmode = graphe.autoscale)
     End Function
     Public Function setautoscale(ByVal varp As Integer, ByVal v As String) As Boolean
         If v = "1" Then
-            grmode = 0
+            grmode = graphe.autoscale
             Return True
         End If
         ' Turning autoscale off moves only from autoscale to manual. Ranged mode is left as it is.
-        If grmode = 0 Then grmode = graphe.manual
+        If grmode = graphe.autoscale Then grmode = graphe.manual
         Return True
     End Function
     Public Function gettimescale(ByVal varp As Integer, ByVal md As Integer)
@@ -590,7 +590,7 @@ Public Class graphV
     Public Function gettrigtimeoffsetpix(ByVal varp As Integer, ByVal md As Integer)
         Dim offset As Integer
         Dim toff As Integer = CInt(CDbl(gettimeoffset(varp, 2)) / timeDiv * 32768.0 / 10.0)
-        Dim trv As Integer = If(extd.mode = 1, tr.horz, 0)
+        Dim trv As Integer = If(extd.mode = vpMode.amFrame, tr.horz, 0)
         ' Packs two 16-bit fields into one integer: the trigger level goes in the high half and
         ' the offset in the low half, where 32768 means a full screen of 10 divisions. For
         ' example, 1ms/div with a 5ms offset gives toff 16384.
@@ -627,14 +627,14 @@ Public Class graphV
     End Property
     Public Property timeoff() As Double
         Get
-            If extd.mode <> 1 Then Return timeOff2
+            If extd.mode <> vpMode.amFrame Then Return timeOff2
             ' In mode 1 the offset is stored as a fraction of the screen, where 32768 is 10
             ' divisions. For example, timeoffper 16384 at 1ms/div gives 5ms. In other modes it is
             ' stored as plain seconds.
             Return timeoffper * timeDiv / 32768.0 * 10.0
         End Get
         Set(ByVal value As Double)
-            If extd.mode = 1 Then
+            If extd.mode = vpMode.amFrame Then
                 timeoffper = CInt(value / timeDiv * 32768.0 / 10.0) 'percentage of graph
             Else
                 timeOff2 = value
@@ -686,7 +686,7 @@ Public Class graphV
             Catch ex As Exception
             End Try
             timeDivStr = extd.sciString(nval, "{0:G3}{1}s", 3)
-            If extd.mode <> 1 Then
+            If extd.mode <> vpMode.amFrame Then
                 ' Re-assigning the offset recomputes Coffset, because cycles per second may have
                 ' changed.
                 timeoffset = timeoff
@@ -890,7 +890,7 @@ Public Class graphV
                     Else
                         ' In mode 1, a trace that touches the channel's vmin or vmax is flagged as
                         ' clipped. The DAC channel is excluded.
-                        If (extd.mode = 1) AndAlso (gch.ext.name <> "DAC") AndAlso ((gch.max = gch.ext.vmax) Or (gch.min = gch.ext.vmin)) Then clipped = 100
+                        If (extd.mode = vpMode.amFrame) AndAlso (gch.ext.name <> "DAC") AndAlso ((gch.max = gch.ext.vmax) Or (gch.min = gch.ext.vmin)) Then clipped = 100
                         mygraph.meas(mest + 0) = chap.tostrn(gch.max)
                         mygraph.meas(mest + 1) = chap.tostrn(gch.min)
                         mygraph.meas(mest + 2) = chap.tostrn(gch.max - gch.min)
@@ -927,7 +927,7 @@ Public Class graphV
         ' Re-runs the timescale setter so that timePixel, cpacketsperpixel and Coffset follow the
         ' current sample rate, trigger and frame state.
         timescale = timescale
-        If (extd.mode <> 1) AndAlso (extd.singleshot) Then
+        If (extd.mode <> vpMode.amFrame) AndAlso (extd.singleshot) Then
             Return True 'dont redraw!
         End If
         Dim snag As Long
@@ -1086,7 +1086,7 @@ Public Class graphV
         ' One point spans two pixels, so each pixel scrolls by half of timePixel. In mode 1 the
         ' offset is kept within one screen (10 divisions).
         timeoffset = timeoffset - px * timePixel / 2
-        If extd.mode = 1 Then
+        If extd.mode = vpMode.amFrame Then
             If timeoffset < 0 Then timeoffset = 0
             If timeoffset > (timeDiv * 10) Then timeoffset = timeDiv * 10
         End If
@@ -1107,7 +1107,7 @@ Public Class graphV
         savg = 0
         sdivnn = extd.framesamples / nn
         With ch
-            If .type = 2 Then
+            If .type = extch.typeE.frame Then
                 For kk = 0 To nn
                     vs(kk) = .div(extd.qsdata(Floor(fa)))
                     fa += sdivnn
@@ -1120,7 +1120,7 @@ Public Class graphV
                     fa += sdivnn
                 Next
                 Return extd.timeFrame * 2
-            ElseIf ch.type = 3 Then
+            ElseIf ch.type = extch.typeE.decode Then
 
                 ' Stream types read backwards from the newest sample, nn points at the current
                 ' point spacing.
@@ -1133,7 +1133,7 @@ Public Class graphV
                     If samples > extd.cpacketmax Then samples = samples - extd.cpacketmax
                 Next
                 Return nn * timePixel * 2
-            ElseIf ch.type = 0 Then
+            ElseIf ch.type = extch.typeE.data Then
                 'digital - just use sampleing
                 samples = Max(0, extd.nowcidx - (nn * cpacketsperpixel))
 
@@ -1158,7 +1158,7 @@ Public Class graphV
         Dim val, iidx, ifidx, midval As Double
         Try
             With ch
-                If .ext.type = 2 Then
+                If .ext.type = extch.typeE.frame Then
                     For i As Integer = leftx To rightx
                         If fidx > extd.framesamples Then
                             Exit For
@@ -1182,7 +1182,7 @@ Public Class graphV
                     Next
                     ' In this mode the trace is shifted so the point at the middle of the visible
                     ' span reads zero.
-                    If .ext.acdcMode = 3 Then
+                    If .ext.acdcMode = extch.couplinge.first Then
                         midval = .forx((leftx + rightx) \ 2)
                         fidx = startfidx
                         For i As Integer = leftx To rightx
@@ -1212,7 +1212,7 @@ Public Class graphV
         Try
             With ch
                 Select Case (.ext.type)
-                    Case 0, 2
+                    Case extch.typeE.data, extch.typeE.frame
                         If .ext.base = -2 Then
                             For i = leftx To rightx
                                 ' The packet index is lidx \ cconv, and each packet holds
@@ -1234,13 +1234,13 @@ Public Class graphV
                                 End If
                             Next
                         End If
-                    Case 1
+                    Case extch.typeE.control
                         val = extd.getVal(.ext)
                         For i = leftx To rightx
                             .forx(i) = val
                         Next
 
-                    Case 3
+                    Case extch.typeE.decode
                         For i = leftx To rightx
                             ' A decoded channel reads from its source channel's offset.
                             val = extd.vals(CInt(lidx \ extd.cconv) * extd.intspacket + .ext.decCh.boffset)
