@@ -152,8 +152,8 @@ Public Class ScopeViewTests
         ' Hovering trace 1's scale buttons gives 31 and 41.
         d.scalechU(1) = New Rectangle(d.grid.Left + 100, d.grid.Top + 10, 10, 10)
         d.scalechD(1) = New Rectangle(d.grid.Left + 100, d.grid.Top + 30, 10, 10)
-        Assert.Equal(31, d._doMove(New Point(d.grid.Left + 105, d.grid.Top + 15)).nn)
-        Assert.Equal(41, d._doMove(New Point(d.grid.Left + 105, d.grid.Top + 35)).nn)
+        Assert.Equal(31, d._doMove(New Point(d.grid.Left + 105, d.grid.Top + 15)).code)
+        Assert.Equal(41, d._doMove(New Point(d.grid.Left + 105, d.grid.Top + 35)).code)
     End Sub
 
     <Fact>
@@ -252,7 +252,7 @@ Public Class ScopeViewTests
         v._updateRect(v.scrR)
         Dim h As Integer = v.fontP.Height
         Assert.True(extd.ch.Count > 1)
-        Assert.Equal(100, v._doMove(New Point(120, h + 1)).nn)
+        Assert.Equal(100, v._doMove(New Point(120, h + 1)).code)
         Assert.Null(v._doMove(New Point(120, 2 * h + 1)))
     End Sub
 
@@ -290,7 +290,7 @@ Public Class ScopeViewTests
             ' Hovering it still reports the tab.
             tv.scrR = New Rectangle(0, 0, 100, 100)
             tv.labelstr = "" : tv.parselabel(0)
-            Assert.Same(tv, tv._doMove(New Point(50, 50)).o)
+            Assert.Same(tv, tv._doMove(New Point(50, 50)).target)
         End Using
     End Sub
 

@@ -3,10 +3,10 @@ Imports System.Windows.Forms
 ''' Bundles a cursor, a wc object and a number into one value.
 ''' </summary>
 Public Class moveres
-    Public c As Cursor
-    Public o As wc
-    Public nn As Integer
+    Public pointer As Cursor
+    Public target As wc
+    Public code As Integer
     Sub New(ByVal cur As Cursor, ByVal obj As wc, ByVal n As Integer)
-        c = cur : o = obj : nn = n
+        pointer = cur : target = obj : code = n
     End Sub
 End Class

@@ -391,9 +391,9 @@ Public Class WidgetBgnd
 
 
             If Not mr Is Nothing Then
-                extd.hovctrl = mr.o
-                extd.hovmode = mr.nn
-                Cursor = mr.c
+                extd.hovctrl = mr.target
+                extd.hovmode = mr.code
+                Cursor = mr.pointer
             Else
                 extd.hovctrl = Nothing : extd.hovmode = 0
                 Cursor = Cursors.Default
