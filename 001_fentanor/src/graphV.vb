@@ -231,7 +231,7 @@ Public Class graphV
                 ' Strips the outer brackets. Six comma-separated fields are required, and any
                 ' failure is wrapped in wdgtex.
                 value = value.Substring(1, Len(value) - 2)
-                sa = value.Split(CChar(","))
+                sa = value.Split(","c)
                 curshow(0) = (sa(0) = "on")
                 curshow(1) = (sa(3) = "on")
                 curx(0) = Val(sa(1))
