@@ -93,22 +93,22 @@ Partial Public Module Globals
     End Function
 
     Public Sub copylib(ByVal fnl As String)
-        Dim myl As New List(Of String)()
-        Dim myl2 As New List(Of String)()
-        Dim myl3 As New List(Of String)()
+        Dim copied As New List(Of String)()
+        Dim updated As New List(Of String)()
+        Dim unchanged As New List(Of String)()
         Dim dir As String = Propellent.getlibdir()
-        Dim di As DirectoryInfo = New DirectoryInfo(fnl)
-        Dim di2 As DirectoryInfo = New DirectoryInfo(dir)
-        Dim fi2l As FileInfo() = di2.GetFiles(StringTable.GetString(1354191136))
-        For Each fi As FileInfo In di.GetFiles(StringTable.GetString(1354191136))
+        Dim srcDir As DirectoryInfo = New DirectoryInfo(fnl)
+        Dim libDir As DirectoryInfo = New DirectoryInfo(dir)
+        Dim libFiles As FileInfo() = libDir.GetFiles(StringTable.GetString(1354191136))
+        For Each fi As FileInfo In srcDir.GetFiles(StringTable.GetString(1354191136))
             Dim found As Boolean = False
-            For Each myfi As FileInfo In fi2l
-                If myfi.Name = fi.Name Then
-                    If fi.LastWriteTime > myfi.LastWriteTime Then
-                        File.Copy(fi.FullName, myfi.FullName, True)
-                        myl2.Add(fi.Name)
+            For Each libFile As FileInfo In libFiles
+                If libFile.Name = fi.Name Then
+                    If fi.LastWriteTime > libFile.LastWriteTime Then
+                        File.Copy(fi.FullName, libFile.FullName, True)
+                        updated.Add(fi.Name)
                     Else
-                        myl3.Add(fi.Name)
+                        unchanged.Add(fi.Name)
                     End If
                     found = True
                     Exit For
@@ -116,10 +116,10 @@ Partial Public Module Globals
             Next
             If Not found Then
                 File.Copy(fi.FullName, pcmb(dir, fi.Name))
-                myl.Add(fi.Name)
+                copied.Add(fi.Name)
             End If
         Next
-        If myl.Count > 0 Or myl2.Count > 0 Then MsgBox(String.Format(StringTable.GetString(1354191162), StringTable.GetString(1354174922), Join(myl2.ToArray, StringTable.GetString(1354180952)), Join(myl.ToArray, StringTable.GetString(1354180952)), Join(myl3.ToArray, StringTable.GetString(1354180952))))
+        If copied.Count > 0 Or updated.Count > 0 Then MsgBox(String.Format(StringTable.GetString(1354191162), StringTable.GetString(1354174922), Join(updated.ToArray, StringTable.GetString(1354180952)), Join(copied.ToArray, StringTable.GetString(1354180952)), Join(unchanged.ToArray, StringTable.GetString(1354180952))))
     End Sub
 
     Public Sub firstView()
@@ -295,7 +295,6 @@ Partial Public Module Globals
         Dim bytes As Byte()
         Dim sb As StringBuilder = New StringBuilder()
         Dim key As String
-        Dim tstring As String
         ' The body is built as key/value pairs with values URL-encoded and keys left as given.
         ' It is sent and read back as ASCII.
         wc.Headers.Add(StringTable.GetString(1354190848), StringTable.GetString(1354190867))
@@ -304,8 +303,7 @@ Partial Public Module Globals
         Next
         bytes = Encoding.ASCII.GetBytes(sb.ToString())
         bytes = wc.UploadData(where, StringTable.GetString(1354192858), bytes)
-        tstring = Encoding.ASCII.GetString(bytes)
-        Return tstring
+        Return Encoding.ASCII.GetString(bytes)
     End Function
 
     Public Function getTrace() As String
@@ -361,8 +359,8 @@ Partial Public Module Globals
                     sb.Append(StringTable.GetString(1354191509) + lastw)
                 Next i
             End If
-        Catch oex2 As Exception
-            sb.Append(StringTable.GetString(1354192712) + oex2.Message)
+        Catch ex As Exception
+            sb.Append(StringTable.GetString(1354192712) + ex.Message)
         End Try
         ' traceIdx is the next slot to write. It returns to 0 after slot 99, and traceWrap
         ' then marks that older entries from traceIdx onward are still held.
@@ -412,8 +410,8 @@ Partial Public Module Globals
         ' The quality value is passed as a Long, as the encoder parameter expects.
         myEncoderParameters.Param(0) = New EncoderParameter(System.Drawing.Imaging.Encoder.Quality, lCompression)
 
-        ' lp picks the encoder whose MIME type matches, or returns Nothing when none matches.
-        Dim myImageCodecInfo As ImageCodecInfo = lp(StringTable.GetString(1354192647))
+        ' findEncoder picks the encoder whose MIME type matches, or returns Nothing when none matches.
+        Dim myImageCodecInfo As ImageCodecInfo = findEncoder(StringTable.GetString(1354192647))
         image.Save(szFileName, myImageCodecInfo, myEncoderParameters)
     End Sub
 
@@ -575,22 +573,22 @@ Partial Public Module Globals
         Dim di As New DirectoryInfo(extd.visdir)
         If Not extd.allow(0) Then Exit Sub
         Tracer(StringTable.GetString(1354192587))
-        Dim nfi As FileInfo
+        Dim fi As FileInfo
         ' The loop walks backwards so that removing pages does not shift the indexes still to
         ' be visited. Page 0 is always kept.
-        For t2 As Integer = gtabs.TabCount - 1 To 1 Step -1
-            gtabs.TabPages.RemoveAt(t2)
+        For idx As Integer = gtabs.TabCount - 1 To 1 Step -1
+            gtabs.TabPages.RemoveAt(idx)
         Next
         doDlls()
         Try
-            Dim nfi2() As FileInfo = di.GetFiles(StringTable.GetString(1354192592))
+            Dim files() As FileInfo = di.GetFiles(StringTable.GetString(1354192592))
             ' The view lists are renewed on each scan, so they hold only the files found this
             ' time.
             vList = New List(Of String)()
             vFList = New List(Of String)()
-            For Each nfi In nfi2
-                addTab(nfi.FullName)
-                Tracer(nfi.Name)
+            For Each fi In files
+                addTab(fi.FullName)
+                Tracer(fi.Name)
             Next
         Catch ex As Exception
             extd.errmsg(ex, StringTable.GetString(1354192620))
@@ -613,8 +611,8 @@ Partial Public Module Globals
                 gr.widgets._tocfg(String.Empty)
                 gr.Dispose()
                 gr = Nothing
-            Catch oe As Exception
-                extd.errmsg(oe, StringTable.GetString(1354192520))
+            Catch ex As Exception
+                extd.errmsg(ex, StringTable.GetString(1354192520))
             End Try
         End If
         Tracer(StringTable.GetString(1354192530))
@@ -748,7 +746,6 @@ Partial Public Module Globals
             End If
             If objType.IsSubclassOf(extd.basetype) Then
                 Dim w As fentanor.wc
-                Dim ttype As Type = objType.GetType
                 Try
                     ' Each subclass is created once to read its type key. Types that cannot be
                     ' created are skipped without notice.
@@ -786,7 +783,7 @@ Partial Public Module Globals
     End Sub
 
     Public Function makepic() As Bitmap
-        Dim ctmp As Graphics
+        Dim g As Graphics
         Dim b As Bitmap
         Dim c As Control
         Dim rect As Rectangle
@@ -798,16 +795,16 @@ Partial Public Module Globals
         ' The bitmap is 6 pixels larger than the client area to leave a 3-pixel frame. A
         ' 200x100 page gives a 206x106 image, with controls shifted by 3 pixels.
         b = New Bitmap(width + 6, height + 6)
-        ctmp = Graphics.FromImage(b)
+        g = Graphics.FromImage(b)
         For Each c In tp.Controls
             rect = New Rectangle(c.Left + 3, c.Top + 3, c.Width, c.Height)
             c.DrawToBitmap(b, rect)
         Next
         ' These are three nested 1-pixel rectangles at insets 0, 1 and 2. The outer one, at
         ' 0,0 with size 205x105 for a 200x100 page, reaches the last pixel column and row.
-        ctmp.DrawRectangle(Pens.WhiteSmoke, 0, 0, width + 5, height + 5)
-        ctmp.DrawRectangle(Pens.LightGray, 1, 1, width + 3, height + 3)
-        ctmp.DrawRectangle(Pens.Black, 2, 2, width + 1, height + 1)
+        g.DrawRectangle(Pens.WhiteSmoke, 0, 0, width + 5, height + 5)
+        g.DrawRectangle(Pens.LightGray, 1, 1, width + 3, height + 3)
+        g.DrawRectangle(Pens.Black, 2, 2, width + 1, height + 1)
         Return b
     End Function
 
@@ -816,12 +813,12 @@ Partial Public Module Globals
         extd.openurl(If(p.Contains("://"), p, String.Format(extd.weburl, p)))
     End Sub
 
-    Private Function lp(ByVal a As String) As ImageCodecInfo
+    Private Function findEncoder(ByVal mimeType As String) As ImageCodecInfo
         Dim i As Integer
         Dim encoders() As ImageCodecInfo
         encoders = ImageCodecInfo.GetImageEncoders()
         For i = 0 To encoders.Length - 1
-            If encoders(i).MimeType = a Then
+            If encoders(i).MimeType = mimeType Then
                 Return encoders(i)
             End If
         Next i
@@ -956,7 +953,7 @@ Partial Public Module Globals
     Public Function GetSafeFileName(ByVal Filename As String) As String
 
         ' Set out parameters of an acceptable file name
-        Const cOpenningLetter As Char = "_"c
+        Const replacement As Char = "_"c
 
         ' A missing or empty name gets a fixed replacement. Otherwise each listed character is
         ' replaced with an underscore.
@@ -964,15 +961,15 @@ Partial Public Module Globals
             Return StringTable.GetString(1354192121)
         End If
 
-        Filename = Replace(Filename, StringTable.GetString(1354182978), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354185892), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354192117), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354192013), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354192005), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354185950), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354185926), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354183097), cOpenningLetter)
-        Filename = Replace(Filename, StringTable.GetString(1354192029), cOpenningLetter)
+        Filename = Replace(Filename, StringTable.GetString(1354182978), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354185892), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354192117), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354192013), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354192005), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354185950), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354185926), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354183097), replacement)
+        Filename = Replace(Filename, StringTable.GetString(1354192029), replacement)
         Return Filename
     End Function
     ''' <summary>Write stack trace to error log</summary>
