@@ -347,7 +347,6 @@ Public Class MExtData
                     Globals.com.Send(extd.qsptr + 16, 0, False)
                     Globals.com.Send(-1, 0, False)
                 End If
-                Dim justeeprom As Boolean = False
                 ' timeScreen is ByRef, so a zero screen time is replaced by 0.1 in the framegraph
                 ' as well.
                 updateFrameHz(.timeScreen)
@@ -573,18 +572,18 @@ Public Class MExtData
         Next
         Return True
     End Function
-    Private Sub writeToTextBox(ByVal a As TextBox, ByVal b As String, ByRef c As CompileErr, ByVal d As List(Of compileParseItem))
+    Private Sub writeToTextBox(ByVal tb As TextBox, ByVal line As String, ByRef r As CompileErr, ByVal cdd As List(Of compileParseItem))
         ' Blank lines are neither shown nor parsed.
-        If (b Is Nothing) Or b = String.Empty Then Return
-        With a
+        If (line Is Nothing) Or line = String.Empty Then Return
+        With tb
             .SuspendLayout()
             .SelectionStart = .TextLength
-            .AppendText(b & vbCrLf)
+            .AppendText(line & vbCrLf)
             .SelectionStart = .TextLength
             .ScrollToCaret()
             .ResumeLayout()
         End With
-        compileParseItem.check(b, d, c)
+        compileParseItem.check(line, cdd, r)
     End Sub
     Public Overrides Function compileToImage(ByVal fname As String, ByRef img As String) As LoadResult
         Dim p As New Propellent(mf.Handle, True, String.Empty)
@@ -840,13 +839,13 @@ Public Class MExtData
             msg("Warning: There was a problem loading plug-ins. Check the documentation of how to install them. They will be disabled for this session")
             tracer("Copying plugins to application directory", 1)
             Try
-                Dim d As New IO.DirectoryInfo(extd.plugindir & "\")
-                Dim fiArr As IO.FileInfo() = d.GetFiles("*.dll")
-                Dim fri As IO.FileInfo, rDR As String, rDRs As String
-                For Each fri In fiArr
-                    rDR = fri.FullName
-                    rDRs = appdir & rDR.Substring(rDR.LastIndexOf("\"))
-                    IO.File.Copy(rDR, rDRs, True)
+                Dim dir As New IO.DirectoryInfo(extd.plugindir & "\")
+                Dim files As IO.FileInfo() = dir.GetFiles("*.dll")
+                Dim fi As IO.FileInfo, src As String, dest As String
+                For Each fi In files
+                    src = fi.FullName
+                    dest = appdir & src.Substring(src.LastIndexOf("\"))
+                    IO.File.Copy(src, dest, True)
                 Next
             Catch ex As Exception
 
@@ -877,7 +876,7 @@ Public Class MExtData
                 datadir = pcmb(userdir, "data")
         End Select
         Dim fs As String = My.Settings.otherfirmware
-        For Each dr As String In fs.Split(New Char() {CType("|", Char)})
+        For Each dr As String In fs.Split(New Char() {"|"c})
             dr = Trim(dr)
             If dr = String.Empty Then Continue For
             If dr(Len(dr) - 1) = "\" Then dr = dr.Substring(0, Len(dr) - 1)
@@ -895,8 +894,8 @@ Public Class MExtData
             If extd.connectbaud <> 0 Then
                 ' For example, 115200 baud with 8-byte packets gives 115200 / 11 / 8 = 1309.09,
                 ' stored as 1309 Hz.
-                extd.samplehz = CType((extd.connectbaud / 11.0# / CType(extd.wirePacketLen, Double)), Integer)
-                extd.timeSample = 1 / CType(extd.samplehz, Double)
+                extd.samplehz = CType((extd.connectbaud / 11.0# / extd.wirePacketLen), Integer)
+                extd.timeSample = 1 / extd.samplehz
             End If
             ' The buffer is cut to whole packets. maxInts 100000 with intspacket 3 gives 33333
             ' packets, then 99999 ints. cpacketmax needs the packet count, so it sits between the
@@ -1110,8 +1109,8 @@ Public Class MExtData
         Return -1
     End Function
     Public Overrides Function lookup(ByVal s As String, Optional ByVal req As Boolean = True) As extch
-        For Each s2 As extch In ch
-            If s2.name = s Then Return s2
+        For Each c As extch In ch
+            If c.name = s Then Return c
         Next
         If req Then Throw New Exception("Invalid Name to lookup: " & s)
         Return Nothing
@@ -1124,7 +1123,7 @@ Public Class MExtData
         If (r = 0) Then off = 0 : Return 1
         Dim tr, v As Double
         v = Math.Log10(r)
-        tr = CType(Math.Pow(10, Math.Floor(v)), Double) 'true exponent
+        tr = Math.Pow(10, Math.Floor(v)) 'true exponent
         If (r > 5.0# * tr) Then
             r = 10.0# * tr : off = 0
         ElseIf (r > 2.0# * tr) Then
@@ -1186,13 +1185,12 @@ Public Class MExtData
     ''' Buckets 0-6 by powers of a thousand; negative values fall in bucket 0.
     ''' </summary>
     Public Overrides Function getunit(ByVal v As Double) As Integer
-        Dim v2 As Double = v
-        If v2 < 1.0E-06 Then Return 0
-        If v2 < 1.0E-03 Then Return 1
-        If v2 < 1 Then Return 2
-        If v2 < 1000 Then Return 3
-        If v2 < 1.0E+06 Then Return 4
-        If v2 < 1.0E+09 Then Return 5
+        If v < 1.0E-06 Then Return 0
+        If v < 1.0E-03 Then Return 1
+        If v < 1 Then Return 2
+        If v < 1000 Then Return 3
+        If v < 1.0E+06 Then Return 4
+        If v < 1.0E+09 Then Return 5
         Return 6
     End Function
 End Class
