@@ -63,20 +63,20 @@ Public Class PData
   ''' to 255 or the queue is within 10 bytes of full.
   ''' </summary>
   Public Sub SendO(ByVal bp As Integer, ByVal sI As Integer, Optional ByVal doflush As Boolean = False)
-    Dim ret2(4) As Byte
+    Dim valueBytes(4) As Byte
     If bp < 0 Or bp > 255 Then
       Exit Sub
     End If
     If BOEnd > outMax - 10 Then
       Exit Sub
     End If
-    ret2 = BitConverter.GetBytes(sI)
+    valueBytes = BitConverter.GetBytes(sI)
     bout(BOEnd) = 0
     bout(BOEnd + 1) = CByte(bp)
-    bout(BOEnd + 2) = ret2(0)
-    bout(BOEnd + 3) = ret2(1)
-    bout(BOEnd + 4) = ret2(2)
-    bout(BOEnd + 5) = ret2(3)
+    bout(BOEnd + 2) = valueBytes(0)
+    bout(BOEnd + 3) = valueBytes(1)
+    bout(BOEnd + 4) = valueBytes(2)
+    bout(BOEnd + 5) = valueBytes(3)
     bout(BOEnd + 6) = &HFF
     BOEnd = BOEnd + 7
     If doflush Then Flush()
@@ -86,17 +86,17 @@ Public Class PData
   ''' is sent as 0.
   ''' </summary>
   Public Sub [Send](ByVal bp As Integer, ByVal sI As Integer, Optional ByVal doflush As Boolean = False)
-    Dim ret(4), ret2(4) As Byte
-    ret2 = BitConverter.GetBytes(sI)
+    Dim addrBytes(4), valueBytes(4) As Byte
+    valueBytes = BitConverter.GetBytes(sI)
     If bp = -1 Then bp = 0
-    ret = BitConverter.GetBytes(bp)
+    addrBytes = BitConverter.GetBytes(bp)
     bout(BOEnd) = 0
-    bout(BOEnd + 1) = ret(0)
-    bout(BOEnd + 2) = ret(1)
-    bout(BOEnd + 3) = ret2(0)
-    bout(BOEnd + 4) = ret2(1)
-    bout(BOEnd + 5) = ret2(2)
-    bout(BOEnd + 6) = ret2(3)
+    bout(BOEnd + 1) = addrBytes(0)
+    bout(BOEnd + 2) = addrBytes(1)
+    bout(BOEnd + 3) = valueBytes(0)
+    bout(BOEnd + 4) = valueBytes(1)
+    bout(BOEnd + 5) = valueBytes(2)
+    bout(BOEnd + 6) = valueBytes(3)
     bout(BOEnd + 7) = &HFF
     BOEnd = BOEnd + 8
     If doflush Then Flush()
@@ -178,12 +178,12 @@ Public Class PData
         totalLen += len
         ' Each array's type sits in three config bits starting at bit 8+3j. For example, j = 2
         ' uses bits 14 to 16.
-        Dim tt As Integer = (config >> (8 + j * 3)) And 7
+        Dim arrType As Integer = (config >> (8 + j * 3)) And 7
         Dim ea As New ExtData.extArray
         ea.len = len
         ea.propPtr = ptr
-        ea.type = tt
-        Select Case tt
+        ea.type = arrType
+        Select Case arrType
           Case 0
             extd.tvlen = len
             ea.data = extd.tvdata
@@ -223,19 +223,19 @@ Public Class PData
       While p < pend
         Dim tmp As Integer = b(p)
         ' Each entry starts with a two-byte length, low byte first.
-        Dim idx As Integer = CInt(b(p + 1) * 256)
-        Dim slen As Integer = CInt(b(p + 1) * 256 + b(p) - 1)
+        Dim idx As Integer = b(p + 1) * 256
+        Dim slen As Integer = b(p + 1) * 256 + b(p) - 1
         p = p + 1
-        Dim nn As String = ""
+        Dim entry As String = ""
         For p = p + 1 To p + slen
-          nn = nn + Chr(b(p))
+          entry = entry + Chr(b(p))
         Next
         ' In mode 1, the first entry is kept whole and later entries are split on CRLF.
         If extd.mode = 1 AndAlso conf.Count = 0 Then
-          conf.Add(nn)
+          conf.Add(entry)
           Continue While
         End If
-        For Each lin As String In Split(nn, vbCrLf)
+        For Each lin As String In Split(entry, vbCrLf)
           conf.Add(lin)
         Next
       End While
@@ -453,8 +453,8 @@ Public Class PData
       Else
         extd.nowintidx = nowT
       End If
-      For JQ As Integer = 0 To extd.array.Count - 1
-        Dim ar As ExtData.extArray = extd.array(JQ)
+      For arrIdx As Integer = 0 To extd.array.Count - 1
+        Dim ar As ExtData.extArray = extd.array(arrIdx)
         Select Case ar.type
           Case 0, 3
             Call copy(pstart, ar.data, 0, ar.len)
@@ -463,9 +463,9 @@ Public Class PData
             Call dotv(pstart)
           Case 2
             If extd.mode = 1 Then
-              dosc2(pstart, JQ)
+              dosc2(pstart, arrIdx)
             Else
-              Call dosc(pstart, JQ)
+              Call dosc(pstart, arrIdx)
             End If
           Case 4
             Call doStack(pstart)
@@ -480,7 +480,7 @@ Public Class PData
     npacket += 1
     Return pstart
   End Function
-  Private Sub dosc2(ByRef ap1 As Integer, ByVal ar As Integer)
+  Private Sub dosc2(ByRef pos As Integer, ByVal arrIdx As Integer)
     Dim rc, mark, triggerIdx As Integer
     rc = 32
     triggerIdx = 36
@@ -488,9 +488,9 @@ Public Class PData
     If extd.qslen > 0 Then
       ' The word at offset 32 changes with each new scope frame. The word at offset 40 is copied
       ' into vals on every packet.
-      Dim aa As Integer = BitConverter.ToInt32(b, rc + ap1)
-      If aa <> oldA Then
-        oldA = aa
+      Dim frameId As Integer = BitConverter.ToInt32(b, rc + pos)
+      If frameId <> oldA Then
+        oldA = frameId
         scopeTimer = 0
         seenT = 0
         ' Skips delay frames before capturing. In single-shot mode, capture stops after one frame.
@@ -498,36 +498,36 @@ Public Class PData
           mpscope.delay -= 1
         ElseIf Not extd.singleshot Then
           If extd.framegraph.tr.runMode = Trigger.runModeE.singleshot Then extd.singleshot = True
-          mpscope.getframe(ap1, b, aa)
-          Dim t2 As Integer = b(ap1 + extd.qslen) 'clockmode
-          propscope.adc2val.hwadjust(t2)
+          mpscope.getframe(pos, b, frameId)
+          Dim clockMode As Integer = b(pos + extd.qslen) 'clockmode
+          propscope.adc2val.hwadjust(clockMode)
           extd.triggot = Environment.TickCount
         End If
       ElseIf scopeTimer > 10 Then
         seenT += 1
         scopeTimer = 0
       End If
-      copy((ap1 + mark), extd.vals, (extd.nowintidx * 4) + extd.varlen + (extd.array(ar).boffset * 4), 4)
-      ap1 += extd.qslen
+      copy((pos + mark), extd.vals, (extd.nowintidx * 4) + extd.varlen + (extd.array(arrIdx).boffset * 4), 4)
+      pos += extd.qslen
     End If
   End Sub
-  Private Sub dosc(ByRef ap1 As Integer, ByVal ar As Integer)
+  Private Sub dosc(ByRef pos As Integer, ByVal arrIdx As Integer)
     Dim rc, mark, triggerIdx As Integer
     rc = 32
     triggerIdx = 36
     mark = 40
     If extd.qslen > 0 Then
-      Dim aa As Integer = BitConverter.ToInt32(b, rc + ap1)
-      If aa <> oldA Then
-        oldA = aa
+      Dim frameId As Integer = BitConverter.ToInt32(b, rc + pos)
+      If frameId <> oldA Then
+        oldA = frameId
         extd.triggot += 1
         scopeTimer = 0
         seenT = 0
         ' Copies qslen-40 bytes starting at offset 36.
-        copy((ap1 + triggerIdx), extd.qsdata, 0, extd.qslen - mark)
+        copy((pos + triggerIdx), extd.qsdata, 0, extd.qslen - mark)
         If extd.frametriggered AndAlso extd.framegraph.tr.runMode = Trigger.runModeE.singleshot Then
           pio.doStopIO()
-          ap1 += extd.qslen
+          pos += extd.qslen
           Exit Sub
         End If
       End If
@@ -535,8 +535,8 @@ Public Class PData
       seenT += 1
       scopeTimer = 0
     End If
-    copy((ap1 + mark), extd.vals, (extd.nowintidx * 4) + extd.varlen + (extd.array(ar).boffset * 4), 4)
-    ap1 += extd.qslen
+    copy((pos + mark), extd.vals, (extd.nowintidx * 4) + extd.varlen + (extd.array(arrIdx).boffset * 4), 4)
+    pos += extd.qslen
   End Sub
   Protected Function ioMem(ByVal p As Integer, ByVal pend As Integer) As Boolean
     Try
