@@ -663,7 +663,7 @@ Public Class MExtData
             Select Case extd.mode
                 Case 0
                     extd.mainform.dothis(1001)
-                    CType(extd.obj("spin"), ExtData.doer).dothis(14, le.Compile)
+                    CType(extd.obj("spin"), ExtData.doer).dothis(ExtData.does.showbug, le.Compile)
                     Return False
                 Case Else
                     title = "Compilation Error"

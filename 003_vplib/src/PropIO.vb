@@ -162,7 +162,7 @@ Public Class PropIO
 
                     ' A zero result stops the build, with fl(0) taken as the error text. Otherwise
                     ' fl holds the commands to run and outlist holds the output paths.
-                    If CType(extd.obj.Item(StringTable.GetString(1354172416)), ExtData.doer).dothis(15, cmdlists) = 0 Then
+                    If CType(extd.obj.Item(StringTable.GetString(1354172416)), ExtData.doer).dothis(ExtData.does.getcompile, cmdlists) = 0 Then
                         rs.Error = fl(0) : Return rs
                     End If
 
@@ -200,7 +200,7 @@ Public Class PropIO
     'main download function, called from ext.load
     Public Function doload(ByVal arg As Dictionary(Of String, Object)) As ExtData.LoadResult
         Dim term As String = String.Empty
-        Dim at As String = String.Empty
+        Dim stage As String = String.Empty
         Dim needdbg As Boolean, haddbg As Boolean
         Dim doconfig As Boolean
         Dim syncloadmem As Boolean
@@ -227,8 +227,8 @@ Public Class PropIO
 
             lresult.init() 'init exception, status and Load 
             sadd(StringTable.GetString(1354188555), 1)
-            ' at records the current stage, so the catch below can name where the load failed.
-            at = StringTable.GetString(1354188565)
+            ' stage records the current step, so the catch below can name where the load failed.
+            stage = StringTable.GetString(1354188565)
 
             prop = New Propellent(Globals.mf.Handle, True, String.Empty)
 
@@ -267,7 +267,7 @@ Public Class PropIO
             If dbg = 2 Then
                 If Not haddbg Then
                     sadd(StringTable.GetString(1354188457), 10)
-                    at = StringTable.GetString(1354188469)
+                    stage = StringTable.GetString(1354188469)
                     lresult.Documentation = prop.CompileSourceDocs(pname).ToString
                 End If
 
@@ -281,7 +281,7 @@ Public Class PropIO
                     If Not My.Computer.Ports.SerialPortNames.Contains(term) Then needdbg = True
                 End If
                 If needdbg Then 'scan com ports to find one with a prop, or next prop
-                    at = StringTable.GetString(1354188381)
+                    stage = StringTable.GetString(1354188381)
                     sadd(StringTable.GetString(1354188397) & itm, 10)
                     prop.SerialSearchMethod = 0
                     If extd.mode = 1 Then
@@ -311,7 +311,7 @@ Public Class PropIO
                 lresult.status = 1
 
                 sadd(StringTable.GetString(1354188177), 10)
-                at = StringTable.GetString(1354188198) & itm
+                stage = StringTable.GetString(1354188198) & itm
                 If haddbg Then 'compiled with debug
                     If syncloadmem Then
                         prop.DownloadToPropeller(If(pname.EndsWith(StringTable.GetString(1354188505)), pname, String.Empty), If(dbg = 1, Propellent.LoadType.EEPROM_RUN, Propellent.LoadType.RAM))
@@ -324,7 +324,7 @@ Public Class PropIO
                     extd.loaded = True
                     'do sync config
                     If doconfig Then
-                        at = StringTable.GetString(1354180632)
+                        stage = StringTable.GetString(1354180632)
                         connectNconfig(Nothing)
                         If lresult.Fail Then Exit Try
                         extd.hasDebug = loaddebug
@@ -333,7 +333,7 @@ Public Class PropIO
             End If
 
             prop.SerialSearchMethod = 0
-            at = StringTable.GetString(1354188210)
+            stage = StringTable.GetString(1354188210)
             If Not haddbg Then
                 prop.GetPropSourceHierarchy()
             End If
@@ -341,7 +341,7 @@ Public Class PropIO
             lresult.Fail = False
 
         Catch ex As Exception
-            doiofail1(StringTable.GetString(1354188125) & at & StringTable.GetString(1354192029) & ex.Message)
+            doiofail1(StringTable.GetString(1354188125) & stage & StringTable.GetString(1354192029) & ex.Message)
         End Try
         Return lresult
     End Function
@@ -350,7 +350,7 @@ Public Class PropIO
     Public Function startIO(ByVal i As Object) As Boolean
         Dim d As ExtData.doer
         For Each d In extd.obj.Values
-            d.dothis(1)
+            d.dothis(ExtData.does.preconnect)
         Next
 
         If extd.mode = 1 Then
@@ -360,7 +360,7 @@ Public Class PropIO
                 If extd.connected Then Return True
 
                 If Not extd.loaded Then
-                    If extd.mainform.dothis(13) = 1 Then
+                    If extd.mainform.dothis(ExtData.does.gomain) = 1 Then
                         extd.loaded = True
                         Return True
                     End If
@@ -372,7 +372,7 @@ Public Class PropIO
 
                 st.ShowDialog(Globals.mf)
                 If lresult.Fail = True Or lresult.Load > String.Empty Then
-                    ' Clearing loaded sends the second pass through the dothis(13) branch rather
+                    ' Clearing loaded sends the second pass through the dothis(gomain) branch rather
                     ' than straight back to the dialog.
                     extd.loaded = False
                     Continue For 'loop around and try again
@@ -453,7 +453,7 @@ Public Class PropIO
 
             If r = 1 Then
                 For Each d As ExtData.doer In extd.obj.Values
-                    d.dothis(2)
+                    d.dothis(ExtData.does.postconnected)
                 Next
                 If extd.mode = 0 Then
                     If CStr(gtabs.SelectedTab.Tag) <> StringTable.GetString(1354173373) OrElse CType(gtabs.SelectedTab.Controls(0), basetab).switchonconfig Then firstView()
@@ -462,7 +462,7 @@ Public Class PropIO
             End If
 
             com.Send(-1, 2)
-            com.iomode = 2
+            com.iomode = PData.iom.ReadData
             Tracer(String.Format(StringTable.GetString(1354189410), extd.intspacket, extd.wirePacketLen), 0)
             updatestatbar(String.Format(StringTable.GetString(1354189315), extd.connectbaud / 1000), greenL)
 
@@ -526,7 +526,7 @@ cktreturn:
             End If
             extd.cfgcurrent = com.cfg
             For Each d As ExtData.doer In extd.obj.Values
-                d.dothis(3)
+                d.dothis(ExtData.does.parsedconfig)
             Next
         Catch ex As Exception
             lresult.Load = StringTable.GetString(1354189344)
@@ -567,7 +567,7 @@ cktreturn:
                 ' Status moves from 2 (port opened) to 3 (config received). doiofail1 picks its
                 ' message from this value.
                 lresult.status = 2 ' found port
-                com.iomode = 1
+                com.iomode = PData.iom.ReadCfg
                 ' A port that opens but returns no config is marked in validPortDict, and the loop
                 ' moves on to the next port through openValidPort.
                 If com.havecfg(3200) Then
@@ -618,20 +618,19 @@ cktreturn:
         End If
         Dim i As Integer
         Dim sb As New StringBuilder()
-        Dim q() As String = Split(StringTable.GetString(1354188960), StringTable.GetString(1354180952))
-        ' These entries must stay in the same order as the names in q. The first one is the byte
+        Dim names() As String = Split(StringTable.GetString(1354188960), StringTable.GetString(1354180952))
+        ' These entries must stay in the same order as names. The first one is the byte
         ' count in whole thousands.
-        Dim o() As Long = {bytesRcv \ 1000, rcvError, rxOver, overRun, ioErr, rxErr, rxEsc, rxMism, rxStartSync, rxContSync, rxBadSync, overrun2, rx26}
-        Dim nn As Date = Now
+        Dim counts() As Long = {bytesRcv \ 1000, rcvError, rxOver, overRun, ioErr, rxErr, rxEsc, rxMism, rxStartSync, rxContSync, rxBadSync, overrun2, rx26}
         ' The seconds are converted to Integer. When sec or packetN is 0, the / operator gives
         ' Infinity or NaN instead of throwing.
-        Dim sec As Integer = nn.Subtract(connectSince).TotalSeconds
+        Dim sec As Integer = Now.Subtract(connectSince).TotalSeconds
         sb.AppendFormat(StringTable.GetString(1354188822), extd.wirePacketLen, extd.varlen, extd.qslen, extd.tvlen, extd.fzlen)
         sb.AppendLine()
         sb.AppendFormat(StringTable.GetString(1354190832), connectSince.ToShortTimeString, sec)
         sb.AppendLine()
-        For i = 0 To UBound(o)
-            If Not o(i) = 0 Then sb.AppendFormat(StringTable.GetString(1354190765), q(i), o(i), o(i) / sec)
+        For i = 0 To UBound(counts)
+            If Not counts(i) = 0 Then sb.AppendFormat(StringTable.GetString(1354190765), names(i), counts(i), counts(i) / sec)
         Next
         sb.AppendLine()
         sb.AppendFormat(StringTable.GetString(1354190773), packetN, bytesRcv / packetN, packetMax, packetN / sec)
@@ -644,30 +643,30 @@ cktreturn:
     Public Sub getMem()
         If extd.memptr = 0 Then Return
         Dim i, j, vx As Integer
-        Dim rbx As System.Text.StringBuilder
+        Dim sb As System.Text.StringBuilder
         Try
-            rbx = New System.Text.StringBuilder
+            sb = New System.Text.StringBuilder
             If extd.connected = False And Not startIO(0) Then Return
 
             ' Up to three requests, each given 200 ms to switch iomode to 4.
             For vx = 0 To 2
-                com.iomode = 3 : com.Send(-1, 1, True)
+                com.iomode = PData.iom.ReadMem : com.Send(-1, 1, True)
                 Threading.Thread.Sleep(200)
-                If com.iomode = 4 Then
-                    rbx.AppendFormat(StringTable.GetString(1354190650), memlen, extd.wirePacketLen \ 4, memlen \ extd.wirePacketLen)
+                If com.iomode = PData.iom.doNothing Then
+                    sb.AppendFormat(StringTable.GetString(1354190650), memlen, extd.wirePacketLen \ 4, memlen \ extd.wirePacketLen)
                     ' vx is reused here as the index into vals. The Return below ends the retry
                     ' loop.
                     vx = 0
                     ' The loop bound is inclusive, so memlen 512 with a packet length of 64 prints
                     ' rows 0 to 8: nine rows of 16 values each.
                     For i = 0 To memlen \ extd.wirePacketLen
-                        rbx.AppendFormat(StringTable.GetString(1354190544), StringTable.GetString(1354174922), i)
+                        sb.AppendFormat(StringTable.GetString(1354190544), StringTable.GetString(1354174922), i)
                         For j = 1 To extd.wirePacketLen \ 4
-                            rbx.AppendFormat(StringTable.GetString(1354190574), extd.vals(vx))
+                            sb.AppendFormat(StringTable.GetString(1354190574), extd.vals(vx))
                             vx += 1
                         Next
                     Next
-                    extd.msg(rbx.ToString) : extd.nowintidx = memlen : extd.infile = True
+                    extd.msg(sb.ToString) : extd.nowintidx = memlen : extd.infile = True
                     Return
                 End If
             Next
@@ -676,6 +675,6 @@ cktreturn:
             extd.errmsg(ex, StringTable.GetString(1354190473))
         End Try
         ' Reached only after a failure has been reported. Both Return paths above skip this reset.
-        com.iomode = 0
+        com.iomode = PData.iom.KeepClear
     End Sub
 End Class
