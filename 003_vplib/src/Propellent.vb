@@ -216,29 +216,29 @@ Public Class Propellent
 #End Region
 
     Public Function CompileSource(ByVal filename As String, ByVal ShowError As Boolean) As fentanor.ExtData.CompileErr
-        Dim ERS As fentanor.ExtData.CompileErr
-        Dim Emem As IntPtr
+        Dim result As fentanor.ExtData.CompileErr
+        Dim errPtr As IntPtr
         Dim Pc As StringBuilder
         Dim ns As String = "Compile Source Error"
         ' Error is the preset text when the library is not loaded, empty on success, and the
         ' generic text when the native call throws.
-        ERS = New fentanor.ExtData.CompileErr()
-        ERS.Error = "Propellent library not loading"
-        If Not initoK Then Return ERS
+        result = New fentanor.ExtData.CompileErr()
+        result.Error = "Propellent library not loading"
+        If Not initoK Then Return result
         Pc = New StringBuilder(filename)
         Try
-            Emem = CompileSource(Pc, False)
-            If Emem = IntPtr.Zero Then
-                ERS.Error = String.Empty
+            errPtr = CompileSource(Pc, False)
+            If errPtr = IntPtr.Zero Then
+                result.Error = String.Empty
             Else
                 ' A non-null pointer means the library returned an error record, which is copied
                 ' into the managed structure.
-                ERS = CType(Marshal.PtrToStructure(Emem, GetType(fentanor.ExtData.CompileErr)), fentanor.ExtData.CompileErr)
+                result = CType(Marshal.PtrToStructure(errPtr, GetType(fentanor.ExtData.CompileErr)), fentanor.ExtData.CompileErr)
             End If
         Catch ex As Exception
-            ERS.Error = ns
+            result.Error = ns
         End Try
-        Return ERS
+        Return result
     End Function
 
     Public Function SaveImage(ByVal AsBinary As Boolean, ByVal Filename As String, ByVal ShowSaveAs As Boolean) As Boolean
@@ -274,14 +274,14 @@ Public Class Propellent
     ''' single "No Main" node, while topfile keeps the names read before the failure.
     ''' </summary>
     Public Sub GetPropSourceHierarchy()
-        Dim ilast, l, ftype, ish As Integer, a As String, cnode, lnode As TreeNode
+        Dim lastDepth, l, depth, flags As Integer, entry As String, prevNode, rootNode As TreeNode
         Dim p As Integer
 
-        Dim lp As New Stack(Of TreeNode)
+        Dim parents As New Stack(Of TreeNode)
 
         If Not initoK Then Return
-        cnode = Nothing
-        lnode = Nothing
+        prevNode = Nothing
+        rootNode = Nothing
         extd.topfile.Clear()
         Dim Pc As IntPtr
         Try
@@ -289,54 +289,54 @@ Public Class Propellent
             ' The list is a run of ANSI strings, each ended by a zero byte, and the run is closed
             ' by an empty string.
             Do
-                a = Marshal.PtrToStringAnsi(Pc)
+                entry = Marshal.PtrToStringAnsi(Pc)
                 ' Steps past the string and its terminator. This assumes one byte per character.
-                Pc = CType(Pc.ToInt64 + a.Length + 1, IntPtr)
-                If a = String.Empty Then Exit Do
-                Dim pmyNode As New TreeNode
+                Pc = CType(Pc.ToInt64 + entry.Length + 1, IntPtr)
+                If entry = String.Empty Then Exit Do
+                Dim node As New TreeNode
                 ' Keeps the text after the last backslash and drops the last five characters. With
                 ' a length of 12 and the backslash at index 3, it takes 3 characters from index 4.
-                pmyNode.Text = a.Substring(a.LastIndexOf("\"c) + 1, a.Length - a.LastIndexOf("\"c) - 6)
+                node.Text = entry.Substring(entry.LastIndexOf("\"c) + 1, entry.Length - entry.LastIndexOf("\"c) - 6)
                 ' The first character is a flag byte, not part of the path.
-                pmyNode.Name = a.Substring(1)
-                extd.topfile.Add(pmyNode.Name)
+                node.Name = entry.Substring(1)
+                extd.topfile.Add(node.Name)
 
-                ish = AscW(a(0))
+                flags = AscW(entry(0))
                 ' The low four bits give the nesting depth, and 0 marks a top-level file.
-                ftype = (ish And 15)
+                depth = (flags And 15)
                 ' Going deeper pushes the previous node as the parent. Going up pops one entry per
                 ' level, so the top of the stack is the parent for the current depth.
-                If ftype > ilast Then
-                    lp.Push(cnode)
-                ElseIf ftype < ilast Then
-                    For p = 1 To (ilast - ftype)
-                        lp.Pop()
+                If depth > lastDepth Then
+                    parents.Push(prevNode)
+                ElseIf depth < lastDepth Then
+                    For p = 1 To (lastDepth - depth)
+                        parents.Pop()
                     Next
                 End If
                 ' When there are several top-level entries, the last one becomes the root.
-                If ftype = 0 Then
-                    lnode = pmyNode
+                If depth = 0 Then
+                    rootNode = node
                 Else
                     ' If the first entry has a depth above 0, the stack holds Nothing. The
                     ' exception that follows leads to the "No Main" node.
-                    lp.Peek.Nodes.Add(pmyNode)
+                    parents.Peek.Nodes.Add(node)
                 End If
-                ilast = ftype
+                lastDepth = depth
 
                 ' Bits 4 and 5 are stored in Tag as a value from 0 to 3.
-                l = (ish And 48) >> 4
-                pmyNode.Tag = l
-                p = (ish And 64) >> 6
+                l = (flags And 48) >> 4
+                node.Tag = l
+                p = (flags And 64) >> 6
 
 
-                cnode = pmyNode
+                prevNode = node
             Loop
-            extd.spinObject = lnode
+            extd.spinObject = rootNode
         Catch ex As Exception
-            Dim pmyNode As New TreeNode
-            pmyNode.Text = "No Main"
-            pmyNode.Name = String.Empty
-            extd.spinObject = pmyNode
+            Dim node As New TreeNode
+            node.Text = "No Main"
+            node.Name = String.Empty
+            extd.spinObject = node
         End Try
 
     End Sub
