@@ -133,8 +133,8 @@ Public Class fileio
             extd.cfgstr = s
             finishcfg()
             switchTo(extd.startview)
-        Catch sp As vpex
-            extd.errmsg(sp, "Error reading config file.")
+        Catch ex As vpex
+            extd.errmsg(ex, "Error reading config file.")
         End Try
     End Sub
 
@@ -148,11 +148,11 @@ Public Class fileio
         Try
             sr = New StreamReader(f)
             s = readCfgFile(sr, False)
-        Catch se As vpex
+        Catch ex As vpex
             If Not sr Is Nothing Then
                 sr.Dispose()
             End If
-            extd.errmsg(se, "Failed to read configuration " + f)
+            extd.errmsg(ex, "Failed to read configuration " + f)
             Exit Sub
         End Try
 
@@ -165,11 +165,11 @@ Public Class fileio
             sw = New StreamWriter(f)
             sw.Write(getcfgtext())
             sw.Close()
-        Catch se As vpex
+        Catch ex As vpex
             If Not sw Is Nothing Then
                 sw.Dispose()
             End If
-            extd.errmsg(se, "Failed to save configuration " + f)
+            extd.errmsg(ex, "Failed to save configuration " + f)
         End Try
     End Sub
 
@@ -252,19 +252,19 @@ Public Class fileio
             ' after the "date,time" marker.
             sr.ReadLine()
             sr.ReadLine()
-            Dim tempout As Integer
-            Dim sinbyte() As String
-            Dim valhan As Integer
+            Dim value As Integer
+            Dim fields() As String
+            Dim frameIdx As Integer
             Dim coff As Integer = If(sp <> vbTab, 2, 1)
-            valhan = 0
+            frameIdx = 0
             While Not sr.EndOfStream
                 s = sr.ReadLine
-                sinbyte = s.Split(sp)
+                fields = s.Split(sp)
                 For nowCh = 0 To extd.numCh - 1
                     ' The time column (and in comma files the sample column before it) is skipped.
-                    ' On a short row, tempout keeps the previous channel's value.
-                    If UBound(sinbyte, 1) >= nowCh + coff Then
-                        tempout = CInt(extd.ch(nowCh).mul(Val(sinbyte(nowCh + coff))))
+                    ' On a short row, value keeps the previous channel's value.
+                    If UBound(fields, 1) >= nowCh + coff Then
+                        value = CInt(extd.ch(nowCh).mul(Val(fields(nowCh + coff))))
                     End If
 
 
@@ -272,12 +272,12 @@ Public Class fileio
                     ' go to qsdata. Other channel types are dropped.
                     Select Case extd.ch(nowCh).type
                         Case chtype.CHANNEL_DISPLAY_ANALOG
-                            extd.vals(totCh) = tempout
+                            extd.vals(totCh) = value
                             totCh += 1
 
                         Case chtype.CHANNEL_DISPLAY_FRAME
-                            extd.qsdata(valhan) = tempout
-                            valhan += 1
+                            extd.qsdata(frameIdx) = value
+                            frameIdx += 1
                     End Select
                 Next
             End While
@@ -467,11 +467,11 @@ Public Class fileio
             g = Nothing
 
             sw.Close()
-        Catch sp2 As Exception
+        Catch ex As Exception
             If Not sw Is Nothing Then
                 sw.Dispose()
             End If
-            extd.errmsg(sp2, "Failed to save csv file " + fileName)
+            extd.errmsg(ex, "Failed to save csv file " + fileName)
         End Try
     End Sub
 
@@ -505,7 +505,7 @@ Public Class fileio
     ''' (0), and name length counting the trailing zero byte. The name length counts characters, so
     ''' it matches the bytes written only for ASCII names.
     ''' </summary>
-    Private Shared Sub jm(ByVal w As BinaryWriter, ByVal s As String, ByVal num As Integer, ByVal dt As Integer)
+    Private Shared Sub writeMatHeader(ByVal w As BinaryWriter, ByVal s As String, ByVal num As Integer, ByVal dt As Integer)
         Dim t As Integer
         Dim z As Byte
 
@@ -546,101 +546,101 @@ Public Class fileio
     ''' </summary>
     Public Shared Sub openmat(ByVal fileName As String)
 
-        Dim regR As BinaryReader = Nothing
+        Dim r As BinaryReader = Nothing
 
         Dim i As Integer
         Dim chS As Integer
         Dim fin As Integer
-        Dim regB() As Byte
+        Dim buf() As Byte
         Dim htime, ltime, stime As Double
         Try
-            regR = New BinaryReader(New FileStream(fileName, FileMode.Open))
+            r = New BinaryReader(New FileStream(fileName, FileMode.Open))
 
-            Dim h(4) As Integer
+            Dim header(4) As Integer
             extd.numCh = 0
             'get the names of the channels            
-            While regR.BaseStream.Position < regR.BaseStream.Length
+            While r.BaseStream.Position < r.BaseStream.Length
 
                 ' The first 20 bytes are read as five Int32 words: type, rows, columns, imaginary
                 ' flag and name length.
-                ReDim regB(20)
-                regR.Read(regB, 0, 20)
-                Buffer.BlockCopy(regB, 0, h, 0, 20)
-                If h(2) <> 1 Or h(3) <> 0 Or h(4) >= 1000 Then
+                ReDim buf(20)
+                r.Read(buf, 0, 20)
+                Buffer.BlockCopy(buf, 0, header, 0, 20)
+                If header(2) <> 1 Or header(3) <> 0 Or header(4) >= 1000 Then
                     Throw New Exception("Not a matlab file")
                 End If
                 ' The name bytes include a trailing zero, which is dropped from varName.
-                ReDim regB(h(4) - 1)
-                regR.Read(regB, 0, h(4))
-                Dim regC(h(4) - 2) As Char
-                For i = 0 To h(4) - 2
-                    regC(i) = ChrW(regB(i))
+                ReDim buf(header(4) - 1)
+                r.Read(buf, 0, header(4))
+                Dim chars(header(4) - 2) As Char
+                For i = 0 To header(4) - 2
+                    chars(i) = ChrW(buf(i))
                 Next
-                Dim varName As String = New String(regC)
-                ReDim regB(4)
+                Dim varName As String = New String(chars)
+                ReDim buf(4)
                 Select Case varName
                     Case "ltime"
-                        ltime = matread(regR, h(0))
+                        ltime = matread(r, header(0))
                     Case "htime"
-                        htime = matread(regR, h(0))
+                        htime = matread(r, header(0))
                     Case "stime"
-                        stime = matread(regR, h(0))
+                        stime = matread(r, header(0))
                     Case Else
                         'assume channel
-                        regR.BaseStream.Seek(h(1) * If(h(0) = matfmt.mdouble, 8, 4), SeekOrigin.Current)
+                        r.BaseStream.Seek(header(1) * If(header(0) = matfmt.mdouble, 8, 4), SeekOrigin.Current)
                         extd.ch(extd.numCh).name = varName
                         extd.numCh += 1
                 End Select
 
             End While
 
-            regR.BaseStream.Seek(0, SeekOrigin.Begin)
+            r.BaseStream.Seek(0, SeekOrigin.Begin)
             chS = 0
-            While regR.BaseStream.Position < regR.BaseStream.Length
+            While r.BaseStream.Position < r.BaseStream.Length
 
-                ReDim regB(20)
-                regR.Read(regB, 0, 20)
-                Buffer.BlockCopy(regB, 0, h, 0, 20)
+                ReDim buf(20)
+                r.Read(buf, 0, 20)
+                Buffer.BlockCopy(buf, 0, header, 0, 20)
 
-                ReDim regB(h(4) - 1)
-                regR.Read(regB, 0, h(4))
-                Dim regC(h(4) - 2) As Char
-                For i = 0 To h(4) - 2
-                    regC(i) = ChrW(regB(i))
+                ReDim buf(header(4) - 1)
+                r.Read(buf, 0, header(4))
+                Dim chars(header(4) - 2) As Char
+                For i = 0 To header(4) - 2
+                    chars(i) = ChrW(buf(i))
                 Next
-                Dim varName As New String(regC)
-                ReDim regB(8)
+                Dim varName As New String(chars)
+                ReDim buf(8)
 
                 Select Case varName
                     Case "ltime", "htime", "stime"
 
-                        matread(regR, h(0))
+                        matread(r, header(0))
                     Case Else
 
                         'assume channel
                         fin = chS
                         ' Each value is multiplied by 1000 and rounded, so 1.2345 gives 1235.
-                        Select Case h(0)
+                        Select Case header(0)
                             Case matfmt.msingle, matfmt.mdouble, matfmt.minteger
-                                For i = 1 To h(1)
-                                    extd.vals(fin) = CInt(CSng(matread(regR, h(0)) * 1000))
+                                For i = 1 To header(1)
+                                    extd.vals(fin) = CInt(CSng(matread(r, header(0)) * 1000))
                                     ' Channel chS fills vals at chS, chS+numCh, chS+2*numCh and so
                                     ' on.
                                     fin += extd.numCh
                                 Next
                         End Select
-                        extd.nowintidx = h(1) * extd.numCh
+                        extd.nowintidx = header(1) * extd.numCh
                         chS += 1
 
                 End Select
 
             End While
-            regR.Close()
-        Catch sp As Exception
-            If Not regR Is Nothing Then
-                regR.Close()
+            r.Close()
+        Catch ex As Exception
+            If Not r Is Nothing Then
+                r.Close()
             End If
-            extd.errmsg(sp, "Failed to save csv file " + fileName)
+            extd.errmsg(ex, "Failed to save csv file " + fileName)
         End Try
     End Sub
 
@@ -648,40 +648,40 @@ Public Class fileio
     ''' Every record is written as single precision.
     ''' </summary>
     Public Shared Sub savemat(ByVal fileName As String, ByVal doall As Boolean)
-        Dim regW As BinaryWriter = Nothing
+        Dim w As BinaryWriter = Nothing
 
         Try
-            regW = New BinaryWriter(New FileStream(fileName, FileMode.Create))
+            w = New BinaryWriter(New FileStream(fileName, FileMode.Create))
 
             Dim chS As Integer
             Dim ch As Integer
             Dim numInts As Integer
-            Dim sss As Single
+            Dim value As Single
             Dim i As Integer
 
             If doall Then
-                sss = 0
-                jm(regW, "ltime", 1, matfmt.msingle)
-                regW.Write(sss)
+                value = 0
+                writeMatHeader(w, "ltime", 1, matfmt.msingle)
+                w.Write(value)
 
-                sss = extd.timeSample
-                jm(regW, "htime", 1, matfmt.msingle)
-                regW.Write(sss)
+                value = extd.timeSample
+                writeMatHeader(w, "htime", 1, matfmt.msingle)
+                w.Write(value)
 
-                sss = extd.timeSample * extd.nowintidx
-                jm(regW, "stime", 1, matfmt.msingle)
-                regW.Write(sss)
+                value = extd.timeSample * extd.nowintidx
+                writeMatHeader(w, "stime", 1, matfmt.msingle)
+                w.Write(value)
 
                 ' For example, nowintidx 800 with intspacket 8 gives 101 rows per channel.
                 numInts = extd.nowintidx \ extd.intspacket + 1
                 With extd
                     For chS = 0 To .numCh - 1
-                        jm(regW, .ch(chS).name, numInts, matfmt.msingle)
+                        writeMatHeader(w, .ch(chS).name, numInts, matfmt.msingle)
                         ch = .ch(chS).boffset
                         For i = 1 To numInts
                             ' Dividing by 1000 undoes the scaling that openmat applies.
-                            sss = extd.vals(ch) / 1000
-                            regW.Write(sss)
+                            value = extd.vals(ch) / 1000
+                            w.Write(value)
                             ch += .intspacket
                         Next
                     Next
@@ -692,33 +692,33 @@ Public Class fileio
                     .initLoop()
                     ' numInts comes from xl, so initLoop has to run first.
                     numInts = .xl
-                    sss = 0
-                    jm(regW, "ltime", 1, matfmt.msingle)
-                    regW.Write(sss)
+                    value = 0
+                    writeMatHeader(w, "ltime", 1, matfmt.msingle)
+                    w.Write(value)
 
-                    sss = .timePixel
-                    jm(regW, "htime", 1, matfmt.msingle)
-                    regW.Write(sss)
+                    value = .timePixel
+                    writeMatHeader(w, "htime", 1, matfmt.msingle)
+                    w.Write(value)
 
-                    sss = .timePixel * numInts
-                    jm(regW, "stime", 1, matfmt.msingle)
-                    regW.Write(sss)
+                    value = .timePixel * numInts
+                    writeMatHeader(w, "stime", 1, matfmt.msingle)
+                    w.Write(value)
 
                     For chS = 0 To .numch - 1
-                        jm(regW, .ch(chS).ext.name, numInts, matfmt.msingle)
+                        writeMatHeader(w, .ch(chS).ext.name, numInts, matfmt.msingle)
                         For i = 1 To numInts
-                            regW.Write(CSng(.ch(chS).forx(.leftx + i - 1)))
+                            w.Write(CSng(.ch(chS).forx(.leftx + i - 1)))
                         Next
                     Next
                 End With
             End If
 
-            regW.Close()
-        Catch sp As Exception
-            If Not regW Is Nothing Then
-                regW.Close()
+            w.Close()
+        Catch ex As Exception
+            If Not w Is Nothing Then
+                w.Close()
             End If
-            extd.errmsg(sp, "Failed to save csv file " + fileName)
+            extd.errmsg(ex, "Failed to save csv file " + fileName)
         End Try
     End Sub
 End Class
