@@ -13,10 +13,10 @@ Public Class closeV
     End Sub
     Public Overrides Sub _fromXML(elem As fentanor.xmlelement2)
         ' Clicks are routed through doEdit like the other window controls.
-        Dim myb As New Button
-        myb.Text = StringTable.GetString(1354175765)
-        AddHandler myb.Click, AddressOf doEdit
-        addControl(myb)
+        Dim btn As New Button
+        btn.Text = StringTable.GetString(1354175765)
+        AddHandler btn.Click, AddressOf doEdit
+        addControl(btn)
     End Sub
 End Class
 Public Class comboboxV
@@ -54,7 +54,7 @@ Public Class comboboxV
                 For i = 0 To .Items.Count - 2
                     If a < labv(i) Then Exit For
                 Next
-                CType(ctrl, ComboBox).SelectedIndex = i
+                .SelectedIndex = i
             End With
             noreact = False
         End If
@@ -187,19 +187,19 @@ Public Class ddeServerC
 
     'Since the client is subscribed to, waiting for results, we just ...
     Public Sub OnAdviseClient(ByVal sender As Object, ByVal args As NDde.Client.DdeAdviseEventArgs)
-        Dim m As String
+        Dim chName As String
         Dim dc As ddeClientC
         Console.WriteLine(StringTable.GetString(1354180676) + args.Text)
         With CType(sender, NDde.Client.DdeClient) 'don't we know sender already??
             ' Same server-and-topic key that link stores under.
             dc = clientl(.Service & .Topic)
         End With
-        For Each m In dc.varl(args.Item)
+        For Each chName In dc.varl(args.Item)
             Try
                 ' Every linked name gets the value at varptr plus boffset words of 4 bytes, e.g.
                 ' boffset 3 writes at varptr + 12. A failing name is traced and the rest still get
                 ' it.
-                extd.send(extd.varptr + (extd.lookup(m, True).boffset << 2), Val(args.Text), True)
+                extd.send(extd.varptr + (extd.lookup(chName, True).boffset << 2), Val(args.Text), True)
             Catch ex As Exception
                 Tracer(StringTable.GetString(1354180693) + args.Text, 0)
             End Try

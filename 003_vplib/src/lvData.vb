@@ -5,11 +5,11 @@
 Public Class lvData
     Public picI As Image, names As String, descs As String, fname As String
 
-    Sub New(ByVal a1 As Image, ByVal b2 As String, ByVal c2 As String, ByVal d2 As String)
-        picI = a1
-        names = b2
-        descs = c2
-        fname = d2
+    Sub New(ByVal pic As Image, ByVal itemName As String, ByVal desc As String, ByVal file As String)
+        picI = pic
+        names = itemName
+        descs = desc
+        fname = file
     End Sub
 
     Public ReadOnly Property Image() As Image
