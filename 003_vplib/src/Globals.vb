@@ -862,9 +862,9 @@ Partial Public Module Globals
     End Sub
 
     ''' <summary>Prettyprint number change from values returned by the boards</summary>
-    Public Function prettyNum2(ByVal di As Integer, ByVal num As Integer) As String
+    Public Function prettyNum2(ByVal chIdx As Integer, ByVal num As Integer) As String
         Dim tstr As String
-        Dim c As extch = extd.ch(di)
+        Dim c As extch = extd.ch(chIdx)
         Try
             ' Base codes: 2 is binary and 16 is upper-case hex, both grouped by spacer. 10 and
             ' -2 share one format, -3 has its own, and -1 shows nothing. Any other code gives
@@ -884,7 +884,7 @@ Partial Public Module Globals
                     tstr = StringTable.GetString(1354192085)
             End Select
             Return tstr
-        Catch oex As Exception
+        Catch ex As Exception
             ' If formatting fails, a plain conversion in the channel's base is tried. If that
             ' fails as well, an empty string is returned.
             Try

@@ -165,7 +165,7 @@ Public Class MExtData
     ''' </summary>
     Public Overrides Sub doAC()
         Try
-            Dim decd As Double
+            Dim total As Double
             Dim nsample As Integer = 100
             Dim j, len, pktlen, cstart As Integer
             For Each c As extch In extd.ch
@@ -185,33 +185,33 @@ Public Class MExtData
                         End If
                         Select Case .type
                             Case 1
-                                decd = .editValue * nsample
+                                total = .editValue * nsample
                             Case 0
                                 For j = 1 To nsample
                                     cstart -= pktlen
-                                    decd += vals(cstart)
+                                    total += vals(cstart)
                                 Next
                                 cstart = nowintidx + .boffset
-                                decd = vals(cstart)
+                                total = vals(cstart)
                                 nsample = 1
                             Case 3
                                 If .isframe Then
                                     For j = 1 To nsample
-                                        decd += c.decode(qsdata(len * j))
+                                        total += c.decode(qsdata(len * j))
                                     Next
                                 Else
                                     For j = 1 To nsample
                                         cstart -= pktlen
-                                        decd += c.decode(vals(cstart))
+                                        total += c.decode(vals(cstart))
                                     Next
                                 End If
                             Case 2
                                 For j = 1 To nsample
-                                    decd += qsdata(len * j)
+                                    total += qsdata(len * j)
                                 Next
                         End Select
-                        .offset -= .div(decd / nsample)
-                        decd = 0.0#
+                        .offset -= .div(total / nsample)
+                        total = 0.0#
                         nsample = 100
                     End If
 
@@ -1022,10 +1022,7 @@ Public Class MExtData
             cfg.Clear()
             If value Is Nothing Then Return
             Dim c As String
-            Dim rampTime As Double = 0.1
-            Dim st As New System.Text.StringBuilder
-            Dim tc As Integer = 0, os, idx As Integer
-            Dim tmode As String = "mode"
+            Dim os, idx As Integer
             Try
                 mpscope = Nothing
                 ' qslen 0 means no frame; 4324 uses propscope.
@@ -1051,7 +1048,6 @@ Public Class MExtData
                 If extd.varlen < 0 Or extd.varlen > 1000 Then
                     Throw New Exception(String.Format("variable length ( {0} ) is not a sane length", extd.varlen \ 4))
                 End If
-                st.Append("cfg")
                 os = 0
                 ' In mode 1 the first line is consumed by mpscope, which is only created for qslen
                 ' 4324 above.
@@ -1092,7 +1088,6 @@ Public Class MExtData
                 If title > String.Empty Then cfgstring("title") = title : mf.Text = mtitle & " - " & title
                 ' Runs last so that every key read above is in place.
                 channelList = cfglist("cfg")
-                tmode = ")=loadSuccess"
             Catch ex As vpex
                 Throw
             Catch ex As Exception : Throw New vpcfgex("error occurred reading configuration", String.Empty, String.Empty, ex)
