@@ -72,23 +72,23 @@ Public Class PropIO
     End Sub
 
     Public Function openValidPort(ByVal br As Integer) As Integer
-        Dim x As Integer
+        Dim nextIdx As Integer
         Do Until st.quit
             Thread.Sleep(20)
-            x = Array.IndexOf(validPortList, curPort) + 1
+            nextIdx = Array.IndexOf(validPortList, curPort) + 1
 
             ' Moving past the last port wraps to the first and counts one pass; more than five
             ' passes ends the search with quit code 5. The first call already counts as a pass,
             ' because curPort starts at the last entry.
-            If x > validPortDict.Count - 1 Then
-                x = 0
+            If nextIdx > validPortDict.Count - 1 Then
+                nextIdx = 0
                 numtry += 1
                 If numtry > 5 Then
                     st.quit = 5
                     Return 5
                 End If
             End If
-            curPort = validPortList(x)
+            curPort = validPortList(nextIdx)
             ' Each attempt first stops any current I/O, so only one port is open at a time.
             sadd(StringTable.GetString(1354186950) + curPort + StringTable.GetString(1354186964), 10)
             Try
@@ -544,9 +544,8 @@ cktreturn:
     ''' when config must be applied, and any higher value is the quit code.
     ''' </summary>
     Public Function doStartIO() As Integer
-        Dim ppi As Integer
+        Dim quitCode As Integer
         If ignoreA = 1 Then ignoreA = 0
-        Dim timoutms As Integer = 2000
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
         extd.infile = False
         Do While extd Is Nothing
@@ -561,8 +560,8 @@ cktreturn:
         getvalidports()
         Do Until st.quit
             Try
-                ppi = openValidPort(extd.connectbaud)
-                If ppi > 0 Then Return ppi
+                quitCode = openValidPort(extd.connectbaud)
+                If quitCode > 0 Then Return quitCode
 
                 ' Status moves from 2 (port opened) to 3 (config received). doiofail1 picks its
                 ' message from this value.
