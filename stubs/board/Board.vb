@@ -1,6 +1,6 @@
 ' Stand-in for the oscilloscope board and its firmware. It talks the host's serial protocol
 ' (003_vplib/src: PData.Send/decodeInput/ioreadcfg/doPacket, PCom, PropIO; getframe and doeeprom
-' in PropScope.2.vb) over a pseudo-terminal, and samples a test signal instead of real inputs.
+' in propscope.DeviceIO.vb) over a pseudo-terminal, and samples a test signal instead of real inputs.
 '   mono board.exe [--link /tmp/ttyBOARD] [--signal sine|square|triangle] [--freq HZ] [--amp CODE] [--baud N]
 ' Every command and write from the host is logged to stdout.
 Imports System.Text
