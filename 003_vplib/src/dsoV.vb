@@ -10,8 +10,8 @@ Imports fentanor.globals
 ''' scale buttons, 100 empty grid.
 ''' </summary>
 Public Class dsoV : Inherits baseGraphV
-    Private im As Boolean
-    Private io As Point
+    Private cursorFrozen As Boolean
+    Private cursorPos As Point
     Public scalechD(10) As Rectangle
     Public scalechU(10) As Rectangle
     Public rescue(10) As Rectangle
@@ -40,7 +40,7 @@ Public Class dsoV : Inherits baseGraphV
         Dim t As graphCh
 
         Dim c2 As Integer
-        Dim [of] As Double
+        Dim traceY As Double
         Dim res As moveres
 
 
@@ -86,22 +86,22 @@ Public Class dsoV : Inherits baseGraphV
             ' Reset because the loop above advanced it. trnum still counts skipped traces, so it
             ' stays an index into mygraph.ch.
             trnum = 0
-            For Each i45 As graphCh In mygraph.ch
+            For Each trace As graphCh In mygraph.ch
                 ' Traces in acdcMode 2 are not drawn by drawGraph, so they cannot be hovered
                 ' either.
-                If i45.ext.acdcMode <> 2 Then
-                    With i45
+                If trace.ext.acdcMode <> 2 Then
+                    With trace
                         ' Samples are plotted 2 px apart, so the pixel column is halved to get the
                         ' sample index. Screen Y is the offset minus value times scale.
-                        [of] = vscroffset(trnum) - .forx((p.X - grid.X) \ 2) * vscrscale(trnum)
+                        traceY = vscroffset(trnum) - .forx((p.X - grid.X) \ 2) * vscrscale(trnum)
                         If rescue(trnum).Contains(p) Then ' if the names is hovered, it gets highest priority.  
                             ' Setting tnc to 0 means no later trace can win on distance, because
                             ' Abs(...) < 0 is never true.
                             tn = 10 + trnum
                             tnc = 0
-                        ElseIf Math.Abs([of] - p.Y) < tnc Then ' otherwise, curve with lowest distance to cursor 
+                        ElseIf Math.Abs(traceY - p.Y) < tnc Then ' otherwise, curve with lowest distance to cursor 
                             tn = trnum
-                            tnc = CInt(Math.Abs([of] - p.Y))
+                            tnc = CInt(Math.Abs(traceY - p.Y))
                         End If
                     End With
                 End If
@@ -115,9 +115,9 @@ Public Class dsoV : Inherits baseGraphV
         End If
     End Function
     Public Overrides Sub _doclick(ByVal p As Point)
-        ' Each click toggles im. While it is set, drawGraph keeps the cursor readout at the last
+        ' Each click toggles cursorFrozen. While it is set, drawGraph keeps the cursor readout at the last
         ' hovered position.
-        im = Not (im)
+        cursorFrozen = Not (cursorFrozen)
         Select Case extd.curmode
             Case Is < 0
                 MyBase._doclick(p)
@@ -192,19 +192,19 @@ Public Class dsoV : Inherits baseGraphV
         Return Cursors.Hand
     End Function
 
-    Private ip As BitmapBytesRGB24
-    Dim iq As Bitmap
-    Dim ir As Drawing.Graphics
+    Private persistBytes As BitmapBytesRGB24
+    Dim persistBmp As Bitmap
+    Dim persistGfx As Drawing.Graphics
 
     Public Overrides Function _updateRect(ByVal clip As Rectangle, Optional ByVal recurse As Boolean = True) As Boolean
         MyBase._updateRect(clip, recurse)
         ' With persistence on, the grid-sized bitmap is recreated and seeded with the first marker
         ' image.
         If mygraph.persist > 0 Then
-            iq = New Bitmap(grid.Width, grid.Height)
-            ip = New BitmapBytesRGB24(iq)
-            ir = Drawing.Graphics.FromImage(iq)
-            ir.DrawImageUnscaled(parts(0), 0, 0)
+            persistBmp = New Bitmap(grid.Width, grid.Height)
+            persistBytes = New BitmapBytesRGB24(persistBmp)
+            persistGfx = Drawing.Graphics.FromImage(persistBmp)
+            persistGfx.DrawImageUnscaled(parts(0), 0, 0)
         End If
         mygraph.regraph()
     End Function
@@ -215,37 +215,37 @@ Public Class dsoV : Inherits baseGraphV
         Dim b As Integer
 
         ' The persistence bitmap is created on first use.
-        If iq Is Nothing Then
+        If persistBmp Is Nothing Then
             _updateRect(extd.scrr)
         End If
         Try
             ' Each row is walked with the bitmap's padding after it, matching the step at the end of
             ' each row below.
-            stride = ip.RowSizeBytes
+            stride = persistBytes.RowSizeBytes
             With mygraph.selch
-                ip.LockBitmap()
+                persistBytes.LockBitmap()
                 For x = 0 To grid.Width - 1
                     ' Grid row of the selected trace at column x, where samples sit 2 px apart,
                     ' clamped to 0..grid.Height - 1.
                     y = CInt(Math.Min(grid.Height - 1, Math.Max(0, vscroffset(mygraph.selchn) - grid.Top - .forx(x \ 2) * vscrscale(mygraph.selchn))))
                     i = y * stride + x * 3
-                    b = CInt(ip.ImageBytes(i + 1))
+                    b = persistBytes.ImageBytes(i + 1)
                     ' The trace pixel's bytes 1 and 2 drop by 128, floored at 0. Byte 0 is left as
                     ' the level they recover toward.
                     b = CByte(Math.Max(0, b - 128))
-                    ip.ImageBytes(i + 1) = CByte(b)
-                    ip.ImageBytes(i + 2) = CByte(b)
+                    persistBytes.ImageBytes(i + 1) = CByte(b)
+                    persistBytes.ImageBytes(i + 2) = CByte(b)
                 Next
                 i = 0
                 For y = 0 To grid.Height - 1
                     For x = 0 To grid.Width - 1
-                        b = CInt(ip.ImageBytes(i + 1))
-                        c = ip.ImageBytes(i)
+                        b = persistBytes.ImageBytes(i + 1)
+                        c = persistBytes.ImageBytes(i)
                         ' Each call raises bytes 1 and 2 by sb only while they stay below byte 0.
                         ' With sb = 16, a pixel lowered by 128 recovers over about 8 calls.
                         If b + sb < c Then
-                            ip.ImageBytes(i + 1) = CByte(b + sb)
-                            ip.ImageBytes(i + 2) = CByte(b + sb)
+                            persistBytes.ImageBytes(i + 1) = CByte(b + sb)
+                            persistBytes.ImageBytes(i + 2) = CByte(b + sb)
                         End If
                         i += 3
                     Next
@@ -256,23 +256,23 @@ Public Class dsoV : Inherits baseGraphV
             errTrace(ex)
         End Try
         ' Runs on both paths, since any exception is caught above.
-        ip.UnlockBitmap()
-        gfx.DrawImage(iq, grid)
+        persistBytes.UnlockBitmap()
+        gfx.DrawImage(persistBmp, grid)
     End Sub
     Public Overrides Sub drawGraph(ByVal gfx As System.Drawing.Graphics)
         Dim yy, tn As Integer
         Dim pen As New Pen(Color.CadetBlue, 2)
         Dim LL As Integer = grid.Left
         Dim ly As Integer
-        Dim [of] As Double
+        Dim traceY As Double
         Dim yp As Double
         Try
             For trnum = 0 To mygraph.numch - 1
-                Dim i2 As graphCh = mygraph.ch(trnum)
+                Dim trace As graphCh = mygraph.ch(trnum)
                 Dim off, mb As Integer
                 off = 0
                 mb = 0
-                If i2.ext.acdcMode <> 2 Then       ' if we are not in DC-only mode
+                If trace.ext.acdcMode <> 2 Then       ' if we are not in DC-only mode
                     pen.Color = mcolors(trnum)
                     If mygraph.xl >= 1 Then          ' plot data 
                         Dim xn As Integer = mygraph.xl
@@ -285,17 +285,17 @@ Public Class dsoV : Inherits baseGraphV
                             Next
                         End If
                         For ly = 0 To xn - 1
-                            [of] = (vscroffset(trnum) - i2.forx(ly + mygraph.leftx) * vscrscale(trnum))
+                            traceY = (vscroffset(trnum) - trace.forx(ly + mygraph.leftx) * vscrscale(trnum))
                             ' Out-of-range samples are parked 2 px outside the grid, and counted
                             ' as above (off) or below (mb).
-                            If Double.IsNaN([of]) Or [of] < grid.Top Then
+                            If Double.IsNaN(traceY) Or traceY < grid.Top Then
                                 pts(ly).Y = grid.Top - 2
                                 off += 1
-                            ElseIf [of] > grid.Bottom Then
+                            ElseIf traceY > grid.Bottom Then
                                 pts(ly).Y = grid.Bottom + 2
                                 mb += 1
                             Else
-                                pts(ly).Y = CInt([of])
+                                pts(ly).Y = CInt(traceY)
                             End If
                         Next
                         ' After the loop ly = xn, so the last of the xn+1 points repeats the one
@@ -313,7 +313,7 @@ Public Class dsoV : Inherits baseGraphV
                             End If
                             rescue(trnum).X = LL
                             rescue(trnum).Height = fontP.Height
-                            rescue(trnum).Width = drawst(gfx, i2.ext.name, rescue(trnum).Location, trnum)
+                            rescue(trnum).Width = drawst(gfx, trace.ext.name, rescue(trnum).Location, trnum)
                             LL += rescue(trnum).Width
                         Else
                             ' A zero-width rectangle contains no point, so the label cannot be
@@ -333,13 +333,13 @@ Public Class dsoV : Inherits baseGraphV
                     End If
                     ' Dotted vmin/vmax limit lines are drawn only when vmax is positive, and each
                     ' only if it lands inside the grid.
-                    If i2.ext.vmax > 0 Then
-                        tn = CInt(vscroffset(trnum) - i2.ext.vmin * vscrscale(trnum))
+                    If trace.ext.vmax > 0 Then
+                        tn = CInt(vscroffset(trnum) - trace.ext.vmin * vscrscale(trnum))
                         pen.DashPattern = New Single() {1, 5}
                         If tn > grid.Top And tn < grid.Bottom Then
                             gfx.DrawLine(pen, grid.Left, tn, grid.Right, tn)
                         End If
-                        tn = CInt(vscroffset(trnum) - i2.ext.vmax * vscrscale(trnum))
+                        tn = CInt(vscroffset(trnum) - trace.ext.vmax * vscrscale(trnum))
                         If tn > grid.Top And tn < grid.Bottom Then
                             gfx.DrawLine(pen, grid.Left, tn, grid.Right, tn)
                         End If
@@ -372,17 +372,17 @@ Public Class dsoV : Inherits baseGraphV
                     gfx.DrawString(sx, fontP, br, vr.Location)
                 End If
             End If
-            If extd.hovctrl Is Me Or im Then
-                ' io follows the mouse only while hovering and not frozen by a click.
-                If extd.hovctrl Is Me And Not (im) Then
-                    io = extd.curpos
+            If extd.hovctrl Is Me Or cursorFrozen Then
+                ' cursorPos follows the mouse only while hovering and not frozen by a click.
+                If extd.hovctrl Is Me And Not (cursorFrozen) Then
+                    cursorPos = extd.curpos
                 End If
-                If mygraph.snap AndAlso grid.Contains(io) Then
+                If mygraph.snap AndAlso grid.Contains(cursorPos) Then
                     Dim pen2 As New Pen(Color.Black)
                     pen2.DashStyle = Drawing2D.DashStyle.Dash
                     Dim s As New Text.StringBuilder("Cursor: ")
-                    Dim xpos As Integer = (io.X - grid.X)
-                    s.Append(extd.sciString(xtoSec(io.X), " ", extd.getunit(mygraph.timeDiv)))
+                    Dim xpos As Integer = (cursorPos.X - grid.X)
+                    s.Append(extd.sciString(xtoSec(cursorPos.X), " ", extd.getunit(mygraph.timeDiv)))
                     For trnum = 0 To mygraph.numch - 1      ' display values for all traces
                         Dim t As graphCh = mygraph.ch(trnum)
                         ' xpos \ 2 is the sample index, because samples are 2 px apart.
@@ -396,10 +396,10 @@ Public Class dsoV : Inherits baseGraphV
                     If yp > grid.Top And yp < grid.Bottom Then
                         yy = CInt(yp)
                     Else
-                        yy = io.Y
+                        yy = cursorPos.Y
                     End If
                     gfx.DrawString(s.ToString, fontP, br, grid.Left + 50, grid.Top)
-                    gfx.DrawLine(pen2, io.X, grid.Y, io.X, grid.Bottom)
+                    gfx.DrawLine(pen2, cursorPos.X, grid.Y, cursorPos.X, grid.Bottom)
                 End If
             End If
         Catch

@@ -63,9 +63,9 @@ Public Class editorV : Inherits wc
         numch -= 1
     End Sub
     Public Function lookup(ByVal s As String) As Integer
-        For i35 = 0 To numch - 1
-            If (ch(i35).ext.name = s) Then
-                Return i35
+        For idx = 0 To numch - 1
+            If (ch(idx).ext.name = s) Then
+                Return idx
             End If
         Next
         ' Unlike lookupint, a missing name throws here instead of returning -1.
@@ -121,9 +121,9 @@ Public Class editorV : Inherits wc
         scrR.Location = p
     End Sub
     Public Function lookupint(ByVal s As String) As Integer
-        For i35 = 0 To ch.Count - 1
-            If (ch(i35).ext.name = s) Then
-                Return i35
+        For idx = 0 To ch.Count - 1
+            If (ch(idx).ext.name = s) Then
+                Return idx
             End If
         Next
         Return -1
@@ -185,14 +185,14 @@ Public Class editorV : Inherits wc
             .name = e24 + CStr(extd.ch.IndexOf(d.ext)) + e38
             Dim fs As Drawing.SizeF = globalgfx.MeasureString(.name, .fontr)
             ' The label is sized to its measured text, rounded to whole pixels.
-            .relR.Width = CSng(CInt(fs.Width))
-            .relR.Height = CSng(CInt(fs.Height))
+            .relR.Width = CInt(fs.Width)
+            .relR.Height = CInt(fs.Height)
         End With
         ch.Add(d)
         numch += 1
         ' An empty mode list falls back to the first template's mode.
         If UBound(d.mode) = -1 Then
-            d.mode = New String() {CType(templates(0), System.Xml.XmlElement).GetAttribute(e11)}
+            d.mode = New String() {templates(0).GetAttribute(e11)}
         End If
         ' n starts at 1 because wcl(0) is the label. addctrl either adds exactly one control or
         ' throws, so wcl(n) belongs to mode m.
@@ -212,8 +212,8 @@ Public Class editorV : Inherits wc
     Public Sub addctrl(ByVal c As editCh, ByVal m As String)
 
         For Each i In templates
-            If CType(i, System.Xml.XmlElement).GetAttribute(e11) = m Then
-                Dim newi As wc = newvisc(Me, CType(i, System.Xml.XmlElement).Name)
+            If i.GetAttribute(e11) = m Then
+                Dim newi As wc = newvisc(Me, i.Name)
                 newi.fromXML(i, Nothing, Nothing, True)
                 ' Without an entry, the control is created but attached to no entry.
                 If c Is Nothing Then

@@ -13,7 +13,7 @@ Public Class horizontalbarV : Inherits wc
         Dim v As Integer = getFunc.Invoke(vvarp, 1)
         ' Fill width is the value's fraction of minV..maxV, clamped to 0..1. E.g. min 0, max 200,
         ' value 50, 400 px wide: 100 px.
-        drawX = (CInt(v) - minV) / (maxV - minV)
+        drawX = (v - minV) / (maxV - minV)
         drawX = Math.Max(Math.Min(drawX, 1), 0) * (scrP(1).X - scrP(0).X)
         tgfx.FillRectangle(br, scrP(0).X, scrP(0).Y, drawX, scrP(1).Y - scrP(0).Y)
     End Sub

@@ -14,9 +14,9 @@ Public Class labelV : Inherits wc
 
         ' With no size given, the box is sized to the measured label text.
         If relR.Size.IsEmpty Then
-            Dim sxc As SizeF = globalgfx.MeasureString(name, fontr)
-            relR.Width = CInt(sxc.Width)
-            relR.Height = CInt(sxc.Height)
+            Dim textSize As SizeF = globalgfx.MeasureString(name, fontr)
+            relR.Width = CInt(textSize.Width)
+            relR.Height = CInt(textSize.Height)
         End If
     End Sub
 
@@ -31,15 +31,15 @@ Public Class labelV : Inherits wc
             If name(1) = "#"c Then
                 tgfx.DrawString(name.Substring(1), fontP, br, scrR.X, scrR.Y, align)
             Else
-                Dim ii As Integer = vali(name.Substring(1))
+                Dim chIndex As Integer = vali(name.Substring(1))
                 ' Channel numbers at or beyond numCh draw nothing.
-                If ii >= extd.numCh Then Exit Sub
-                Dim ch As extch = extd.ch(ii)
+                If chIndex >= extd.numCh Then Exit Sub
+                Dim ch As extch = extd.ch(chIndex)
 
                 Dim d As String
                 ' The suffix skips #, the channel number and one more character: index 3 for one
                 ' digit, 4 for two.
-                If ii > 9 Then d = name.Substring(4) Else d = name.Substring(3)
+                If chIndex > 9 Then d = name.Substring(4) Else d = name.Substring(3)
 
                 Dim ds As String
 

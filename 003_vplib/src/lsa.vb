@@ -24,7 +24,7 @@ Public Class lsa_vertV : Inherits wc
             If mygraph.selch Is Nothing Then Return Nothing
             ' Height splits into numbits*2+1 slices: one top margin, then two per bit. E.g. height
             ' 210 and 10 bits gives 10 px slices, the first row at Y+10, and rows 20 apart.
-            Dim maxv As Double = CDbl(scrR.Height) / (mygraph.selch.ext.numbits * 2 + 1)
+            Dim maxv As Double = scrR.Height / (mygraph.selch.ext.numbits * 2 + 1)
             Dim startV As Double = scrR.Y + maxv
             maxv *= 2
 
@@ -56,7 +56,7 @@ Public Class lsa_vertV : Inherits wc
         If mygraph.numch < 1 Then Exit Sub
         If extd.hovctrl IsNot Me Then Exit Sub  ' ignore while mv
         ' Same row geometry as _doMove, so the marker lands on the hovered row.
-        Dim maxv As Double = CDbl(scrR.Height) / (mygraph.selch.ext.numbits * 2 + 1)
+        Dim maxv As Double = scrR.Height / (mygraph.selch.ext.numbits * 2 + 1)
         Dim startV As Double = scrR.Y + maxv
         maxv *= 2
         startV += extd.hovmode * maxv
@@ -162,7 +162,7 @@ Public Class lsaV : Inherits baseGraphV
         Dim y As Integer
         ' allocate point array
 
-        inc = CDbl(grid.Height) / (rg.selch.ext.numbits * 2 + 1)
+        inc = grid.Height / (rg.selch.ext.numbits * 2 + 1)
         ' Same slicing as the side strip: one inc of top margin, then per bit one inc for the
         ' trace and one inc of gap.
         nY = grid.Y + inc
@@ -288,7 +288,7 @@ Public Class lsaV : Inherits baseGraphV
 
                     ' E.g. width 500 gives tscX 1000, and p2 16384 gives 500 px, before
                     ' subtracting p4 and adding width\100. The result is clamped to the grid.
-                    Dim Gx = Math.Min(grid.Right, Math.Max(grid.Left, CInt(CInt(p2 * tscX) >> 15) + grid.Left - p4 + grid.Width \ 100))
+                    Dim Gx = Math.Min(grid.Right, Math.Max(grid.Left, ((p2 * tscX) >> 15) + grid.Left - p4 + grid.Width \ 100))
 
                     Dim ptp As New Pen(Color.Blue, 1)
 

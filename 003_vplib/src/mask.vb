@@ -128,7 +128,7 @@ Public Class tabV
         MyBase._toXML(obj)
     End Sub
     Public Overrides Sub _fromXML(ByVal elem As fentanor.xmlelement2)
-        bigfontr = str2font(CType(elem, System.Xml.XmlElement).GetAttribute(bfont))
+        bigfontr = str2font(elem.GetAttribute(bfont))
         MyBase._fromXML(elem)
     End Sub
 
@@ -304,8 +304,7 @@ Public Class textboxV
             CType(ctrl, TextBox).Text = _
                   extd.sciString(getFunc(vvarp, 1), textboxfmt, 2)
         Else
-            Dim s As String = String.Format(textboxfmt, getFunc(vvarp, 3))
-            CType(ctrl, TextBox).Text = s
+            CType(ctrl, TextBox).Text = String.Format(textboxfmt, getFunc(vvarp, 3))
         End If
         ctrl.Refresh()
         noreact = False

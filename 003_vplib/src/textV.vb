@@ -101,27 +101,27 @@ Public Class textV
     Public Overrides Sub _PaintF(ByVal tgfx As System.Drawing.Graphics)
         If extd.termIdx <> nterminalchars Then
             Dim enc As New System.Text.ASCIIEncoding
-            Dim k As String
+            Dim received As String
             Dim s As String = Nothing
             Try
                 ' terminalIn is read as a 1000-byte ring. With nterminalchars 990 and termIdx 5,
                 ' 10 bytes are read from the end, then 5 from the start.
                 If extd.termIdx > nterminalchars Then
-                    k = enc.GetString(extd.terminalIn, nterminalchars, extd.termIdx - nterminalchars)
+                    received = enc.GetString(extd.terminalIn, nterminalchars, extd.termIdx - nterminalchars)
                 Else
-                    k = enc.GetString(extd.terminalIn, nterminalchars, 1000 - nterminalchars) + _
+                    received = enc.GetString(extd.terminalIn, nterminalchars, 1000 - nterminalchars) + _
                         enc.GetString(extd.terminalIn, 0, extd.termIdx)
                 End If
             Catch
                 ' A decode failure drops this batch, but the read position still advances.
-                k = String.Empty
+                received = String.Empty
             End Try
             nterminalchars = extd.termIdx
 
             ' Printable characters gather in s and are inserted in one go. Every code that reads
             ' or moves the caret flushes s first to keep the order.
             Dim chr As Char, x As Integer, y As Integer, n As Integer, c As Integer
-            For Each chr In k
+            For Each chr In received
                 Try
                     ' Positioning sequences are 14 then column, 15 then row, and 2 then column
                     ' then row. The raw character code is the position.
@@ -192,8 +192,7 @@ Public Class textV
                                     n = tt.SelectionStart
                                     ' At the start of the text nothing is removed.
                                     If n > 0 Then
-                                        Dim st As String = tt.Text.Substring(0, n - 1) + tt.Text.Substring(n)
-                                        tt.Text = st
+                                        tt.Text = tt.Text.Substring(0, n - 1) + tt.Text.Substring(n)
                                         tt.SelectionStart = n - 1
                                     End If
                                 Case 7 '                                    Called bell

@@ -7,7 +7,7 @@ Imports fentanor
 Public Class viewvalV : Inherits wc
     Dim extcurr As extch
     Dim extTextbox As TextBox
-    Dim xtra As extra = DirectCast(extd.obj, Dictionary(Of String, Object))(StringTable.GetString(1354173305))
+    Dim xtra As extra = extd.obj(StringTable.GetString(1354173305))
     Dim chheight As Integer
 
     Sub New()
