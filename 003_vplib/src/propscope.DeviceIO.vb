@@ -34,7 +34,7 @@ Partial Public Class propscope
         ' digits.
         For i = 20 To 108 Step 4
             Dim val As Integer
-            val = BitConverter.ToInt32(CType(cfg, Byte()), i)
+            val = BitConverter.ToInt32(cfg, i)
             ss = ss & String.Format("{0:d4} :  {1}", val, vbCrLf)
         Next
         dlg.calit.Text = ss
@@ -86,15 +86,15 @@ Partial Public Class propscope
     Public Sub getframe(ByVal pstart As Integer, ByVal b() As Byte, ByVal et As Integer) Implements ExtData.mform.getframe	   'fd
         Try
             Dim akt(3), rev(3), bxx(3) As Integer
-            Dim i1, mb, da, v, i, bufp As Integer
-            Dim op, ip As Integer
+            Dim remainder, mb, da, v, i, bufp As Integer
+            Dim slotBase, ip As Integer
             ip = pstart + extd.qslen - 16
-            akt(0) = BitConverter.ToInt32(CType(b, Byte()), ip)
-            akt(1) = BitConverter.ToInt32(CType(b, Byte()), ip + 4)
-            akt(2) = BitConverter.ToInt32(CType(b, Byte()), ip + 8)
-            akt(3) = BitConverter.ToInt32(CType(b, Byte()), ip + 12)
+            akt(0) = BitConverter.ToInt32(b, ip)
+            akt(1) = BitConverter.ToInt32(b, ip + 4)
+            akt(2) = BitConverter.ToInt32(b, ip + 8)
+            akt(3) = BitConverter.ToInt32(b, ip + 12)
             mb = Math.Max(Math.Max(Math.Max(akt(0), akt(1)), akt(2)), akt(3))
-            da = BitConverter.ToInt32(CType(b, Byte()), pstart + 20)
+            da = BitConverter.ToInt32(b, pstart + 20)
             v = Math.Min(Math.Abs(akt(3) - akt(2)), Math.Abs(akt(2) - akt(1)))
             ' A negative da marks a stream packet, which has no core interleave and is copied
             ' straight through.
@@ -109,10 +109,10 @@ Partial Public Class propscope
             ' da apart. Removing the common remainder and a base of 38*da turns each counter into
             ' a slot number. For example, with da = 100 and counters 3750, 3850, 3950, 4050, the
             ' remainder is 50, the base is 3800 and the slots are -1, 0, 1, 2.
-            i1 = akt(0) Mod da
-            op = 38 * da
+            remainder = akt(0) Mod da
+            slotBase = 38 * da
             For i = 0 To 3
-                akt(i) = (akt(i) - i1 - op) \ da
+                akt(i) = (akt(i) - remainder - slotBase) \ da
                 rev(i) = i
             Next
             i = 0

@@ -105,12 +105,12 @@ Partial Public Class propscope
                     extd.bigr = True
                     extd.mspaint = 0
                     extd.numpaint = 0
-                    Dim canskip As Integer
-                    Dim mspg As Integer
-                    Dim cpu2 As Integer
+                    Dim sleepMs As Integer
+                    Dim elapsed As Integer
+                    Dim passStart As Integer
                     ' This loop is scheduled to run once per 40 ms.
                     For ii = 1 To 20
-                        cpu2 = Environment.TickCount
+                        passStart = Environment.TickCount
                         If Not gr Is Nothing And extd.draw Then
                             Try
                                 If Not gogograph Then
@@ -135,14 +135,14 @@ Partial Public Class propscope
                                 Globals.Tracer(ex1.Message, 0)
                             End Try
                         End If
-                        mspg = Environment.TickCount - cpu2
+                        elapsed = Environment.TickCount - passStart
                         ' Sleep fills the rest of a 40 ms slot, clamped to 20..50 ms. A 15 ms pass
                         ' sleeps 25 ms and a 30 ms pass still sleeps 20, so the 20 passes take at
-                        ' least 400 ms. The 50 ms cap only applies when mspg is negative.
-                        canskip = 40 - mspg
-                        canskip = Min(50, canskip)
-                        canskip = Max(20, canskip)
-                        Thread.Sleep(canskip)
+                        ' least 400 ms. The 50 ms cap only applies when elapsed is negative.
+                        sleepMs = 40 - elapsed
+                        sleepMs = Min(50, sleepMs)
+                        sleepMs = Max(20, sleepMs)
+                        Thread.Sleep(sleepMs)
                     Next
 
                     If extd.samplehz > 0 AndAlso extd.intspacket > 0 Then
@@ -161,7 +161,7 @@ Partial Public Class propscope
                         If extd.framects < 0 Then
                             ' dt not triggered yet, stop moving
                             extd.trigstatus = 4
-                        ElseIf (cpu2 - extd.triggot) < 500 Then
+                        ElseIf (passStart - extd.triggot) < 500 Then
                             ' recently got a trigger, ok to collect more
                             extd.trigstatus = 3
                         ElseIf extd.connected And Not extd.singleshot Then
@@ -254,10 +254,10 @@ Partial Public Class propscope
                     If keyData <> Keys.Enter Then
                         GoTo 90
                     End If
-                    Dim tmp As TextBox = CType(ctrl, TextBox)
+                    Dim tb As TextBox = CType(ctrl, TextBox)
                     ' Multiline text boxes that accept Return keep Enter. In any other text box,
                     ' Enter moves focus to the next control the way Tab does.
-                    If tmp.Multiline AndAlso tmp.AcceptsReturn Then
+                    If tb.Multiline AndAlso tb.AcceptsReturn Then
                         Return False
                     Else
                         Dim parent As Form = FindForm()
@@ -630,7 +630,7 @@ Partial Public Class propscope
         initverts()
         gr.widgets._ToScreen(extd.scrr, True)
     End Sub
-    Private Sub dochueble(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PortPreferencesToolStripMenuItem.Click
+    Private Sub doPortPreferences(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PortPreferencesToolStripMenuItem.Click
         Dim prop As New Propellent(mf.Handle, True, "")
         prop.ShowEditPortDialog()
         prop.Dispose()
