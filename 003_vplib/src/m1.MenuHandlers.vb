@@ -20,7 +20,7 @@ Partial Public Class m1
         npacket += 1
     End Sub
 
-    Private Sub activate(ByVal a As Object, ByVal b As System.EventArgs) Handles Me.Activated
+    Private Sub activate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ToolTip.Active = True
         extd.indrag = Nothing
         extd.inactive = False
@@ -46,7 +46,7 @@ Partial Public Class m1
     ''' Records wasConnected before IO is stopped, so that activate can reconnect only if a link
     ''' was open.
     ''' </summary>
-    Private Sub deactivate(ByVal a As Object, ByVal b As System.EventArgs) Handles MyBase.Deactivate
+    Private Sub deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
         Me.Invoke(New doUIThread(AddressOf sendactivate), New Object() {ExtData.does.deactivated})
         ' While a dialog of this form is open, inmsg is True and losing focus to it must not
         ' drop the link.
@@ -74,40 +74,40 @@ Partial Public Class m1
 
     End Sub
 
-    Private Sub vpDragEnter(ByVal a As System.Object, ByVal b As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
-        If b.Data.GetDataPresent(DataFormats.FileDrop) Then
-            b.Effect = DragDropEffects.Copy
+    Private Sub vpDragEnter(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
+            e.Effect = DragDropEffects.Copy
             ' The 3D border marks the current tab as the drop target while files are dragged
             ' over it.
             vpTabs.TabPages(vpTabs.SelectedIndex).BorderStyle = BorderStyle.Fixed3D
         Else
-            b.Effect = DragDropEffects.None
+            e.Effect = DragDropEffects.None
         End If
     End Sub
 
-    Private Sub DragLeave1(ByVal a As System.Object, ByVal b As System.EventArgs) Handles Me.DragLeave
+    Private Sub DragLeave1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.DragLeave
         vpTabs.TabPages(vpTabs.SelectedIndex).BorderStyle = BorderStyle.None
     End Sub
 
-    Private Sub DragDrop1(ByVal a As System.Object, ByVal b As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
-        Dim s As String()
+    Private Sub DragDrop1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+        Dim files As String()
 
-        s = b.Data.GetData(DataFormats.FileDrop)
+        files = e.Data.GetData(DataFormats.FileDrop)
 
-        Dim a1 As String
+        Dim fname As String
         ' Only files ending in ab.xmlext are added. Each file has its own Try, so one bad
         ' component does not stop the others.
-        For Each a1 In s
+        For Each fname In files
             Try
-                If Not a1.EndsWith(ab.xmlext) Then Continue For
-                Plugins.addNewComp(a1)
+                If Not fname.EndsWith(ab.xmlext) Then Continue For
+                Plugins.addNewComp(fname)
             Catch ex As Exception
                 extd.errmsg(ex, "Error adding dropped component ")
             End Try
         Next
     End Sub
 
-    Private Sub copytoClipboard(a As Object, b As System.EventArgs)
+    Private Sub copytoClipboard(sender As Object, e As System.EventArgs)
         Try
             ' Lets pending messages be handled before the screen is captured.
             Application.DoEvents()
@@ -118,7 +118,7 @@ Partial Public Class m1
         End Try
     End Sub
 
-    Private Sub revserial(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub revserial(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The port search needs the serial port, so the link is closed first.
         extd.disconnectProp()
         Dim pd As New Propellent(mf.Handle, True, String.Empty)
@@ -136,12 +136,12 @@ Partial Public Class m1
 
     End Sub
 
-    Private Sub abtapp(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub abtapp(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim d As New About
         d.ShowDialog(Me)
     End Sub
 
-    Private Sub gotoapp(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub gotoapp(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim st As String
         st = str0
         ' The first format slot gets an empty string and the next three get major, minor and
@@ -150,24 +150,24 @@ Partial Public Class m1
         getURL("http://www.vpsupport.example/osw3/index.html?vpline=vmon?mver=" + vs)
     End Sub
 
-    Private Sub gotohelp(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub gotohelp(ByVal sender As Object, ByVal e As System.EventArgs)
         Help.ShowHelp(Me, "http://www.vpsupport.example/osw3/index.html?msg=help?vpline=vmon")
     End Sub
 
-    Private Sub abtreg(a As Object, ByVal b As System.EventArgs)
+    Private Sub abtreg(sender As Object, ByVal e As System.EventArgs)
         Dim d As New Reg
         d.ShowDialog(Me)
     End Sub
 
-    Private Sub exitapp(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub exitapp(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.Close()
     End Sub
 
-    Private Sub peek(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub peek(ByVal sender As Object, ByVal e As System.EventArgs)
         pio.getMem()
     End Sub
 
-    Private Sub addC2(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub addC2(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim c As New StatusC2
         ' inmsg stays True while the dialog is open so activation changes do not touch the
         ' connection.
@@ -176,7 +176,7 @@ Partial Public Class m1
         inmsg = False
     End Sub
 
-    Private Sub editmode(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub editmode(ByVal sender As Object, ByVal e As System.EventArgs)
         changeeditmode(DesignerModeToolStripMenuItem.Checked)
     End Sub
     ' Width of the widget library panel while editing.
@@ -197,7 +197,7 @@ Partial Public Class m1
         If (gr IsNot Nothing) Then gr.bestsize()
     End Sub
 
-    Private Sub fullscreen_c(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub fullscreen_c(ByVal sender As Object, ByVal e As System.EventArgs)
         fullscreen()
     End Sub
 
@@ -244,18 +244,18 @@ Partial Public Class m1
         End Try
     End Sub
 
-    Private Sub streammode(ByVal a As Object, b As System.EventArgs)
+    Private Sub streammode(ByVal sender As Object, e As System.EventArgs)
         inmsg = True
         stream.ShowDialog(Me)
         inmsg = False
     End Sub
 
-    Private Sub labclock(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub labclock(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The tooltip is refreshed with the local time each time the event fires.
-        DirectCast(a, ToolStripStatusLabel).ToolTipText = Now.ToLocalTime.ToLongTimeString
+        DirectCast(sender, ToolStripStatusLabel).ToolTipText = Now.ToLocalTime.ToLongTimeString
     End Sub
 
-    Private Sub tgljbe(ByVal a As Object, b As System.EventArgs)
+    Private Sub tgljbe(ByVal sender As Object, e As System.EventArgs)
         ' Toggles IO on channel 0 depending on whether the link is up.
         If (extd.connected) Then
             pio.sstopio(0)
@@ -264,7 +264,7 @@ Partial Public Class m1
         End If
     End Sub
 
-    Private Sub openprefs(ByVal a As Object, b As System.EventArgs)
+    Private Sub openprefs(ByVal sender As Object, e As System.EventArgs)
         Try
             inmsg = True
             Dim pwi As New PreferencesC
@@ -276,24 +276,24 @@ Partial Public Class m1
         End Try
     End Sub
 
-    Private Sub updateplugs(ByVal a As Object, b As System.EventArgs)
+    Private Sub updateplugs(ByVal sender As Object, e As System.EventArgs)
         Plugins.downloadnew()
     End Sub
 
-    Private Sub Plugdial(a As Object, b As EventArgs)
+    Private Sub Plugdial(sender As Object, e As EventArgs)
         Dim p As New Plugins
         p.ShowDialog(Me)
     End Sub
 
-    Private Sub updatesite(ByVal a As Object, b As System.EventArgs)
+    Private Sub updatesite(ByVal sender As Object, e As System.EventArgs)
         getURL("http://www.vpsupport.example/osw3/index.html?vpline=vmon")
     End Sub
 
-    Private Sub dontest(ByVal a As Object, b As System.EventArgs)
+    Private Sub dontest(ByVal sender As Object, e As System.EventArgs)
         fileio.doSavedial(False)
     End Sub
 
-    Private Sub savedial_c(ByVal a As Object, b As System.EventArgs)
+    Private Sub savedial_c(ByVal sender As Object, e As System.EventArgs)
         fileio.doSavedial(True)
     End Sub
 
@@ -303,23 +303,23 @@ Partial Public Class m1
     ''' focused text box, rich text box or basetab and returns True, even if none of them took
     ''' it.
     ''' </summary>
-    Private Function LSOR(ByVal a As Integer) As Boolean
+    Private Function passToFocused(ByVal cmd As Integer) As Boolean
         If extd.editing And gr IsNot Nothing Then Return False
-        Dim b As Control = Me.ActiveControl
-        Dim c As basetab
+        Dim ctl As Control = Me.ActiveControl
+        Dim tab As basetab
         ' Follows ActiveControl down through nested containers, stopping at a basetab or at a
         ' control that is not a ContainerControl.
-        Do While (b IsNot Nothing AndAlso b.Controls.Count > 0)
-            If TypeOf (b) Is basetab Then Exit Do
-            Dim cc As ContainerControl = TryCast(b, ContainerControl)
+        Do While (ctl IsNot Nothing AndAlso ctl.Controls.Count > 0)
+            If TypeOf (ctl) Is basetab Then Exit Do
+            Dim cc As ContainerControl = TryCast(ctl, ContainerControl)
             If cc Is Nothing Then Exit Do
-            b = cc.ActiveControl
+            ctl = cc.ActiveControl
         Loop
 
-        Dim tb As TextBox = TryCast(b, TextBox)
+        Dim tb As TextBox = TryCast(ctl, TextBox)
 
         If tb IsNot Nothing Then
-            Select Case (a)
+            Select Case (cmd)
                 Case 769
                     tb.Copy()
                 Case 768
@@ -330,11 +330,11 @@ Partial Public Class m1
                     tb.Paste()
             End Select
         End If
-        Dim rtb As RichTextBox = TryCast(b, RichTextBox)
+        Dim rtb As RichTextBox = TryCast(ctl, RichTextBox)
 
 
         If rtb IsNot Nothing Then
-            Select Case (a)
+            Select Case (cmd)
                 Case 769
                     rtb.Copy()
                 Case 768
@@ -346,17 +346,17 @@ Partial Public Class m1
             End Select
         End If
 
-        c = TryCast(b, fentanor.basetab)
-        If (c IsNot Nothing) Then
-            c.dooperation(a)
+        tab = TryCast(ctl, fentanor.basetab)
+        If (tab IsNot Nothing) Then
+            tab.dooperation(cmd)
         End If
         Return True
 
     End Function
 
-    Private Sub CUT(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub CUT(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If LSOR(768) Then Return
+        If passToFocused(768) Then Return
 
         Dim x As xmldocument2 = New xmldocument2
 
@@ -364,14 +364,14 @@ Partial Public Class m1
         extd.copiedctrl = extd.curctrl.toXML(x)
     End Sub
 
-    Private Sub copy(ByVal a As Object, ByVal b As System.EventArgs)
-        If LSOR(769) Then Return
+    Private Sub copy(ByVal sender As Object, ByVal e As System.EventArgs)
+        If passToFocused(769) Then Return
         Dim x As xmldocument2 = New xmldocument2
         extd.copiedctrl = extd.curctrl.toXML(x)
     End Sub
 
-    Private Sub paste(ByVal a As Object, ByVal b As System.EventArgs)
-        If LSOR(770) Then Return
+    Private Sub paste(ByVal sender As Object, ByVal e As System.EventArgs)
+        If passToFocused(770) Then Return
 
         ' With no copied widget, the clipboard image is pasted as a new image.
         If extd.copiedctrl IsNot Nothing Then
@@ -382,8 +382,8 @@ Partial Public Class m1
         End If
     End Sub
 
-    Private Sub undo(ByVal a As Object, ByVal b As System.EventArgs)
-        If LSOR(772) Then Return
+    Private Sub undo(ByVal sender As Object, ByVal e As System.EventArgs)
+        If passToFocused(772) Then Return
         If extd.undoX Is Nothing Then Return
         Try
             gr.loadwidget(extd.undoX)
@@ -396,7 +396,7 @@ Partial Public Class m1
         End Try
     End Sub
 
-    Private Sub closetab(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub closetab(ByVal sender As Object, ByVal e As System.EventArgs)
         ' A graphic tab handles its own close through its menu.
         If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str4)
@@ -406,7 +406,7 @@ Partial Public Class m1
         firstView()
     End Sub
 
-    Private Sub nottab(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub nottab(ByVal sender As Object, ByVal e As System.EventArgs)
         firstView()
         mf.Size = New System.Drawing.Size(823, 742)
         restartclean()
@@ -417,7 +417,7 @@ Partial Public Class m1
         vpTabs.SelectedIndex = 1
         CType(vpTabs.TabPages(1).Controls(0), basetab).doMenu(s)
     End Sub
-    Private Sub newtabdaba(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub newtabdaba(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str5)
@@ -437,7 +437,7 @@ Partial Public Class m1
         vpTabs.SelectedIndex = vpTabs.TabCount - 1
     End Sub
 
-    Private Sub savfile(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub savfile(ByVal sender As Object, ByVal e As System.EventArgs)
         If vpTabs.SelectedTab.Tag = "gr" Then
             doMenu(str8)
             Return
@@ -446,7 +446,7 @@ Partial Public Class m1
         ' Saves only when the graphic has a non-empty file name.
         If gr IsNot Nothing AndAlso gr.grfile > String.Empty Then gr.save(gr.grfile)
     End Sub
-    Private Sub savasfile(ByVal a As Object, b As System.EventArgs)
+    Private Sub savasfile(ByVal sender As Object, e As System.EventArgs)
         doMenu(str10)
     End Sub
 
@@ -469,22 +469,22 @@ Partial Public Class m1
         DirectCast(extd.obj(ab.runnam), doer).dothis(20, Nothing)
     End Sub
 
-    Private Sub LoadSRAM_Click(a As Object, b As EventArgs)
+    Private Sub LoadSRAM_Click(sender As Object, e As EventArgs)
         DirectCast(extd.obj(ab.runnam), doer).dothis(21, Nothing)
     End Sub
 
 #Region "receive events"
-    Private Sub serverxxx_click(a As Object, b As EventArgs)
+    Private Sub serverxxx_click(sender As Object, e As EventArgs)
 
         pio.startIO(0)
     End Sub
-    Private Sub clientxxx_click(a As Object, b As EventArgs)
+    Private Sub clientxxx_click(sender As Object, e As EventArgs)
         pio.sstopio(0)
     End Sub
 
 #End Region
 
-    Private Sub openchem(a As Object, b As EventArgs)
+    Private Sub openchem(sender As Object, e As EventArgs)
         ' One ChEdit window is reused. Its channel is reset to 0 each time it is opened.
         If chm Is Nothing Then
             chm = New ChEdit
@@ -519,7 +519,7 @@ Partial Public Class m1
     Public Function loadfw() As Integer Implements fentanor.ExtData.mform.loadfw
     End Function
 
-    Private Sub propRevision(ByVal a As Object, b As System.EventArgs)
+    Private Sub propRevision(ByVal sender As Object, e As System.EventArgs)
         Dim pd As New Propellent(mf.Handle, True, String.Empty)
         pd.ShowEditPortDialog()
         pd.Dispose()
