@@ -261,7 +261,7 @@ Public Class textbox2V
     Public Function getvs() As String
         ' In mode 1, function type 2 is shown through sciString; anything else uses getFunc with
         ' 3.
-        If vvarp = 2 AndAlso extd.mode = 1 Then
+        If vvarp = 2 AndAlso extd.mode = vpMode.amFrame Then
             Dim dv As Double = getFunc(vvarp, 2)
             Return extd.sciString(dv, textboxfmt, 4)
         Else
@@ -300,7 +300,7 @@ Public Class textboxV
         ' Skipped while focused so a refresh never overwrites what the user is typing.
         If ctrl.Focused Then Return
         noreact = True
-        If vvarp = 2 AndAlso extd.mode = 1 Then
+        If vvarp = 2 AndAlso extd.mode = vpMode.amFrame Then
             CType(ctrl, TextBox).Text = _
                   extd.sciString(getFunc(vvarp, 1), textboxfmt, 2)
         Else
