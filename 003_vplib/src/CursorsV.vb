@@ -43,11 +43,11 @@ Public Class CursorsV
         Return Nothing
     End Function
     Public Overrides Sub _doclick(p As Point)
-        Dim a As Integer
+        Dim cursorNo As Integer
         ' cfg maps a row index to a cursor number, the same mapping _Paintimg uses with cfg(i -
         ' 5).
-        a = vali(cfg(extd.hovmode))
-        mygraph.curshow(a) = Not mygraph.curshow(a)
+        cursorNo = vali(cfg(extd.hovmode))
+        mygraph.curshow(cursorNo) = Not mygraph.curshow(cursorNo)
         Return
     End Sub
     Public Overrides Sub _Paintimg(tgfx As Graphics)
@@ -71,12 +71,12 @@ Public Class CursorsV
         For i = 5 To nlabels
             pch += fh
             tgfx.DrawLine(Pens.Gray, scrR.X, pch, scrR.Right, pch)
-            Dim a As Integer = vali(cfg(i - 5))
+            Dim cursorNo As Integer = vali(cfg(i - 5))
             name = labels(i)
-            If mygraph.curshow(a) Then
+            If mygraph.curshow(cursorNo) Then
                 ' Only cursor numbers 0 and 1 have values to draw; other rows show just the
                 ' outline and name.
-                Select Case a
+                Select Case cursorNo
                     Case 0
                         For j As Integer = 0 To 2
                             tgfx.DrawString(mygraph.curxs(j), fontP, Brushes.Black, scrP(2 + j).X, pch)

@@ -7,8 +7,8 @@ Public Class multiV
     Inherits fentanor.wc
 
 
-    Dim labs() As String
-    Dim bms() As Integer
+    Dim labelTexts() As String
+    Dim bitNums() As Integer
     Dim mask As Integer
 
 
@@ -24,20 +24,20 @@ Public Class multiV
 
         ' nlabels is the last index, so each array holds nlabels + 1 entries. The mask ORs
         ' together every bit a label maps to: bits 0 and 12 give 4097.
-        ReDim labs(nlabels)
-        ReDim bms(nlabels)
+        ReDim labelTexts(nlabels)
+        ReDim bitNums(nlabels)
         mask = 0
         For i = 0 To nlabels
-            bms(i) = fentanor.globals.vali(labels(i))
+            bitNums(i) = fentanor.globals.vali(labels(i))
             ' Values above 9 strip two leading characters from the label; lower values strip one.
-            If bms(i) > 9 Then
-                labs(i) = labels(i).Substring(2)
+            If bitNums(i) > 9 Then
+                labelTexts(i) = labels(i).Substring(2)
             Else
-                labs(i) = labels(i).Substring(1)
+                labelTexts(i) = labels(i).Substring(1)
             End If
             ' Bit numbers must be 0 to 31, because VB masks an Integer shift count to five bits,
             ' so 33 would act on bit 1.
-            mask = mask Or (1 << bms(i))
+            mask = mask Or (1 << bitNums(i))
         Next i
 
         MyBase._updateRect(clip, recurse)
@@ -75,7 +75,7 @@ Public Class multiV
     End Function
 
     Private Function itor(ByVal i As Integer) As Integer
-        Return bms(i)
+        Return bitNums(i)
     End Function
 
     Overrides Sub _doclick(ByVal p As Point)
@@ -119,7 +119,7 @@ Public Class multiV
         Dim x As Integer = scrR.X + w \ 2
 
         For i As Integer = 0 To nlabels
-            CheckCircle.drawctb(tgfx, ishigh, br, x, scrR.Y + 2, h, labs(i), fontP)
+            CheckCircle.drawctb(tgfx, ishigh, br, x, scrR.Y + 2, h, labelTexts(i), fontP)
             x += w
         Next
     End Sub
