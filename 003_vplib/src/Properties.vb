@@ -10,9 +10,9 @@ Partial Public Class Properties
     Sub New()
         InitializeComponent()
         ' Columns are used by index: 0 is Path, 1 is Value and 2 is Type.
-        Me.l.Columns.Add(Mid("Path", 1))
-        Me.l.Columns.Add(Mid("Value", 1))
-        Me.l.Columns.Add(Mid("Type", 1))
+        Me.l.Columns.Add("Path")
+        Me.l.Columns.Add("Value")
+        Me.l.Columns.Add("Type")
     End Sub
     Sub clear()
         Me.dg.DataSource = Nothing
@@ -41,8 +41,8 @@ Partial Public Class Properties
         For i As Integer = 0 To 1
             headerCell(i) = New DataGridViewColumnHeaderCell
         Next
-        headerCell(0).Value = Mid("Path", 1)
-        headerCell(1).Value = Mid("Value", 1)
+        headerCell(0).Value = "Path"
+        headerCell(1).Value = "Value"
         Me.dg.Columns(0).HeaderCell = headerCell(0)
         Me.dg.Columns(1).HeaderCell = headerCell(1)
     End Sub
@@ -59,21 +59,21 @@ Partial Public Class Properties
                 t = .Item(2).ToString
             End With
 
-            If t = Mid("bool", 1) Then
+            If t = "bool" Then
                 ' An empty bool counts as true, so the first click sets it to false.
-                If v = Mid("true", 1) Or v = String.Empty Then
-                    v = Mid("false", 1)
+                If v = "true" Or v = String.Empty Then
+                    v = "false"
                 Else
-                    v = Mid("true", 1)
+                    v = "true"
                 End If
-            ElseIf t = Mid("font", 1) Then
+            ElseIf t = "font" Then
                 v = font2str(getfont(str2font(v)))
-            ElseIf t = Mid("color", 1) Then
+            ElseIf t = "color" Then
                 v = conv.color2str(getcolor(conv.str2color(v)))
-            ElseIf t = Mid("file", 1) Then
+            ElseIf t = "file" Then
                 v = gettypew(Me.dg(1, x).Value.ToString)
-            ElseIf t = Mid("filename", 1) Then
-                v = getFile(extd.visdir, v, Mid("filename", 1), True)
+            ElseIf t = "filename" Then
+                v = getFile(extd.visdir, v, "filename", True)
             Else
                 ' For other types, normal in-place text editing goes ahead.
                 Return
@@ -82,7 +82,7 @@ Partial Public Class Properties
             Try
                 RaiseEvent save(Me)
             Catch ex As Exception
-                extd.errmsg(ex, Mid("Error", 1))
+                extd.errmsg(ex, "Error")
             End Try
         Catch
         End Try
@@ -91,7 +91,7 @@ Partial Public Class Properties
         Try
             RaiseEvent save(Me)
         Catch ex As Exception
-            extd.errmsg(ex, Mid("Error", 1))
+            extd.errmsg(ex, "Error")
         End Try
     End Sub
     Public Property cfg() As List(Of String)
@@ -101,7 +101,7 @@ Partial Public Class Properties
             For x = 0 To Me.l.Rows.Count - 1
                 ' Rows with an empty value are left out. Each other row gives "Path:: Value".
                 If Me.l.Rows.Item(x).Item(1).ToString > String.Empty Then
-                    r.Add(String.Format(Mid("{0}:: {1}", 1), _
+                    r.Add(String.Format("{0}:: {1}", _
                             Me.l.Rows.Item(x).Item(0).ToString, _
                             Me.l.Rows.Item(x).Item(1).ToString))
                 End If
@@ -109,21 +109,21 @@ Partial Public Class Properties
             Return r
         End Get
         Set(ByVal value As List(Of String))
-            Dim err As String = Nothing
+            Dim lineValue As String = Nothing
             ' types must be set before cfg is assigned. Each entry is "name" or "name=type",
             ' separated by commas.
             For Each t As String In Me.types.Split(",")
-                Dim v() As String = t.Split("=")
-                Dim s1 As String = String.Empty
+                Dim nameType() As String = t.Split("=")
+                Dim found As String = String.Empty
                 For Each s As String In value
-                    Dim st As String = parsenamevalue(s, err)
+                    Dim lineName As String = parsenamevalue(s, lineValue)
                     ' If several lines match the same name, the last one wins. A name with no
                     ' matching line is added with an empty value.
-                    If (st = v(0)) Then
-                        s1 = err
+                    If (lineName = nameType(0)) Then
+                        found = lineValue
                     End If
                 Next
-                addnv(v(0), s1, If(UBound(v) = 0, String.Empty, v(1)))
+                addnv(nameType(0), found, If(UBound(nameType) = 0, String.Empty, nameType(1)))
             Next
         End Set
     End Property
