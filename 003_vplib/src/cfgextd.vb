@@ -12,10 +12,10 @@ Public Class cfgextd
 
     'user changed setting
     Private Sub set_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, fallR.CheckedChanged, riseR.CheckedChanged, levelT.Leave
-        Cancel_Button_Click()
+        applyLevel()
     End Sub
 
-    Private Sub Cancel_Button_Click()
+    Private Sub applyLevel()
         ' Clamp the level to -10..10 and scale it to 0..65535. For example, 0 gives 32767.5, which
         ' is stored as 32768.
         Dim v As Int32 = (10 + Math.Min(10, Math.Max(-10, Val(Me.levelT.Text)))) / 20 * 65535
