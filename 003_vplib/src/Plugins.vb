@@ -2,12 +2,12 @@ Imports System.Windows.Forms
 Imports System.IO
 Imports fentanor
 Public Class Plugins
-    Private Sub delpl(ByVal pllib As String)
+    Private Sub removePlugin(ByVal pluginFile As String)
         Try
             ' A copy is kept in the sub folder the message names; if it cannot be made, nothing is removed.
             Dim deldir As String = pcmb(extd.plugindir, "plplugindel")
             Directory.CreateDirectory(deldir)
-            File.Copy(pllib, pcmb(deldir, Path.GetFileName(pllib)), True)
+            File.Copy(pluginFile, pcmb(deldir, Path.GetFileName(pluginFile)), True)
         Catch ex As Exception
             restartclean()
             Return
@@ -15,12 +15,12 @@ Public Class Plugins
         extd.msg("Plugin Removed, moved to plplugindel sub dir")
 
         Try
-            File.Delete(pllib)
+            File.Delete(pluginFile)
         Catch ex As Exception
             extd.errmsg(ex, "Delete Plugin Failure")
         End Try
         restartclean()
-        cancelB_Click()
+        listPlugins()
     End Sub
     Public Shared Sub addNewComp(ByVal file_name As String)
 
@@ -51,8 +51,7 @@ Public Class Plugins
             ' Any existing copy is overwritten, and Normal clears attributes such as read-only on
             ' it. A failure here is ignored and help is still shown.
             File.Copy(file_name, genf & "gen.dll", True)
-            Dim ats As IO.FileAttributes = IO.FileAttributes.Normal
-            IO.File.SetAttributes(genf & "gen.dll", ats)
+            IO.File.SetAttributes(genf & "gen.dll", IO.FileAttributes.Normal)
         Catch ex As Exception
 
         End Try
@@ -94,14 +93,14 @@ Public Class Plugins
         If (pL.SelectedItem Is Nothing) Then
             Return
         End If
-        delpl(pcmb(extd.plugindir, pL.SelectedItem.ToString() & ".dll"))
+        removePlugin(pcmb(extd.plugindir, pL.SelectedItem.ToString() & ".dll"))
     End Sub
 
     Private Sub Plugins_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        cancelB_Click()
+        listPlugins()
     End Sub
 
-    Private Sub cancelB_Click()
+    Private Sub listPlugins()
         Dim pfn As String
         Dim di As New DirectoryInfo(extd.plugindir)
         Dim rgFiles() As FileInfo
@@ -140,18 +139,18 @@ Public Class Plugins
         Catch
             Return
         End Try
-        Dim menu1 As ToolStripItemCollection
+        Dim menuItems As ToolStripItemCollection
 
         If mf Is mfvp Then
-            menu1 = mfvp.pluginMenu.DropDownItems
+            menuItems = mfvp.pluginMenu.DropDownItems
         Else
-            menu1 = mpscope.pluginMenu.DropDownItems
+            menuItems = mpscope.pluginMenu.DropDownItems
         End If
 
         ' The first three menu items are kept. Everything after them is rebuilt, so repeated calls
         ' do not duplicate entries.
-        For i As Integer = menu1.Count - 1 To 3 Step -1
-            menu1.RemoveAt(i)
+        For i As Integer = menuItems.Count - 1 To 3 Step -1
+            menuItems.RemoveAt(i)
         Next
 
         For Each fi As FileInfo In rgFiles
@@ -159,7 +158,7 @@ Public Class Plugins
             Try
                 pfn = fi.Name
                 pfn = pfn.Substring(0, Len(pfn) - 4)
-                menu1.Add(pfn, Nothing, AddressOf showinfo)
+                menuItems.Add(pfn, Nothing, AddressOf showinfo)
             Catch ex As Exception
                 errTrace(ex)
             End Try
