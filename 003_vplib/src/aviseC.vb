@@ -19,25 +19,25 @@ Public Class aviseC
     ''' Returns Nothing on success, otherwise an error text.
     ''' </summary>
     Public Function init(ByVal nmode As String, ByVal nitem As String) As String
-        topic = nmode : item = nitem : Dim st As Integer, tmp() As String : Dim it As Integer
+        topic = nmode : item = nitem : Dim first As Integer, parts() As String : Dim index As Integer
         ' mode is the index of the topic in modes. An unknown topic gives -1 and is rejected.
         mode = Array.IndexOf(modes, nmode.ToLower) : If mode = -1 Then Return "unknown mode " & nmode & " should be " & Join(modes, ", ") 'quickie dont need msg deta  : here check mode valid
 
-        tmp = nitem.Split("_")
+        parts = nitem.Split("_")
         Try
             ' Under mode 0, the first segment may itself name a mode with index above 1. That mode
             ' replaces the topic mode, and items start at segment 1.
-            If mode = 0 Then it = Array.IndexOf(modes, tmp(0).ToLower) : If it > 1 Then mode = it : st = 1 'this will except the first item. if the first item is int modes
-            ' Modes above 1 carry a trigger: channel at st, threshold at st+1, items after. For
+            If mode = 0 Then index = Array.IndexOf(modes, parts(0).ToLower) : If index > 1 Then mode = index : first = 1 'this will except the first item. if the first item is int modes
+            ' Modes above 1 carry a trigger: channel at first, threshold at first+1, items after. For
             ' "m_c_5_a_b", the trigger is c with threshold 5, and the items are a and b. oldv is
             ' seeded with c's current value.
-            If mode > 1 Then trigV = Val(tmp(st + 1)) : trigCh = extd.lookup(tmp(st).ToLower, False) : st += 2 : oldv = extd.getVal(trigCh) 'we have a trigger condition. set st to start of item list
-            For i As Integer = st To UBound(tmp)
+            If mode > 1 Then trigV = Val(parts(first + 1)) : trigCh = extd.lookup(parts(first).ToLower, False) : first += 2 : oldv = extd.getVal(trigCh) 'we have a trigger condition. set first to start of item list
+            For i As Integer = first To UBound(parts)
                 ' "&" constants are stored as -10 minus their pubconstU index, so index 2 gives
                 ' -12. An unknown constant gives -9.
-                If tmp(i).StartsWith("&") Then it = -10 - pubconstU.IndexOf(tmp(i)) Else it = extd.lookupInt(tmp(i).ToLower)
-                If it = -1 Or it = -9 Then Return "unknown channel/array " & tmp(i)
-                itemL.Add(it)
+                If parts(i).StartsWith("&") Then index = -10 - pubconstU.IndexOf(parts(i)) Else index = extd.lookupInt(parts(i).ToLower)
+                If index = -1 Or index = -9 Then Return "unknown channel/array " & parts(i)
+                itemL.Add(index)
             Next
         Catch ex As Exception
             ' Too few segments, or any lookup failure, lands here.
@@ -51,9 +51,9 @@ Public Class aviseC
     'the reply will be the data values in human readable text
     Public Function result(ByVal fmt As Integer) As Byte()
         Dim sb As New StringBuilder : Dim ch As Integer
-        Dim cch As extch
+        Dim chan As extch
         'here use the itemL to resolve what to return
-        Dim myp As Integer = 0
+        Dim pos As Integer = 0
         Try
             Select Case fmt
                 Case 1 'string format. used exclusively by excel. double format
@@ -61,9 +61,9 @@ Public Class aviseC
                         ' -10 - ch recovers the pubconstL index. Every value is followed by the
                         ' separator pubconstL(0).
                         If ch < 0 Then sb.Append(pubconstL(-10 - ch) & pubconstL(0)) : Continue For
-                        cch = extd.ch(ch)
-                        If cch.array > -1 Then For i As Integer = 0 To extd.array(cch.array).data.Length - 1 : sb.Append(extd.array(cch.array).data(i).ToString & pubconstL(0)) : Next : Continue For
-                        If extd.mode = 1 Then sb.Append(cch.div(extd.getVal(cch)) & pubconstL(0)) Else sb.Append(extd.getVal(cch).ToString & pubconstL(0)) 'in mode 1 we use properties come out as double
+                        chan = extd.ch(ch)
+                        If chan.array > -1 Then For i As Integer = 0 To extd.array(chan.array).data.Length - 1 : sb.Append(extd.array(chan.array).data(i).ToString & pubconstL(0)) : Next : Continue For
+                        If extd.mode = 1 Then sb.Append(chan.div(extd.getVal(chan)) & pubconstL(0)) Else sb.Append(extd.getVal(chan).ToString & pubconstL(0)) 'in mode 1 we use properties come out as double
                     Next
                     ' The placeholder keeps the overwrite below in range when nothing was
                     ' appended.
@@ -73,9 +73,9 @@ Public Class aviseC
                 Case 11 'translated string format
                     For Each ch In itemL
                         If ch < 0 Then sb.Append(pubconstL(-10 - ch) & pubconstL(0)) : Continue For
-                        cch = extd.ch(ch)
-                        If cch.array > -1 Then For i As Integer = 0 To extd.array(cch.array).data.Length - 1 : sb.Append(cch.tostr(extd.array(cch.array).data(i)) & pubconstL(0)) : Next : Continue For
-                        sb.Append(cch.tostr(extd.getVal(cch)) & pubconstL(0))
+                        chan = extd.ch(ch)
+                        If chan.array > -1 Then For i As Integer = 0 To extd.array(chan.array).data.Length - 1 : sb.Append(chan.tostr(extd.array(chan.array).data(i)) & pubconstL(0)) : Next : Continue For
+                        sb.Append(chan.tostr(extd.getVal(chan)) & pubconstL(0))
                     Next
                     If sb.Length = 0 Then sb.Append("empty commad list") : Rem either no item or does not make sense
                     sb(sb.Length - 1) = Chr(0) : Return System.Text.Encoding.ASCII.GetBytes(sb.ToString) 'overright last tab which is always there because we add it
@@ -83,17 +83,17 @@ Public Class aviseC
                     For Each ch In itemL
                         ' The first pass sizes the buffer: 4 bytes per scalar or constant, and len
                         ' bytes per array. Two channels plus an array of len 40 gives 48 bytes.
-                        If ch < 0 Then myp += 4 : Continue For
-                        cch = extd.ch(ch) : If cch.array > -1 Then myp += extd.array(cch.array).len Else myp += 4
+                        If ch < 0 Then pos += 4 : Continue For
+                        chan = extd.ch(ch) : If chan.array > -1 Then pos += extd.array(chan.array).len Else pos += 4
                     Next
-                    Dim buff(myp - 1) As Byte : myp = 0 : Dim ival As Integer
+                    Dim buff(pos - 1) As Byte : pos = 0 : Dim ival As Integer
                     For Each ch In itemL
                         If ch < 0 Then ival = vali(pubconstL(-10 - ch)) : GoTo putval
                         ' This must copy exactly the len bytes counted in the sizing pass.
-                        cch = extd.ch(ch) : If cch.array > -1 Then Dim xa As ExtData.extArray = extd.array(cch.array) : Buffer.BlockCopy(xa.data, 0, buff, myp, xa.len) : myp += xa.len : Continue For
-                        ival = extd.getVal(cch)
+                        chan = extd.ch(ch) : If chan.array > -1 Then Dim xa As ExtData.extArray = extd.array(chan.array) : Buffer.BlockCopy(xa.data, 0, buff, pos, xa.len) : pos += xa.len : Continue For
+                        ival = extd.getVal(chan)
 ' Writes the value as a 4-byte little-endian integer, so 0x01020304 is stored as 04 03 02 01.
-putval:                 buff(myp) = ival And 255 : buff(myp + 1) = (ival >> 8) And 255 : buff(myp + 2) = (ival >> 16) And 255 : buff(myp + 3) = (ival >> 24) And 255 : myp += 4
+putval:                 buff(pos) = ival And 255 : buff(pos + 1) = (ival >> 8) And 255 : buff(pos + 2) = (ival >> 16) And 255 : buff(pos + 3) = (ival >> 24) And 255 : pos += 4
                     Next
                     Return buff
                 Case Else : Return System.Text.Encoding.ASCII.GetBytes("format info non compatible" & Chr(0))
