@@ -18,12 +18,12 @@ Public Class OpenCVBgnd
  Public cvmode, cvmax As Integer
  Public lchs As Boolean
  Public samesrc, samecfg As Boolean
- Dim wk As New propImage
+ Dim frameImage As New propImage
  Public source As String
  Public capture As IntPtr
  Public dp As IplImage
  Public licensed As Boolean
- Dim wl As IntPtr = IntPtr.Zero
+ Dim cvOutput As IntPtr = IntPtr.Zero
  Public lch As New List(Of extch)
  Public inch As New List(Of extch)
  Public t As Thread
@@ -42,7 +42,7 @@ Public Class OpenCVBgnd
  Public Sub New(ByVal lic As Boolean)
   MyBase.New()
   reset()
-  t = New Thread(AddressOf wp)
+  t = New Thread(AddressOf worker)
   t.Priority = ThreadPriority.BelowNormal
   t.IsBackground = True
   t.Start()
@@ -67,7 +67,7 @@ Public Class OpenCVBgnd
  ''' Zero means success. Otherwise a is a native ANSI error string. Either way status is set, and a
  ''' failure also sleeps 2 s so retry loops don't spin.
  ''' </summary>
- Private Sub wo(ByVal a As Integer, ByVal b As String)
+ Private Sub checkstat(ByVal a As Integer, ByVal b As String)
   Try
    If a = 0 Then
     status = StringTable.GetString(1354195082)
@@ -85,44 +85,44 @@ Public Class OpenCVBgnd
  ''' ",". Known kinds add labels keyed by field 3, and SortedList.Add throws on a duplicate key.
  ''' Unknown kinds are skipped entirely.
  ''' </summary>
- Private Function wo(ByVal a As String) As String()
+ Private Function parseLayout(ByVal a As String) As String()
   a = a.Substring(a.IndexOf(StringTable.GetString(1354192029)) + 1)
   Dim chN As New SortedList(Of Integer, String) 'items, labels
-  Dim tda, skip, lItem As String()
-  Dim llist As New List(Of ctrlList)
+  Dim tda, skip, fields As String()
+  Dim controls As New List(Of ctrlList)
   For Each st As String In a.Split(";")
-   lItem = st.Split(",")
-   Select Case lItem(0)
+   fields = st.Split(",")
+   Select Case fields(0)
     Case StringTable.GetString(1354174932)
      Dim z As Integer = 0
-     skip = lItem(2).Split()
-     tda = lItem(3).Split()
+     skip = fields(2).Split()
+     tda = fields(3).Split()
      For Each k As String In tda
       ' skip and tda pair by position, so field 2 needs at least as many words as field 3.
       chN.Add(vali(k), skip(z))
       z += 1
      Next
     Case StringTable.GetString(1354195443)
-     If lItem(2)(0) = StringTable.GetString(1354185950) Then
-      chN.Add(vali(lItem(3)), StringTable.GetString(1354192117) & extd.plugindir & lItem(2))
+     If fields(2)(0) = StringTable.GetString(1354185950) Then
+      chN.Add(vali(fields(3)), StringTable.GetString(1354192117) & extd.plugindir & fields(2))
      Else
-      chN.Add(vali(lItem(3)), StringTable.GetString(1354192117) & lItem(2))
+      chN.Add(vali(fields(3)), StringTable.GetString(1354192117) & fields(2))
      End If
     Case StringTable.GetString(1354195334)
-     chN.Add(vali(lItem(3)), lItem(2).Split()(0))
+     chN.Add(vali(fields(3)), fields(2).Split()(0))
     Case StringTable.GetString(1354195359)
     Case Else
      GoTo cnt
    End Select
-   If UBound(lItem) = 4 Then
-    llist.Add(New ctrlList(lItem(0), lItem(1), lItem(2), lItem(3), lItem(4)))
+   If UBound(fields) = 4 Then
+    controls.Add(New ctrlList(fields(0), fields(1), fields(2), fields(3), fields(4)))
    Else
-    llist.Add(New ctrlList(lItem(0), lItem(1), lItem(2), lItem(3), String.Empty))
+    controls.Add(New ctrlList(fields(0), fields(1), fields(2), fields(3), String.Empty))
    End If
 cnt:
   Next
   ' ctrll gets one list per mode, in the same order as cfg.
-  ctrll.Add(llist)
+  ctrll.Add(controls)
   ReDim tda(chN.Count - 1)
   chN.Values.CopyTo(tda, 0)
   Return tda
@@ -131,7 +131,7 @@ cnt:
  ''' Builds the parameter vector for cvmode. String entries become pinned ANSI pointers; all others
  ''' become integers.
  ''' </summary>
- Private Sub wo()
+ Private Sub initMode()
   Dim va() As Integer
   Dim ascii As New ASCIIEncoding
   cvmax = UBound(cfg)
@@ -154,12 +154,12 @@ cnt:
   ' Every pin is released as soon as cv4vpInit returns, so the addresses in va are valid only
   ' during that call.
   hp.Add(GCHandle.Alloc(va, GCHandleType.Pinned))
-  wo(cv4vpInit(cvmode, hp(hp.Count - 1).AddrOfPinnedObject, wm, wl, wn), StringTable.GetString(1354195040) & cvmode)
+  checkstat(cv4vpInit(cvmode, hp(hp.Count - 1).AddrOfPinnedObject, cvData, cvOutput, frame), StringTable.GetString(1354195040) & cvmode)
   For Each g As GCHandle In hp
    g.Free()
   Next
  End Sub
- Dim wm, wn As IntPtr
+ Dim cvData, frame As IntPtr
  Public Sub pause()
   lchs = False
  End Sub
@@ -171,7 +171,7 @@ cnt:
   lch.Clear()
   inch.Clear()
  End Sub
- Private Function ato() As Boolean
+ Private Function openSource() As Boolean
   Try
    If source Is Nothing Or source = String.Empty Then
     source = StringTable.GetString(1354196518)
@@ -183,7 +183,7 @@ cnt:
      If source.Length > 6 Then
       a = vali(source.Substring(6))
      End If
-     wo(cv4vpCaptureCamera(capture, wn, a), StringTable.GetString(1354196214) & source)
+     checkstat(cv4vpCaptureCamera(capture, frame, a), StringTable.GetString(1354196214) & source)
      If capture = IntPtr.Zero Then
       Throw New Exception(StringTable.GetString(1354196123) & source)
      End If
@@ -196,17 +196,17 @@ cnt:
      source = String.Empty
     End Try
    ElseIf source = StringTable.GetString(1354195208) Then
-    ' A capture value of 1 marks the live instrument. Frames are rendered into wk by the CCAM
+    ' A capture value of 1 marks the live instrument. Frames are rendered into frameImage by the CCAM
     ' functions rather than read through cv4vpNext.
     capture = 1
-    wn = wk.intptr
+    frame = frameImage.intptr
     Return True
    Else
     Dim ascii As New ASCIIEncoding
     Dim ob As String = source
     Dim s As String = ob
     Dim h As GCHandle
-    ' source is cleared first, so a failed open leaves it empty and the next ato call uses the
+    ' source is cleared first, so a failed open leaves it empty and the next openSource call uses the
     ' default. It is restored only on success.
     source = String.Empty
     If s(0) = StringTable.GetString(1354185950) Then
@@ -215,8 +215,8 @@ cnt:
     If IO.File.Exists(s) Then
      s &= StringTable.GetString(1354196222)
      h = GCHandle.Alloc(ascii.GetBytes(s), GCHandleType.Pinned)
-     wo(cv4vpCaptureFile(capture, wn, h.AddrOfPinnedObject), StringTable.GetString(1354196135) & source)
-     ' wo stores its success text in status, so any other value means the open failed and the
+     checkstat(cv4vpCaptureFile(capture, frame, h.AddrOfPinnedObject), StringTable.GetString(1354196135) & source)
+     ' checkstat stores its success text in status, so any other value means the open failed and the
      ' capture is dropped.
      If status <> StringTable.GetString(1354195082) Then
       capture = IntPtr.Zero
@@ -233,27 +233,27 @@ cnt:
   End Try
   Return False
  End Function
- Private Sub wp()
+ Private Sub worker()
   Dim ok As Boolean
-  Dim z As New List(Of String)
+  Dim layouts As New List(Of String)
   ' inV and outV stay pinned for the thread's whole life because their addresses go to every
   ' cv4vpProcess call. They are freed after the main loop ends.
-  Dim gh1 As GCHandle = GCHandle.Alloc(inV, GCHandleType.Pinned)
-  Dim gh2 As GCHandle = GCHandle.Alloc(outV, GCHandleType.Pinned)
+  Dim inHandle As GCHandle = GCHandle.Alloc(inV, GCHandleType.Pinned)
+  Dim outHandle As GCHandle = GCHandle.Alloc(outV, GCHandleType.Pinned)
   Dim s As String
   Dim j As Integer
   Tracer(StringTable.GetString(1354196079), 0)
   Try
-   Dim pp As IntPtr = cv4vpGetCfg()
-   Dim op As IntPtr = Marshal.PtrToStructure(pp, GetType(IntPtr))
+   Dim cfgPtr As IntPtr = cv4vpGetCfg()
+   Dim entryPtr As IntPtr = Marshal.PtrToStructure(cfgPtr, GetType(IntPtr))
    For j = 0 To 100
-    op = Marshal.PtrToStructure(pp, GetType(IntPtr))
-    If op = IntPtr.Zero Then Exit For
-    s = Marshal.PtrToStringAnsi(op)
-    z.Add(s)
+    entryPtr = Marshal.PtrToStructure(cfgPtr, GetType(IntPtr))
+    If entryPtr = IntPtr.Zero Then Exit For
+    s = Marshal.PtrToStringAnsi(entryPtr)
+    layouts.Add(s)
     ' Steps one pointer at a time through a zero-terminated list of ANSI strings; 4 bytes per
     ' entry matches a 32-bit process. More than 100 entries raises an error.
-    pp += 4
+    cfgPtr += 4
     If j = 100 Then
      Throw New Exception(StringTable.GetString(1354195980))
     End If
@@ -262,34 +262,34 @@ cnt:
    extd.errmsg(ex, StringTable.GetString(1354195028))
    Exit Sub
   End Try
-  cfgLayout = z.ToArray
+  cfgLayout = layouts.ToArray
   ReDim cfg(UBound(cfgLayout))
   j = 0
   For Each y As String In cfgLayout
-   cfg(j) = wo(y)
+   cfg(j) = parseLayout(y)
    j += 1
   Next
   Do While extd.running
    Try
     samesrc = 1
     Tracer(StringTable.GetString(1354196013) & source, 0)
-    Do Until ato()
+    Do Until openSource()
     Loop
     Do While samesrc
      Try
       samecfg = 1
       Tracer(StringTable.GetString(1354196016) & cvmode & StringTable.GetString(1354197965) & source, 0)
-      wo()
-      If wl <> IntPtr.Zero Then
-       dp = Marshal.PtrToStructure(wl, GetType(IplImage))
+      initMode()
+      If cvOutput <> IntPtr.Zero Then
+       dp = Marshal.PtrToStructure(cvOutput, GetType(IplImage))
       Else
        Throw New Exception(StringTable.GetString(1354197977))
       End If
       ' A capture value of 2 runs cv4vpProcess once, then idles until samecfg or samesrc is
       ' cleared.
       If capture = 2 Then
-       Tracer(String.Format(StringTable.GetString(1354197988), wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), 0)
-       wo(cv4vpProcess(wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), StringTable.GetString(1354194952))
+       Tracer(String.Format(StringTable.GetString(1354197988), cvData, frame, inHandle.AddrOfPinnedObject, outHandle.AddrOfPinnedObject), 0)
+       checkstat(cv4vpProcess(cvData, frame, inHandle.AddrOfPinnedObject, outHandle.AddrOfPinnedObject), StringTable.GetString(1354194952))
        Do While samecfg And samesrc : Thread.Sleep(60) : Loop
        ' Makes the outer loop release the capture and reopen the source.
        samesrc = False
@@ -297,17 +297,17 @@ cnt:
       End If
       Do While samecfg And samesrc
        If capture <> 1 Then
-        wo(cv4vpNext(wn, capture), StringTable.GetString(1354197931))
+        checkstat(cv4vpNext(frame, capture), StringTable.GetString(1354197931))
        Else
         ' A full-frame tvlen gives one high-resolution image, a quarter gives one doubled image,
         ' and any other value gives four tiles.
         Select Case extd.tvlen
          Case extd.tvFrame
-          doHiFrame(wk.id)
+          doHiFrame(frameImage.id)
          Case extd.tvFrame \ 4
-          doLoFrame(wk.id)
+          doLoFrame(frameImage.id)
          Case Else
-          do4LoFrame(wk.id)
+          do4LoFrame(frameImage.id)
         End Select
        End If
        Dim ic As Integer = 0
@@ -317,7 +317,7 @@ cnt:
         inV(ic) = extd.getVal(i)
         ic += 1
        Next
-       wo(cv4vpProcess(wm, wn, gh1.AddrOfPinnedObject, gh2.AddrOfPinnedObject), StringTable.GetString(1354197940))
+       checkstat(cv4vpProcess(cvData, frame, inHandle.AddrOfPinnedObject, outHandle.AddrOfPinnedObject), StringTable.GetString(1354197940))
        ic = 0
        ' In mode 0 the first output mirrors the first input.
        If cvmode = 0 Then outV(0) = inV(0)
@@ -336,7 +336,7 @@ cnt:
       ' Runs on every exit from a configuration, so the native state is disposed before the next
       ' cv4vpInit or source change.
       dp.width = 0
-      cv4vpDispose(wm)
+      cv4vpDispose(cvData)
      End Try
     Loop
     cv4vpCaptureRelease(capture)
@@ -354,9 +354,9 @@ cnt:
     ok = 0
    End Try
   Loop
-  gh1.Free()
-  gh2.Free()
-  wk.free()
+  inHandle.Free()
+  outHandle.Free()
+  frameImage.free()
  End Sub
 #Region "CCAM FUNCTIONS"
  ''' <summary>
