@@ -16,7 +16,7 @@ Partial Public Class OpenCV
     End Sub
 
     Private Sub newTab(ByVal tab As Int32, ByVal ttitle As String)
-        Dim ctrl1 As System.Windows.Forms.Label
+        Dim lab As System.Windows.Forms.Label
         Dim colors() As System.Drawing.Color = {Color.Red, Color.Yellow, Color.Green, Color.Aqua, _
             Color.Blue, Color.Purple, Color.White, Color.Black}
 
@@ -40,37 +40,37 @@ Partial Public Class OpenCV
         With tpage.Controls()
             For Each pval In CType(extd.obj(OCVname), OpenCVBgnd).ctrll(tab)
                 Try
-                    ctrl1 = New System.Windows.Forms.Label()
-                    ctrl1.Text = pval.name
-                    ctrl1.Left = fldpos
-                    ctrl1.Top = descrpos
-                    .Add(ctrl1)
+                    lab = New System.Windows.Forms.Label()
+                    lab.Text = pval.name
+                    lab.Left = fldpos
+                    lab.Top = descrpos
+                    .Add(lab)
 
                     Select Case pval.type
                         Case "file"
-                            Dim txt2 As New System.Windows.Forms.TextBox()
-                            txt2.Left = fldx
-                            txt2.Top = descrpos
-                            txt2.Text = pval.def
-                            txt2.Tag = prefx & pval.idx
-                            AddHandler txt2.Leave, AddressOf cfgChanged
-                            .Add(txt2)
+                            Dim fieldT As New System.Windows.Forms.TextBox()
+                            fieldT.Left = fldx
+                            fieldT.Top = descrpos
+                            fieldT.Text = pval.def
+                            fieldT.Tag = prefx & pval.idx
+                            AddHandler fieldT.Leave, AddressOf cfgChanged
+                            .Add(fieldT)
                             ' The field name comes from the layout; srcRegion finds fields by
                             ' names such as cboxTREE and cboxSHADOW.
-                            txt2.Name = pval.ext
+                            fieldT.Name = pval.ext
                         Case "path"
                             ' Path and colour settings put their fields on an extra row below the
                             ' label.
                             descrpos += yinc
 
-                            Dim txt2 As New System.Windows.Forms.TextBox()
-                            txt2.Left = fldpos + 20
-                            txt2.Top = descrpos
-                            txt2.Text = pval.def
-                            txt2.Tag = prefx & "path," & pval.idx
-                            txt2.Width = 80
-                            .Add(txt2)
-                            AddHandler txt2.Leave, AddressOf cfgChanged
+                            Dim fieldT As New System.Windows.Forms.TextBox()
+                            fieldT.Left = fldpos + 20
+                            fieldT.Top = descrpos
+                            fieldT.Text = pval.def
+                            fieldT.Tag = prefx & "path," & pval.idx
+                            fieldT.Width = 80
+                            .Add(fieldT)
+                            AddHandler fieldT.Leave, AddressOf cfgChanged
 
                             Dim b As New System.Windows.Forms.Button()
 
@@ -78,35 +78,35 @@ Partial Public Class OpenCV
                             b.Top = descrpos
                             b.Text = "find..."
                             b.AutoSize = True
-                            b.Tag = txt2
+                            b.Tag = fieldT
                             .Add(b)
                             AddHandler b.Click, AddressOf fgetter
 
                         Case "range"
-                            Dim c2 As New System.Windows.Forms.HScrollBar()
+                            Dim bar As New System.Windows.Forms.HScrollBar()
 
-                            c2.Left = fldx
-                            c2.Top = descrpos
+                            bar.Left = fldx
+                            bar.Top = descrpos
                             ' The default is "value,min,max", so bounds(0) is the start value and
                             ' bounds(1) and bounds(2) are the limits.
                             Dim bounds() = Split(pval.def, ",")
-                            c2.Minimum = vali(bounds(1))
+                            bar.Minimum = vali(bounds(1))
                             ' The user can only scroll to Maximum - LargeChange + 1, so
                             ' LargeChange - 1 is added to make the stored max reachable; with the
                             ' default LargeChange of 10 and a max of 255, Maximum becomes 264.
-                            c2.Maximum = vali(bounds(2)) + c2.LargeChange - 1
-                            c2.Value = vali(bounds(0))
-                            c2.Tag = prefx & pval.idx
-                            .Add(c2)
-                            AddHandler c2.Scroll, AddressOf psetchanged
+                            bar.Maximum = vali(bounds(2)) + bar.LargeChange - 1
+                            bar.Value = vali(bounds(0))
+                            bar.Tag = prefx & pval.idx
+                            .Add(bar)
+                            AddHandler bar.Scroll, AddressOf psetchanged
 
                             ' This label must be added right after its scroll bar, because
                             ' psetchanged finds it at the next index in the parent's controls.
-                            ctrl1 = New System.Windows.Forms.Label()
-                            ctrl1.Text = c2.Value.ToString
-                            ctrl1.Left = c2.Right + 5
-                            ctrl1.Top = descrpos
-                            .Add(ctrl1)
+                            lab = New System.Windows.Forms.Label()
+                            lab.Text = bar.Value.ToString
+                            lab.Left = bar.Right + 5
+                            lab.Top = descrpos
+                            .Add(lab)
 
                         Case "color"
                             Dim x As Int32
@@ -282,10 +282,10 @@ Partial Public Class OpenCV
     Private Sub ccolor(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim pbox As System.Windows.Forms.PictureBox = sender
         Dim sval As Int32 = 10
-        Dim ctrl1 As System.Windows.Forms.Control
-        For Each ctrl1 In Tabs.SelectedTab.Controls
-            If TypeOf ctrl1 Is System.Windows.Forms.PictureBox Then
-                CType(ctrl1, Windows.Forms.PictureBox).BorderStyle = BorderStyle.None
+        Dim ctl As System.Windows.Forms.Control
+        For Each ctl In Tabs.SelectedTab.Controls
+            If TypeOf ctl Is System.Windows.Forms.PictureBox Then
+                CType(ctl, Windows.Forms.PictureBox).BorderStyle = BorderStyle.None
             End If
         Next
 
@@ -315,18 +315,18 @@ Partial Public Class OpenCV
             ' On ties the g or b branch picks the same value, so v is always the largest channel
             ' and h1 below is always the smallest.
             If r > g And r > b Then
-                v = Int(r)
+                v = r
             ElseIf g > b Then
-                v = Int(g)
+                v = g
             Else
-                v = Int(b)
+                v = b
             End If
             If r < g And r < b Then
-                h1 = Int(r)
+                h1 = r
             ElseIf g < b Then
-                h1 = Int(g)
+                h1 = g
             Else
-                h1 = Int(b)
+                h1 = b
             End If
 
             If v <> 0 Then
@@ -363,11 +363,11 @@ Partial Public Class OpenCV
 
         Dim target As System.Windows.Forms.HScrollBar = sender
         Dim toks As String = target.Tag
-        Dim p1 As Int32 = vali(toks)
-        Dim p0 As Int32 = vali(Split(toks, ",")(1))
+        Dim tabIdx As Int32 = vali(toks)
+        Dim fieldIdx As Int32 = vali(Split(toks, ",")(1))
 
         With CType(extd.obj(OCVname), OpenCVBgnd)
-            .cfg(p1)(p0) = target.Value.ToString
+            .cfg(tabIdx)(fieldIdx) = target.Value.ToString
             .samecfg = False
         End With
 
@@ -381,11 +381,11 @@ Partial Public Class OpenCV
 
         Dim txtTarget As System.Windows.Forms.TextBox = sender
         Dim toks As String = txtTarget.Tag
-        Dim p1 As Int32
+        Dim tabIdx As Int32
 
         Dim tk As String
-        Dim dummy() As String
-        Dim p2 As Int32
+        Dim ids() As String
+        Dim fieldIdx As Int32
         Dim i As Int32
 
         If txtTarget Is srcFT Then
@@ -396,7 +396,7 @@ Partial Public Class OpenCV
                 .samesrc = False
             End With
         Else
-            p1 = vali(toks)
+            tabIdx = vali(toks)
             Dim key As String
             Try
                 ' A Tag without a second comma field throws here, and the change is dropped
@@ -408,22 +408,22 @@ Partial Public Class OpenCV
 
             Select Case key
                 Case "path"
-                    p2 = vali(Split(toks, ",")(2))
+                    fieldIdx = vali(Split(toks, ",")(2))
                     ' Path values are stored with a "range:" prefix.
-                    CType(extd.obj(OCVname), OpenCVBgnd).cfg(p1)(p2) = "range:" & txtTarget.Text
+                    CType(extd.obj(OCVname), OpenCVBgnd).cfg(tabIdx)(fieldIdx) = "range:" & txtTarget.Text
 
                 Case Else
                     ' Field ids and typed words pair up by position, both split on whitespace. Ids
-                    ' "3 4" with text "a b" set cfg(p1)(3) = "a" and cfg(p1)(4) = "b". Remaining
+                    ' "3 4" with text "a b" set cfg(tabIdx)(3) = "a" and cfg(tabIdx)(4) = "b". Remaining
                     ' ids are skipped once the words run out.
-                    dummy = key.Split
-                    Dim dummy2() As String = txtTarget.Text.Split
-                    For Each tk In dummy
+                    ids = key.Split
+                    Dim words() As String = txtTarget.Text.Split
+                    For Each tk In ids
                         If tk = String.Empty Then Continue For
-                        p2 = vali(tk)
-                        If i > UBound(dummy2) Then Exit For
+                        fieldIdx = vali(tk)
+                        If i > UBound(words) Then Exit For
 
-                        CType(extd.obj(OCVname), OpenCVBgnd).cfg(p1)(p2) = dummy2(i)
+                        CType(extd.obj(OCVname), OpenCVBgnd).cfg(tabIdx)(fieldIdx) = words(i)
                         i += 1
                     Next
 
