@@ -142,18 +142,18 @@ Public Class physxCV
     End Sub
 
     Private Sub srcrad_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles srcFileR.Click
-        Dim gh As Integer = CInt(CType(sender, RadioButton).Tag)
-        Dim nsh As String
-        Select Case gh
+        Dim srcmode As Integer = CInt(CType(sender, RadioButton).Tag)
+        Dim src As String
+        Select Case srcmode
             ' Tag 1 stores the "<frm>" marker, not the typed path.
-            Case 1 : nsh = "<frm>"
-            Case Else : nsh = srcFT.Text
+            Case 1 : src = "<frm>"
+            Case Else : src = srcFT.Text
 
         End Select
         Dim cb As OpenCVBgnd = CType(extd.obj(NMcvb), OpenCVBgnd)
         ' An unchanged source returns early, so samesrc stays set.
-        If cb.source = nsh Then Return
-        cb.source = nsh
+        If cb.source = src Then Return
+        cb.source = src
         cb.samesrc = False
         cb = Nothing
     End Sub
@@ -215,10 +215,10 @@ Public Class physxCV
             Case Else
                 Dim ccl As Color = pb.BackColor
                 Dim R As Integer = ccl.R : Dim G As Integer = ccl.G : Dim B As Integer = ccl.B
-                If R > G And R > B Then v = Int(R) Else If G > B Then v = Int(G) Else v = Int(B)
+                If R > G And R > B Then v = R Else If G > B Then v = G Else v = B
 
                 Dim min As Integer
-                If R < G And R < B Then min = Int(R) Else If G < B Then min = Int(G) Else min = Int(B)
+                If R < G And R < B Then min = R Else If G < B Then min = G Else min = B
 
                 If v <> 0 Then
                     s = (v - min) / v * 255
@@ -259,7 +259,7 @@ Public Class physxCV
     Private Sub valu_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim tb As TextBox = CType(sender, TextBox)
         Dim ts As String = CStr(tb.Tag)
-        Dim st As Integer, i As Integer
+        Dim idx As Integer, i As Integer
         If tb Is srcFT Then
             Dim ccfg As OpenCVBgnd = CType(extd.obj(NMcvb), OpenCVBgnd)
             ccfg.source = tb.Text
@@ -267,31 +267,31 @@ Public Class physxCV
             ccfg.samesrc = False
             ccfg = Nothing
         Else
-            Dim cfg2 As Integer = vali(ts)
-            Dim cfg3 As String
+            Dim tabIdx As Integer = vali(ts)
+            Dim key As String
             Try
                 ' A tag with no ":" fails here, and the box is ignored without writing any config.
-                cfg3 = Split(ts, ":")(1)
+                key = Split(ts, ":")(1)
             Catch
                 Return
             End Try
 
-            If cfg3 = "file" Then
-                Dim cfg4 As Integer = vali(Split(ts, ":")(2))
+            If key = "file" Then
+                Dim fieldIdx As Integer = vali(Split(ts, ":")(2))
                 ' File paths are stored with a "txt:" prefix. The index is the third tag field, as
                 ' in "2:file:5".
-                CType(extd.obj(NMcvb), OpenCVBgnd).cfg(cfg2)(cfg4) = "txt:" & tb.Text
+                CType(extd.obj(NMcvb), OpenCVBgnd).cfg(tabIdx)(fieldIdx) = "txt:" & tb.Text
             Else
                 ' The tag may list several indices. Whitespace-separated values from the text box
                 ' are stored in the same order. Empty entries are skipped, and indices with no
                 ' matching value are left unchanged.
-                Dim ar As String() = cfg3.Split()
+                Dim ar As String() = key.Split()
                 Dim vals As String() = tb.Text.Split()
                 For Each vl As String In ar
                     If vl = String.Empty Then Continue For
-                    st = vali(vl)
+                    idx = vali(vl)
                     If i > UBound(vals) Then Exit For
-                    CType(extd.obj(NMcvb), OpenCVBgnd).cfg(cfg2)(st) = vals(i)
+                    CType(extd.obj(NMcvb), OpenCVBgnd).cfg(tabIdx)(idx) = vals(i)
                     i += 1
                 Next
             End If
