@@ -19,12 +19,12 @@ Public Class videoParamsV
 	End Sub
 
 	Public Overrides Sub _PaintF(ByVal tgfx As Graphics)
-		Dim ta As OpenCVBgnd
+		Dim bgnd As OpenCVBgnd
 		' Nothing is drawn until the shared object "vidcv" exists; after that, each paint copies
 		' its status text to the panel.
 		If Not extd.obj.ContainsKey("vidcv") Then Exit Sub
-		ta = extd.obj("vidcv")
-		vpanel.statusL.Text = ta.status
+		bgnd = extd.obj("vidcv")
+		vpanel.statusL.Text = bgnd.status
 	End Sub
 
 End Class

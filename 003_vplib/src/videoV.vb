@@ -10,7 +10,7 @@ Public Class videoV
 	Private hov As Boolean
 	Private curPos As Point
 	''' <summary>
-	''' This is a 240x200 frame buffer; cImbytc exposes its bytes with a 720-byte row stride (240
+	''' This is a 240x200 frame buffer; cimgBytes exposes its bytes with a 720-byte row stride (240
 	''' pixels times 3).
 	''' </summary>
 	Private cimg As Bitmap
@@ -28,7 +28,7 @@ Public Class videoV
 	Private cBr As Double
 	Private cContrast As Double
 	Private cGamma As Double
-	Private cImbytc As BitmapBytesRGB24
+	Private cimgBytes As BitmapBytesRGB24
 	Private showr As Boolean = True
 	Private showct As Boolean
 	Private bckF As Boolean
@@ -46,7 +46,7 @@ Public Class videoV
 	Public Sub New()
 		MyBase.New("video", "open", "configvideo", False, False)
 		cimg = New Bitmap(240, 200)
-		cImbytc = New BitmapBytesRGB24(cimg)
+		cimgBytes = New BitmapBytesRGB24(cimg)
 		cBr = Val(My.Settings.brightness)
 		cContrast = Val(My.Settings.contrast)
 		cGamma = Val(My.Settings.gamma)
@@ -56,11 +56,11 @@ Public Class videoV
 	End Sub
 
 	Public Overrides Sub _del()
-		Dim ta As OpenCVBgnd
+		Dim bgnd As OpenCVBgnd
 
 		If Not extd.obj.ContainsKey("vidcv") Then Exit Sub
-		ta = extd.obj("vidcv")
-		ta.nodisplay()
+		bgnd = extd.obj("vidcv")
+		bgnd.nodisplay()
 		' Freeing a handle that was never allocated throws; the error is caught and only traced.
 		Try
 			hvpnt.Free()
@@ -80,12 +80,12 @@ Public Class videoV
 		Dim mode As Integer
 		Dim src As String
 		Dim colorch, inch As String
-		Dim ta As OpenCVBgnd
+		Dim bgnd As OpenCVBgnd
 
-		ta = extd.obj("vidcv")
+		bgnd = extd.obj("vidcv")
 		' Both channel lists are cleared first, so a channel missing from s leaves its list empty.
-		ta.lch.Clear()
-		ta.inch.Clear()
+		bgnd.lch.Clear()
+		bgnd.inch.Clear()
 		For Each kvp In s
 			Select Case kvp.Key
 				Case "br"
@@ -98,27 +98,27 @@ Public Class videoV
 					' Enum.Parse throws on an unknown mode name; a numeric string parses and is
 					' then range-checked against cvmax.
 					mode = [Enum].Parse(GetType(videoe), kvp.Value.ToLower())
-					If mode < 0 Or mode > ta.cvmax Then mode = 0
+					If mode < 0 Or mode > bgnd.cvmax Then mode = 0
 					' samecfg and samesrc are cleared only when the value actually changes.
-					If mode <> ta.cvmode Then ta.samecfg = False
-					ta.cvmode = mode
+					If mode <> bgnd.cvmode Then bgnd.samecfg = False
+					bgnd.cvmode = mode
 				Case "source"
 					src = kvp.Value
-					If src <> ta.source Then
-						ta.samesrc = False
+					If src <> bgnd.source Then
+						bgnd.samesrc = False
 					End If
-					ta.source = src
+					bgnd.source = src
 				Case "colorch"
 					For Each colorch In unparens(kvp.Value)
-						ta.lch.Add(extd.lookup(colorch, True))
+						bgnd.lch.Add(extd.lookup(colorch, True))
 					Next
 				Case "inch"
 					For Each inch In unparens(kvp.Value)
-						ta.inch.Add(extd.lookup(inch, True))
+						bgnd.inch.Add(extd.lookup(inch, True))
 					Next
 			End Select
 		Next
-		ta = Nothing
+		bgnd = Nothing
 	End Sub
 
 	''' <summary>
@@ -135,12 +135,12 @@ Public Class videoV
 
 	Public Overrides Function _tocfg(ByVal name As String) As String
 		Dim dd As Dictionary(Of String, String)
-		Dim ta As OpenCVBgnd
+		Dim bgnd As OpenCVBgnd
 		Dim sl As List(Of String)
 		Dim ent, en1 As extch
 
 		If Not extd.obj.ContainsKey("vidcv") Then Return Nothing
-		ta = extd.obj("vidcv")
+		bgnd = extd.obj("vidcv")
 
 		' The passed name is ignored; settings are always stored under "video".
 		name = "video"
@@ -157,18 +157,18 @@ Public Class videoV
 			dd("gamma") = cGamma.ToString
 		End If
 
-		If ta.cvmode <> 0 Then dd("mode") = CType(ta.cvmode, videoe).ToString
-		If Not ta.source Is Nothing AndAlso ta.source <> String.Empty AndAlso ta.source <> "None" Then
-			dd("source") = ta.source
+		If bgnd.cvmode <> 0 Then dd("mode") = CType(bgnd.cvmode, videoe).ToString
+		If Not bgnd.source Is Nothing AndAlso bgnd.source <> String.Empty AndAlso bgnd.source <> "None" Then
+			dd("source") = bgnd.source
 		End If
 		sl = New List(Of String)
 		sl.Clear()
-		For Each ent In ta.lch
+		For Each ent In bgnd.lch
 			sl.Add(ent.name)
 		Next
 		If sl.Count > 0 Then dd("colorch") = extd.list2str(sl)
 		sl.Clear()
-		For Each en1 In ta.inch
+		For Each en1 In bgnd.inch
 			sl.Add(en1.name)
 		Next
 		If sl.Count > 0 Then dd("inch") = extd.list2str(sl)
@@ -219,7 +219,7 @@ Public Class videoV
 		End If
 		' The offset is x*3 plus 720 per row. Shown coordinates are rescaled to 0..1024, so x 120
 		' shows as 512.
-		bytc = cImbytc.ImageBytes(bx * 3 + 720 * Int(by))
+		bytc = cimgBytes.ImageBytes(bx * 3 + 720 * Int(by))
 		Return String.Format("{0},{1}: {2}", _
 		 bx * 1024 \ 240, by * 1024 \ 200, bytc)
 
@@ -242,14 +242,11 @@ Public Class videoV
 	Public Overrides Sub _PaintImgF(ByVal gfx As System.Drawing.Graphics)
 		Dim bytc As Integer
 		Dim i As Integer
-		Dim err As Exception
-		Dim d, g, r, gc, b As Integer
+		Dim boxX, packed, boxH, boxY, boxW As Integer
 		Dim fch As Integer
 		Dim dx1, j As Integer
 		Dim p As Pen
-		Dim vx As vpex
-		Dim ta As OpenCVBgnd
-		Dim ve As Exception
+		Dim bgnd As OpenCVBgnd
 
 		Try
 			Try 'if pic is 240x200 use fast routine
@@ -258,57 +255,56 @@ Public Class videoV
 				' bytes; other widths leave cimg unchanged.
 				If CType(extd.obj("vidcv"), OpenCVBgnd).dp.width = 240 Then
 					Try
-						Me.cImbytc.LockBitmap()
-						Marshal.Copy(CType(extd.obj("vidcv"), OpenCVBgnd).dp.imagedata, cImbytc.ImageBytes, 0, 240 * 200 * 3)
+						Me.cimgBytes.LockBitmap()
+						Marshal.Copy(CType(extd.obj("vidcv"), OpenCVBgnd).dp.imagedata, cimgBytes.ImageBytes, 0, 240 * 200 * 3)
 					Catch
 					Finally
-						cImbytc.UnlockBitmap()
+						cimgBytes.UnlockBitmap()
 					End Try
 					gfx.DrawImage(cimg, scrP(0).X, scrP(0).Y, scrP(1).X - scrP(0).X, scrP(1).Y - scrP(0).Y)
 				End If
 			Catch e As Exception
-				err = e
-				Throw New vpex("Problem with video: is the filename correct?", err)
+				Throw New vpex("Problem with video: is the filename correct?", e)
 			End Try
 
 			If extd.tvlen = 0 Then
 			End If
 
-			g = 0
+			packed = 0
 			i = 0
 			gfx.DrawImage(cimg, scrP(0).X, scrP(0).Y, scrP(1).X - scrP(0).X, scrP(1).Y - scrP(0).Y)
-			ta = extd.obj("vidcv")
+			bgnd = extd.obj("vidcv")
 			' outV(0) packs the tracked box. Bits 0-9 hold x and bits 10-19 hold y, both in
 			' 0..1023. Bits 20-25 hold width and bits 26-31 hold height, both in 64ths of the
 			' view.
-			d = ta.outV(0)
-			g = d
-			d = d And &H3FF
-			g = g >> 10
-			gc = g And &H3FF
-			g = g >> 10
-			b = g And &H3F
-			g = g >> 6
-			r = g And &H3F
-			g = g >> 6
+			boxX = bgnd.outV(0)
+			packed = boxX
+			boxX = boxX And &H3FF
+			packed = packed >> 10
+			boxY = packed And &H3FF
+			packed = packed >> 10
+			boxW = packed And &H3F
+			packed = packed >> 6
+			boxH = packed And &H3F
+			packed = packed >> 6
 			If npts > 2 Then
-				gfx.DrawString(String.Format("({0},{1}) f:{2}x{3}", d, gc, b, r), fontP, br, scrP(9))
+				gfx.DrawString(String.Format("({0},{1}) f:{2}x{3}", boxX, boxY, boxW, boxH), fontP, br, scrP(9))
 			End If
-			fch = b
-			' Converted to screen pixels. b and r are half-extents, since the rectangle spans d-b
-			' to d+b. An x of 512 in a 480-wide view lands 240 px from the left edge.
-			d = scrP(0).X + (scrP(1).X - scrP(0).X) * d \ 1024
-			gc = scrP(0).Y + (scrP(1).Y - scrP(0).Y) * gc \ 1024
-			b = (scrP(1).X - scrP(0).X) * b \ 64
-			r = (scrP(1).Y - scrP(0).Y) * r \ 64
+			fch = boxW
+			' Converted to screen pixels. boxW and boxH are half-extents, since the rectangle spans boxX-boxW
+			' to boxX+boxW. An x of 512 in a 480-wide view lands 240 px from the left edge.
+			boxX = scrP(0).X + (scrP(1).X - scrP(0).X) * boxX \ 1024
+			boxY = scrP(0).Y + (scrP(1).Y - scrP(0).Y) * boxY \ 1024
+			boxW = (scrP(1).X - scrP(0).X) * boxW \ 64
+			boxH = (scrP(1).Y - scrP(0).Y) * boxH \ 64
 			If showct Then
 				' A point is appended only after a move of more than 5 px (x plus y distance);
 				' past 200 points the trail restarts.
 				If Me.lastst > 200 Then
 					lastst = 0
-				ElseIf lastst = 0 OrElse (Math.Abs(stpnt(lastst - 1).X - d) + Math.Abs(stpnt(lastst - 1).Y - gc) > 5) Then
-					stpnt(lastst).X = d
-					stpnt(lastst).Y = gc
+				ElseIf lastst = 0 OrElse (Math.Abs(stpnt(lastst - 1).X - boxX) + Math.Abs(stpnt(lastst - 1).Y - boxY) > 5) Then
+					stpnt(lastst).X = boxX
+					stpnt(lastst).Y = boxY
 					lastst += 1
 				End If
 				For i = 0 To lastst - 2
@@ -318,7 +314,7 @@ Public Class videoV
 				lastst = 0
 			End If
 			If showr Then
-				gfx.DrawRectangle(Pens.Red, d - b, gc - r, b * 2, r * 2)
+				gfx.DrawRectangle(Pens.Red, boxX - boxW, boxY - boxH, boxW * 2, boxH * 2)
 			End If
 
 			'put horizontal line at mouse
@@ -326,7 +322,7 @@ Public Class videoV
 
 				' fch is reused here as the image row stride in bytes.
 				fch = 720
-				ta = extd.obj("vidcv")
+				bgnd = extd.obj("vidcv")
 				If extd.hovctrl Is Me Or Me.hov Then
 					' While hov is set, the cursor position is not refreshed, so the profiles stay
 					' at the last point.
@@ -346,12 +342,12 @@ Public Class videoV
 							j = i * 239 \ dx1
 							' Pixel bytes are divided by 8, so a profile rises at most 31 px above
 							' its baseline.
-							hxpnt(i).Y = scrP(5).Y - cImbytc.ImageBytes(j * 3 + fch * lastvt) \ 8
+							hxpnt(i).Y = scrP(5).Y - cimgBytes.ImageBytes(j * 3 + fch * lastvt) \ 8
 							hxpnt(i).X = scrP(2).X + i
 						Next
 						For i = 0 To dx1
 							j = i * 199 \ dx1
-							vypnt(i).Y = scrP(3).Y - cImbytc.ImageBytes(lastht * 3 + j * fch) \ 8
+							vypnt(i).Y = scrP(3).Y - cimgBytes.ImageBytes(lastht * 3 + j * fch) \ 8
 							vypnt(i).X = scrP(2).X + i
 						Next
 					Catch
@@ -366,7 +362,7 @@ Public Class videoV
 					p.DashStyle = Drawing2D.DashStyle.Dot
 					gfx.DrawLine(p, curPos.X, scrP(0).Y, curPos.X, scrP(1).Y)
 					gfx.DrawLine(p, scrP(0).X, curPos.Y, scrP(1).X, curPos.Y)
-					bytc = cImbytc.ImageBytes(lastht * 3 + lastvt * fch)
+					bytc = cimgBytes.ImageBytes(lastht * 3 + lastvt * fch)
 					gfx.DrawString(String.Format("{0}", bytc), fontP, Brushes.White, CType(curPos, PointF))
 					gfx.DrawString(String.Format("{0},{1}: {2}", lastht * 1024 \ 240, lastvt * 1024 \ 200, bytc), fontP, br, scrP(8))
 				End If
@@ -376,11 +372,9 @@ Public Class videoV
 		Catch vx1 As vpex
 			' vpex errors pass through unchanged; anything else is wrapped so callers see a single
 			' exception type.
-			vx = vx1
-			Throw vx
+			Throw vx1
 		Catch ve1 As Exception
-			ve = ve1
-			Throw New vpex("doImgP video", ve)
+			Throw New vpex("doImgP video", ve1)
 		End Try
 
 	End Sub
