@@ -11,7 +11,7 @@ Public Class WelViewPort
 
 		backgrimg = Image.FromFile(Globals.pcmb(extd.visdir, "welcome.png"))
 		Me.Size = s
-		captblock()
+		fillFolders()
 		doinit = True
 	End Sub
 
@@ -19,11 +19,11 @@ Public Class WelViewPort
 	Public Overrides Sub enterTab()
 		Me.ParentForm.AcceptButton = loadb
 		doinit = True
-		captblock()
+		fillFolders()
 		initfirmcont()
 		' Called directly so the folder is rescanned now; doinit was set True above so it does not
 		' return early.
-		saveval(Nothing, Nothing)
+		folderChanged(Nothing, Nothing)
 
 		firmwareChoose.Focus()
 	End Sub
@@ -36,7 +36,7 @@ Public Class WelViewPort
 
 	Private backgrimg As Image
 	Dim descmax As Integer
-	Private Sub captselect(ByVal a As Object, ByVal b As EventArgs) Handles firmwareChoose.SelectedIndexChanged
+	Private Sub firmwareSelected(ByVal a As Object, ByVal b As EventArgs) Handles firmwareChoose.SelectedIndexChanged
 		If firmwareChoose.SelectedIndices.Count = 0 Then
 			Return
 
@@ -46,25 +46,25 @@ Public Class WelViewPort
 	End Sub
 
 
-	Private Sub dbclick(ByVal a As Object, ByVal b As EventArgs) Handles loadb.Click, firmwareChoose.DoubleClick
+	Private Sub loadClick(ByVal a As Object, ByVal b As EventArgs) Handles loadb.Click, firmwareChoose.DoubleClick
 		' The guard is shared with the Debug button, so a load and a debug cannot overlap through
 		' re-entry.
-		If goupload Then Return
-		goupload = True
+		If busy Then Return
+		busy = True
 		Globals.mfvp.LoadRam_Click(Nothing, Nothing)
-		goupload = False
+		busy = False
 
 	End Sub
 
-	Private goupload As Boolean
-	Private Sub gohere(ByVal a As Object, ByVal b As EventArgs) Handles dbgB.Click
+	Private busy As Boolean
+	Private Sub debugClick(ByVal a As Object, ByVal b As EventArgs) Handles dbgB.Click
 
-		If extd.selfile = String.Empty Or goupload Then
+		If extd.selfile = String.Empty Or busy Then
 			Return
 		End If
-		goupload = True
+		busy = True
 		CType(extd.obj("com8"), ExtData.doer).dothis(16, Nothing)
-		goupload = False
+		busy = False
 	End Sub
 
 	Private Sub doview(ByVal a As Object, ByVal b As EventArgs) Handles viewB.Click
@@ -79,48 +79,48 @@ Public Class WelViewPort
 
 		Dim i As Integer
 		Dim cnt As Integer
-		Dim scur As Integer
+		Dim pos As Integer
 		Dim li As ListViewItem
-		Dim pically As ListView
-		pically = Me.firmwareChoose
+		Dim list As ListView
+		list = Me.firmwareChoose
 
-		pically.SuspendLayout()
-		pically.BeginUpdate()
+		list.SuspendLayout()
+		list.BeginUpdate()
 		Try
 			' Clear also removes the columns, so they are added again on every refill.
-			pically.Clear()
+			list.Clear()
 			namemax = 0
 			descmax = 0
-			pically.Columns.Add(StringTable.GetString(1354180448))
-			pically.Columns.Add(StringTable.GetString(1354180475))
+			list.Columns.Add(StringTable.GetString(1354180448))
+			list.Columns.Add(StringTable.GetString(1354180475))
 			Me.firmwareChoose.SmallImageList = New ImageList
 			cnt = 0
-			For Each du As ExtData.firmwareData In extd.firmwareL
-				li = New ListViewItem(du.names)
-				li.SubItems.Add(du.descs)
-				li.Tag = du.fname
+			For Each fw As ExtData.firmwareData In extd.firmwareL
+				li = New ListViewItem(fw.names)
+				li.SubItems.Add(fw.descs)
+				li.Tag = fw.fname
 				
 
-				If (Not du.picI Is Nothing) Then
+				If (Not fw.picI Is Nothing) Then
 
-					Me.firmwareChoose.SmallImageList.Images.Add(du.picI)
+					Me.firmwareChoose.SmallImageList.Images.Add(fw.picI)
 					' i counts only items that have an icon, so each index points into the image
 					' list rather than the list view. Items without a picture keep the default
 					' image index.
 					li.ImageIndex = i
 					i += 1
 				End If
-				pically.Items.Add(li)
+				list.Items.Add(li)
 				' cnt keeps the list position of the previously selected file. It stays 0 when
 				' that file is absent, so the first item gets selected.
-				If du.fname = extd.selfile Then
-					cnt = scur
+				If fw.fname = extd.selfile Then
+					cnt = pos
 				End If
-				Dim ls As Integer = CInt(Globals.globalgfx.MeasureString(du.names, pically.Font).Width)
+				Dim ls As Integer = CInt(Globals.globalgfx.MeasureString(fw.names, list.Font).Width)
 				If ls > namemax Then namemax = ls
-				ls = CInt(Globals.globalgfx.MeasureString(du.descs, pically.Font).Width)
+				ls = CInt(Globals.globalgfx.MeasureString(fw.descs, list.Font).Width)
 				If ls > descmax Then descmax = ls
-				scur += 1
+				pos += 1
 			Next
 
 
@@ -129,16 +129,16 @@ Public Class WelViewPort
 			namemax = Math.Min(400, namemax + 80)
 			descmax = Math.Min(1000, descmax + 80)
 
-			pically.Columns(0).Width = namemax
+			list.Columns(0).Width = namemax
 			' The second column takes the remaining width less 30 px. updatefirm repeats this on
 			' resize.
-			pically.Columns(1).Width = pically.Width - pically.Columns(0).Width - 30
-			pically.SelectedIndices.Clear()
-			If pically.Items.Count > 0 Then
+			list.Columns(1).Width = list.Width - list.Columns(0).Width - 30
+			list.SelectedIndices.Clear()
+			If list.Items.Count > 0 Then
 				extd.selfile = extd.firmwareL(cnt).fname
-				pically.Items(cnt).EnsureVisible()
-				pically.Items(cnt).Selected = True
-				pically.Items(cnt).Focused = True
+				list.Items(cnt).EnsureVisible()
+				list.Items(cnt).Selected = True
+				list.Items(cnt).Focused = True
 			End If
 			' A missing file leaves selfile empty, which the debug and cprop handlers test before
 			' acting.
@@ -147,10 +147,10 @@ Public Class WelViewPort
 			End If
 
 		Finally
-			pically.EndUpdate()
-			pically.ResumeLayout()
+			list.EndUpdate()
+			list.ResumeLayout()
 		End Try
-		pically = Nothing
+		list = Nothing
 
 	End Sub
 	Dim namemax As Integer
@@ -200,25 +200,25 @@ Public Class WelViewPort
 	End Sub
 
 
-	Private Sub widenow90(ByVal a As Object, ByVal b As EventArgs) Handles Me.Resize
+	Private Sub resized(ByVal a As Object, ByVal b As EventArgs) Handles Me.Resize
 		If doinit Then updatefirm()
 	End Sub
 
 
 	Private Sub updatefirm()
-		Dim tcont As ListView
-		tcont = Me.firmwareChoose
-		If tcont.Columns.Count > 0 Then tcont.Columns(1).Width = _
-		  tcont.Width - tcont.Columns(0).Width - 30
-		tcont = Nothing
-		captblock()
+		Dim list As ListView
+		list = Me.firmwareChoose
+		If list.Columns.Count > 0 Then list.Columns(1).Width = _
+		  list.Width - list.Columns(0).Width - 30
+		list = Nothing
+		fillFolders()
 
 
 	End Sub
 
-	Private Sub captblock()
+	Private Sub fillFolders()
 		Dim combo As ComboBox
-		Dim wbig As Boolean
+		Dim changed As Boolean
 		combo = Me.folderL
 		' This is a rough count of characters that fit in the combo, with a floor of 10. For
 		' example, 400 px wide and an "A" of 10 px gives 320.
@@ -229,34 +229,34 @@ Public Class WelViewPort
 
 		Dim linesData As New List(Of String)
 		Dim strLine As String
-		Dim tid As Integer
-		tid = extd.newfirmdir(extd.firmdir)
+		Dim folderIdx As Integer
+		folderIdx = extd.newfirmdir(extd.firmdir)
 
 
-		For Each myall As String In extd.firmdirlong
-			strLine = extd.makeFileShort(myall, lastshort)
+		For Each folder As String In extd.firmdirlong
+			strLine = extd.makeFileShort(folder, lastshort)
 			linesData.Add(strLine)
 
 		Next
 
-		wbig = False
+		changed = False
 		' The items are replaced only when the shortened folder texts changed, so an unchanged
 		' list keeps its items.
 		If combo.Items.Count <> linesData.Count Then
-			wbig = True
+			changed = True
 		Else
 			For tind As Integer = 0 To linesData.Count - 1
 				If combo.Items(tind).ToString <> linesData(tind) Then
-					wbig = True
+					changed = True
 				End If
 			Next
 		End If
-		' doinit stays False while the combo is refilled, so saveval and the Resize handler return
+		' doinit stays False while the combo is refilled, so folderChanged and the Resize handler return
 		' early instead of rescanning the folder and rebuilding the list in the middle of this
 		' update.
 		doinit = False
 		Try
-			If wbig Then
+			If changed Then
 				combo.SuspendLayout()
 				combo.Items.Clear()
 				combo.Items.AddRange(linesData.ToArray)
@@ -264,9 +264,9 @@ Public Class WelViewPort
 				combo.ResumeLayout()
 			End If
 
-			' The Catch swallows any exception from setting the index, such as tid lying outside
+			' The Catch swallows any exception from setting the index, such as folderIdx lying outside
 			' the item range.
-			combo.SelectedIndex = tid
+			combo.SelectedIndex = folderIdx
 
 		Catch
 
@@ -279,9 +279,9 @@ Public Class WelViewPort
 
 
 	Private Sub addFirms(ByVal a As Object, ByVal b As EventArgs) Handles Button1.Click
-		Dim fst As New FolderBrowserDialog
+		Dim dlg As New FolderBrowserDialog
 		Dim path As String
-		With fst
+		With dlg
 			.RootFolder = Environment.SpecialFolder.Desktop
 			.SelectedPath = extd.appdir
 			.Description = "Select directory with Firmware"
@@ -293,13 +293,13 @@ Public Class WelViewPort
 				path = path.Substring(0, Len(path) - 1)
 			End If
 			extd.newfirmdir(path)
-			captblock()
-			saveval(Nothing, Nothing)
+			fillFolders()
+			folderChanged(Nothing, Nothing)
 		End With
 
 	End Sub
 
-	Private Sub saveval(ByVal a As Object, ByVal b As EventArgs) Handles folderL.SelectedIndexChanged
+	Private Sub folderChanged(ByVal a As Object, ByVal b As EventArgs) Handles folderL.SelectedIndexChanged
 		If Not doinit Then
 			Return
 		End If
@@ -308,11 +308,11 @@ Public Class WelViewPort
 		initfirmcont()
 	End Sub
 
-	Private Sub blogo(ByVal a As Object, ByVal b As EventArgs) Handles LinkLabel10.LinkClicked
-		Dim hmm As New rtfview
-		hmm.loadrtf(Globals.pcmb(extd.visdir, "notes.txt"))
-		hmm.Show()
-		hmm.Focus()
+	Private Sub showNotes(ByVal a As Object, ByVal b As EventArgs) Handles LinkLabel10.LinkClicked
+		Dim notes As New rtfview
+		notes.loadrtf(Globals.pcmb(extd.visdir, "notes.txt"))
+		notes.Show()
+		notes.Focus()
 	End Sub
 
 	Private Sub cprop(ByVal a As Object, ByVal b As EventArgs)
