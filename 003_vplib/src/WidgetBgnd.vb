@@ -163,7 +163,7 @@ Public Class WidgetBgnd
 
 
     Public Function setformfile(ByVal varp As Integer, ByVal v As String) As Boolean
-        If mpscope.geneditD Is Nothing Then mpscope.geneditD = New genEdit(DirectCast(DirectCast(extd.obj, Dictionary(Of String, Object))("gen"), generator))
+        If mpscope.geneditD Is Nothing Then mpscope.geneditD = New genEdit(DirectCast(extd.obj("gen"), generator))
         extd.sendStrToCh(extd.lookup("[dbuser].[file]", True), "addfile.vmg")
         mpscope.geneditD.Show()
         mpscope.geneditD.Focus()
@@ -599,7 +599,7 @@ Public Class WidgetBgnd
 
 
     Public Sub AddToDefault()
-        Dim dom As xmldocument2 = atp()
+        Dim dom As xmldocument2 = loadDefaults()
         Dim x As xmlelement2 = getTypeList(dom)
 
         ' dfstr.xml holds allwidgets, then type elements keyed by nam, then saved widgets. The
@@ -622,7 +622,7 @@ Public Class WidgetBgnd
     End Sub
 
     Public Sub setDefault()
-        Dim dom As xmldocument2 = atp()
+        Dim dom As xmldocument2 = loadDefaults()
         Dim ss As xmlelement2 = getTypeList(dom, False)
         If ss Is Nothing Then Exit Sub
         For Each x As xmlelement2 In ss.ChildNodes
@@ -651,15 +651,15 @@ Public Class WidgetBgnd
             End If
         Next
         If create Then
-            Dim qq As xmlelement2 = dom.CreateElement("type")
-            qq.SetAttribute("nam", extd.curctrl.type)
-            xm.AppendChild(qq)
-            Return qq
+            Dim typeEl As xmlelement2 = dom.CreateElement("type")
+            typeEl.SetAttribute("nam", extd.curctrl.type)
+            xm.AppendChild(typeEl)
+            Return typeEl
         End If
         Return Nothing
     End Function
 
-    Private Function atp() As xmldocument2
+    Private Function loadDefaults() As xmldocument2
         Dim dom As New xmldocument2
         dom.Loadfile(pcmb(extd.visdir, "dfstr.xml"))
         Return dom
@@ -671,12 +671,12 @@ Public Class WidgetBgnd
         Dim t1 As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
         ' Reparenting keeps the screen rectangle; FromScreen then recomputes coordinates relative
         ' to the new parent.
-        Dim pn As wc = DirectCast(t1.Tag, wc), rc As Rectangle
+        Dim newParent As wc = DirectCast(t1.Tag, wc), rc As Rectangle
         For Each w As wc In extd.ctrll
             With w
                 rc = .scrR
                 .parent.gChild.Remove(w)
-                pn.addchild(w)
+                newParent.addchild(w)
                 .scrR = rc
                 .FromScreen(True)
             End With
@@ -684,20 +684,20 @@ Public Class WidgetBgnd
     End Sub
     Private Sub dosetparent(ByVal t As ToolStripMenuItem)
         t.DropDownItems.Clear()
-        Dim mian As wc = extd.ctrll(0)
+        Dim first As wc = extd.ctrll(0)
         Dim tt As New List(Of wc)
         ' Offers the containers under the first selected widget's location, except the widget
         ' itself; its current parent is checked.
-        widgets.findcontainer(tt, mian.scrR.Location)
+        widgets.findcontainer(tt, first.scrR.Location)
 
         For Each t1 As wc In tt
-            If t1 Is mian Then Continue For
+            If t1 Is first Then Continue For
             Dim tm As New ToolStripMenuItem(String.Format("{0} {1}", t1.type, t1.name))
             tm.Tag = t1
             tm.Width = 100
 
 
-            If mian.parent Is t1 Then
+            If first.parent Is t1 Then
                 tm.Checked = True
             End If
             AddHandler tm.Click, AddressOf onclickp
@@ -818,7 +818,7 @@ Public Class WidgetBgnd
     Private Sub spacematch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SpaceToolStripMenuItem.Click
         ' These locals shadow the class fields ox and oy, so spacing does not disturb the mouse
         ' move repeat check.
-        Dim huge2, hy As Integer, ox, oy As Integer
+        Dim gapX, gapY As Integer, ox, oy As Integer
 
         Try
 
@@ -828,8 +828,8 @@ Public Class WidgetBgnd
 
                     Dim dx As Integer = Math.Abs(w.scrR.X - ox), dy As Integer = Math.Abs(w.scrR.Y - oy)
 
-                    If dx > huge2 Then huge2 = dx
-                    If dy > hy Then hy = dy
+                    If dx > gapX Then gapX = dx
+                    If dy > gapY Then gapY = dy
                 End If
 
 
@@ -839,10 +839,10 @@ Public Class WidgetBgnd
             ' The axis with the larger gap between consecutive selections wins, and ties go to Y.
             ' The first widget stays put and each later one sits one gap past the previous.
             ' Example: X at 10, 50, 60 gives gaps 40 and 10, so the widgets end at 10, 50, 90.
-            If huge2 > hy Then
+            If gapX > gapY Then
                 For Each w As wc In extd.ctrll
 
-                    If Not w Is extd.ctrll(0) Then w.scrR.X = ox + huge2
+                    If Not w Is extd.ctrll(0) Then w.scrR.X = ox + gapX
 
                     ox = w.scrR.X
 
@@ -850,7 +850,7 @@ Public Class WidgetBgnd
                 Next
             Else
                 For Each w As wc In extd.ctrll
-                    If Not w Is extd.ctrll(0) Then w.scrR.Y = ox + hy
+                    If Not w Is extd.ctrll(0) Then w.scrR.Y = ox + gapY
                     ox = w.scrR.Y
                     w.FromScreen(True)
                 Next
