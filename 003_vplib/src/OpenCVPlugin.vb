@@ -452,7 +452,7 @@ Public Class OverviewV
  Dim ov As vplib.extra
  Public Sub New()
   MyBase.New(StringTable.GetString(1354207558), StringTable.GetString(1354194529), StringTable.GetString(1354202257), False, False)
-  ov = CType(extd.obj, Dictionary(Of String, Object))(StringTable.GetString(1354173305))
+  ov = extd.obj(StringTable.GetString(1354173305))
  End Sub
  Public Overrides Sub _toXML(ByVal obj As xmlelement2)
   MyBase._toXML(obj)
