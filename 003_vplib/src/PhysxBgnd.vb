@@ -107,7 +107,7 @@ Public Class PhysxBgnd
         ' Both arrays are pinned so their addresses stay fixed while the native library uses them
         ' on every call.
         Dim inPtr = GCHandle.Alloc(inV, GCHandleType.Pinned)
-        Dim offsc As Integer
+        Dim slot As Integer
         Dim outPtr = GCHandle.Alloc(outV, GCHandleType.Pinned)
         Globals.Tracer("Physx Bground", 0)
         Dim cfg, cvD, output As IntPtr
@@ -122,10 +122,10 @@ Public Class PhysxBgnd
             ' This loop has no exit. It ends only through an exception or an abort, and either way
             ' Finally disposes the native state.
             Do
-                offsc = 0
+                slot = 0
                 For Each x As fentanor.extch In inch
-                    inV(offsc) = fentanor.globals.extd.getVal(x)
-                    offsc += 1
+                    inV(slot) = fentanor.globals.extd.getVal(x)
+                    slot += 1
                 Next
                 Try
                     checkstat(cv4vpProcess(cvD, IntPtr.Zero, inPtr.AddrOfPinnedObject, outPtr.AddrOfPinnedObject), "Proc")
@@ -139,8 +139,8 @@ Public Class PhysxBgnd
                     For Each x As fentanor.extch In lch
                         ' Shifting by 2 turns an int offset into bytes. boffset 3 gives varptr +
                         ' 12.
-                        fentanor.globals.extd.send(fentanor.globals.extd.varptr + (x.boffset << 2), outV(offsc), True)
-                        offsc += 1
+                        fentanor.globals.extd.send(fentanor.globals.extd.varptr + (x.boffset << 2), outV(slot), True)
+                        slot += 1
                     Next
                 End If
                 Threading.Thread.Sleep(10)

@@ -151,16 +151,16 @@ Public Class pinstateV
     End Sub
     Public Overrides Sub _Paint(ByVal tgfx As System.Drawing.Graphics)
         Dim st As Integer
-        Dim s2 As Double
-        Dim ll As Integer
+        Dim rowStep As Double
+        Dim side As Integer
         Dim llx As Integer
         Dim lrx As Integer
         Dim n As Integer
         Dim bb As Rectangle
-        ll = scrP(1).X - scrP(0).X
+        side = scrP(1).X - scrP(0).X
         ' Twenty rows share the height minus one square, which makes 19 steps. For example, a
-        ' height of 200 with ll=10 gives s2=10.
-        s2 = (scrP(1).Y - scrP(0).Y - ll) / 19.0
+        ' height of 200 with side=10 gives rowStep=10.
+        rowStep = (scrP(1).Y - scrP(0).Y - side) / 19.0
         Dim y As Double = scrP(0).Y
         llx = scrP(0).X
         lrx = scrP(2).X
@@ -175,14 +175,14 @@ Public Class pinstateV
                 ' left and bits 31-16 on the right.
                 If Not (i >= 8 And i <= 11) Then
 
-                    drawpinstate(tgfx, st, nleft, New Rectangle(llx, y, ll, ll))
-                    drawpinstate(tgfx, st, nright, New Rectangle(lrx, y, ll, ll))
+                    drawpinstate(tgfx, st, nleft, New Rectangle(llx, y, side, side))
+                    drawpinstate(tgfx, st, nright, New Rectangle(lrx, y, side, side))
                     nleft += 1
                     nright -= 1
 
                 End If
                 ' y advances on blank rows too, so the gap keeps the height of four rows.
-                y = y + s2
+                y = y + rowStep
             Next
         End If
 
