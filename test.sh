@@ -6,7 +6,7 @@ export MONO_IOMAP=all
 # The tests save settings: each run starts from none.
 export XDG_DATA_HOME="$(mktemp -d)"
 bash stubs/build.sh
-dotnet build -nologo -v q 002_starter/src/starter.vbproj
+dotnet build -nologo -v q starter/src/starter.vbproj
 
 dotnet build -nologo -v q tests/tests.vbproj
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)

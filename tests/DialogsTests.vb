@@ -112,7 +112,7 @@ Public Class DialogsTests
             Assert.True(doedit)
             ' A second launch hands its arguments (without the program's path) to the running copy.
             File.Delete(dll) : settings("spinFname") = oldFn : doedit = False
-            Dim starter As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../002_starter/src/bin/Debug/net48/starter.exe"))
+            Dim starter As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../starter/src/bin/Debug/net48/starter.exe"))
             Dim app As Object = Activator.CreateInstance(starter.GetType("starter.Singlecon"))
             Dim e As New ApplicationServices.StartupNextInstanceEventArgs(New ObjectModel.ReadOnlyCollection(Of String)({plugin("again.vph"), spin}), False)
             app.GetType.GetMethod("OnStartupNextInstance", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, New Object() {e})
@@ -202,7 +202,7 @@ Public Class DialogsTests
 
     <Fact>
     Public Sub AboutShowsTheShippedLogo()
-        q.visdir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../002_starter/src/visual")
+        q.visdir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../starter/src/visual")
         Using a As New About
             a.Show()
             Dim logo As PictureBox = a.GetType.GetProperty("LogoPictureBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(a)
