@@ -1,5 +1,5 @@
 ' Stand-in for the oscilloscope board and its firmware. It talks the host's serial protocol
-' (003_vplib/src: PData.Send/decodeInput/ioreadcfg/doPacket, PCom, PropIO; getframe and doeeprom
+' (vplib/src: PData.Send/decodeInput/ioreadcfg/doPacket, PCom, PropIO; getframe and doeeprom
 ' in propscope.DeviceIO.vb) over a pseudo-terminal, and samples a test signal instead of real inputs.
 '   mono board.exe [--link /tmp/ttyBOARD] [--signal sine|square|triangle] [--freq HZ] [--amp CODE] [--baud N]
 ' Every command and write from the host is logged to stdout.

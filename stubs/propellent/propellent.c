@@ -1,4 +1,4 @@
-/* Stand-in for Propellent.dll, the board-loader library that 003_vplib/src/Propellent.vb imports.
+/* Stand-in for Propellent.dll, the board-loader library that vplib/src/Propellent.vb imports.
  * Mono resolves "Propellent.dll" to libPropellent.so beside the assembly or on LD_LIBRARY_PATH.
  * The board is the board stand-in's port, named by the environment variable PROPELLENT_PORT
  * (default /tmp/ttyBOARD); a board is "found" when that port can be opened for reading and writing.
